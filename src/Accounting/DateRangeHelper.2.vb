@@ -1,0 +1,306 @@
+Imports SpreadsheetLight
+
+Namespace Accounting
+Partial Module DateRangeHelper
+
+    Friend Options As ExportContext
+
+    Friend BaseFont As Font
+    Friend DefaultFormatCode As String
+    Friend CellSize As SizeF
+
+#If Not ver = "0" Then
+
+    ''' <summary>
+    ''' Draws one cell range on the page or writes it into the workbook. Rows and columns are
+    ''' 1-based and inclusive. In the workbook only the top-left cell receives the text.
+    ''' </summary>
+    Friend Sub DrawCellText(colFrom As Integer, colTo As Integer, rowFrom As Integer, rowTo As Integer,
+                            text As String, alignment As CellAlignment,
+                            border As CellBorder, fill As CellFill,
+                            shaded As Choice, dataType As CellDataType)
+
+        ' Only Short and Long set a size, so border must be one of them; any other value leaves
+        ' fsize at zero, which the Font constructor rejects.
+        Dim fsize As Single
+        Select Case border
+            Case CellBorder.Short
+                fsize = BaseFont.Size
+            Case CellBorder.Long
+                fsize = BaseFont.Size * 1.3
+        End Select
+
+        Dim fnt As Font
+        ' Any nonzero fill makes the text bold, in both output modes.
+        If fill Then
+            fnt = New Font(BaseFont.FontFamily, fsize, FontStyle.Bold)
+        Else
+            fnt = New Font(BaseFont.FontFamily, fsize)
+        End If
+
+        Select Case Options.Mode
+            Case OutputMode.Single
+
+                Dim sFormat As StringAlignment
+                ' First and Third both centre the text.
+                Select Case alignment
+                    Case CellAlignment.None
+                        sFormat = StringAlignment.Near
+                    Case CellAlignment.First
+                        sFormat = StringAlignment.Center
+                    Case CellAlignment.Second
+                        sFormat = StringAlignment.Far
+                    Case CellAlignment.Third
+                        sFormat = StringAlignment.Center
+                End Select
+                Dim rect As RectangleF
+                ' With width 100, columns 2 to 3 give X = 100 and Width = 200.
+                rect.X = (colFrom - 1) * CellSize.Width
+                rect.Y = (rowFrom - 1) * CellSize.Height
+                rect.Height = (rowTo - rowFrom + 1) * CellSize.Height
+                rect.Width = (colTo - colFrom + 1) * CellSize.Width
+                Dim strfrmt As New StringFormat()
+                ' Trailing spaces count when measuring, so they shift right-aligned text to the
+                ' left.
+                strfrmt.FormatFlags = StringFormatFlags.MeasureTrailingSpaces
+                With strfrmt
+                    .Alignment = sFormat
+                    .LineAlignment = StringAlignment.Center
+                End With
+
+                If shaded Then
+                    Dim shadeRect As RectangleF = rect
+                    With shadeRect
+                        ' The shading is inset 20 units on each side, so the range must be wider
+                        ' than 40 units for any shading to show.
+                        .X += 20
+                        .Width -= 40
+                    End With
+
+                    Options.Canvas.FillRectangle(Brushes.LightGray, shadeRect)
+                End If
+
+                Select Case dataType
+                    Case CellDataType.Pending
+                    Case CellDataType.Active
+                        ' The text must parse as a date, and on the numeric branches as a decimal;
+                        ' otherwise the conversion throws.
+                        Dim d1 As Date = CDate(text)
+                        text = d1.ToShortDateString & Accounting.StringTable.ReadString(5315)
+                    Case CellDataType.Scheduled
+                    Case CellDataType.Paused
+                        Dim d1 As Decimal = CDec(text)
+                        text = d1.ToString(Accounting.StringTable.ReadString(8998))
+                    Case CellDataType.Completed
+                        Dim d1 As Decimal = CDec(text)
+                        text = d1.ToString(Accounting.StringTable.ReadString(9011))
+                    Case CellDataType.Cancelled
+                        Dim d1 As Decimal = CDec(text)
+                        text = d1.ToString(Accounting.StringTable.ReadString(9030))
+                    Case CellDataType.Failed
+                        Dim d1 As Decimal = CDec(text)
+                        text = d1.ToString(Accounting.StringTable.ReadString(6909))
+                End Select
+
+                Options.Canvas.DrawString(text, fnt, Brushes.Black, rect, strfrmt)
+
+            Case OutputMode.Double
+
+                Dim sf_halign As SLHorizontalTextAlignmentValues
+                Select Case alignment
+                    Case CellAlignment.None
+                        sf_halign = SLHorizontalTextAlignmentValues.General
+                    Case CellAlignment.First
+                        sf_halign = SLHorizontalTextAlignmentValues.Center
+                    Case CellAlignment.Second
+                        sf_halign = SLHorizontalTextAlignmentValues.Right
+                    Case CellAlignment.Third
+                        sf_halign = SLHorizontalTextAlignmentValues.Center
+                End Select
+
+                Dim sf_textFormat As String = ""
+
+                Select Case dataType
+
+                    Case CellDataType.Pending
+                        sf_textFormat = DefaultFormatCode
+                    Case CellDataType.Active
+                        sf_textFormat = Accounting.StringTable.ReadString(8981)
+                    Case CellDataType.Scheduled
+                    Case CellDataType.Paused
+                        Dim s8998 As String = Accounting.StringTable.ReadString(8998)
+                        sf_textFormat = s8998
+                    Case CellDataType.Completed
+                        sf_textFormat = Accounting.StringTable.ReadString(9011)
+                    Case CellDataType.Cancelled
+                        sf_textFormat = DefaultFormatCode
+                    Case CellDataType.Failed
+                        sf_textFormat = ""
+                        text = text
+                End Select
+
+                Dim ok As Boolean
+                ' A cell is written as a number only when a format code is set, so Scheduled and
+                ' Failed cells always land as text. IsNumeric follows the current culture.
+                If IsNumeric(text) AndAlso sf_textFormat <> "" Then
+                    ok = Options.Workbook.SetCellValueNumeric(rowFrom, colFrom,
+                                                                                       text)
+                Else
+                    ok = Options.Workbook.SetCellValue(rowFrom, colFrom, text)
+                End If
+
+                ' Every cell of the range gets the full style, not just the top-left one, so
+                ' shading and font stay even across a merged block.
+                For i As Integer = rowFrom To rowTo
+                    For j As Integer = colFrom To colTo
+                        Dim dlgt As SLStyle = Options.Workbook.CreateStyle()
+                        With dlgt
+                            Dim oFont As SLFont = Options.Workbook.CreateFont()
+                            With oFont
+                                .SetFont(BaseFont.Name, fnt.Size)
+                                .Bold = CBool(fill)
+                            End With
+                            .Font = oFont
+
+                            .Alignment.Horizontal = sf_halign
+                            .FormatCode = sf_textFormat
+                            If shaded Then
+                                .Fill.SetPatternType(DocumentFormat.OpenXml.Spreadsheet.PatternValues.Solid)
+                                .Fill.SetPatternForegroundColor(Color.LightGray)
+                            End If
+
+                            Dim styled As Boolean = Options.Workbook.SetCellStyle(i, j, dlgt)
+                        End With
+                    Next
+                Next
+
+                ' Only ranges wider than one column with centred text are merged. Taller
+                ' single-column ranges stay unmerged.
+                If colFrom <> colTo And sf_halign = SLHorizontalTextAlignmentValues.Center Then
+                    Dim merged = Options.Workbook.MergeWorksheetCells(rowFrom, colFrom, rowTo, colTo)
+                    Dim stl1 As SLStyle = Options.Workbook.CreateStyle()
+                    With stl1
+                        .SetVerticalAlignment(DocumentFormat.OpenXml.Spreadsheet.VerticalAlignmentValues.Center)
+                        .SetHorizontalAlignment(DocumentFormat.OpenXml.Spreadsheet.HorizontalAlignmentValues.CenterContinuous)
+                    End With
+                    Dim mergedStyled = Options.Workbook.SetCellStyle(rowFrom, colFrom, stl1)
+                End If
+
+        End Select
+        ' The font is created for each call and disposed here after both output paths.
+        fnt.Dispose()
+    End Sub
+
+    ''' <summary>
+    ''' Draws a single or double underline below a row across the given columns.
+    ''' </summary>
+    Friend Sub UnderlineRange(colFrom As Integer, colTo As Integer, row As Integer, doubleLine As Boolean)
+
+        Select Case Options.Mode
+            Case OutputMode.Single
+                ' With a cell height of 100: roff = 30, rh = 11, th = 7.5.
+                Dim roff As Single = CellSize.Height * 0.3
+                Dim rh As Single = CellSize.Height * 0.11
+                Dim th As Single = CellSize.Height * 0.075
+                Dim p1, p2 As PointF
+                p1.X = ((colFrom - 1) * CellSize.Width) + roff
+                ' The line is inset by roff at both ends. With width 100, columns 2 to 3 run from
+                ' 130 to 270.
+                p2.X = (p1.X - roff) + ((colTo - colFrom + 1) * CellSize.Width) - roff
+                If doubleLine Then
+                    ' The row number is 1-based, so row times height is the row's bottom edge. The
+                    ' first line sits th above it, and the second sits rh below the first.
+                    p1.Y = (row) * (CellSize.Height) - th
+                    p2.Y = p1.Y
+                    Options.Canvas.DrawLine(Pens.Black, p1, p2)
+                    p1.Y = p1.Y + rh
+                    p2.Y = p1.Y
+                    Options.Canvas.DrawLine(Pens.Black, p1, p2)
+
+                Else
+                    p1.Y = (row) * (CellSize.Height) - th
+                    p2.Y = p1.Y
+                    Options.Canvas.DrawLine(Pens.Black, p1, p2)
+                End If
+
+            Case OutputMode.Double
+                ' Each cell's existing style is read back and changed, so the font, fill and
+                ' format that DrawCellText set are kept.
+                For j As Integer = colFrom To colTo
+                    If Not doubleLine Then
+                        Dim stl As SLStyle = Options.Workbook.GetCellStyle(row, j)
+                        stl.SetFontUnderline(DocumentFormat.OpenXml.Spreadsheet.UnderlineValues.SingleAccounting)
+                        Options.Workbook.SetCellStyle(row, j, stl)
+                    Else
+                        If doubleLine Then
+                            Dim stl As SLStyle = Options.Workbook.GetCellStyle(row, j)
+                            stl.SetFontUnderline(DocumentFormat.OpenXml.Spreadsheet.UnderlineValues.DoubleAccounting)
+                            Options.Workbook.SetCellStyle(row, j, stl)
+                        End If
+                    End If
+                Next
+        End Select
+    End Sub
+
+    ''' <summary>
+    ''' Draws a box around a cell range, or only a vertical line when rightOnly is set.
+    ''' </summary>
+    Friend Sub DrawCellBorders(colFrom As Integer, colTo As Integer, rowFrom As Integer, rowTo As Integer, rightOnly As Boolean)
+
+        Select Case Options.Mode
+
+            Case OutputMode.Single
+                If rightOnly Then
+                    Dim p1, p2 As PointF
+                    p1.X = (CellSize.Width * (colFrom)) - 1
+                    p1.Y = (CellSize.Height * (rowFrom)) - 1
+                    p2.X = p1.X
+                    p2.Y = (CellSize.Height * (rowTo))
+                    Options.Canvas.DrawLine(Pens.Black, p1, p2)
+
+                Else
+                    Dim r1 As Rectangle
+                    ' The box uses the same 20-unit inset as the shading, so it frames the shaded
+                    ' area.
+                    r1.X = ((colFrom - 1) * CellSize.Width) + 20
+                    r1.Y = (rowFrom - 1) * (CellSize.Height)
+                    r1.Height = (rowTo - rowFrom + 1) * (CellSize.Height)
+                    r1.Width = ((colTo - colFrom + 1) * CellSize.Width) - 40
+                    Options.Canvas.DrawRectangle(Pens.Black, r1)
+
+                End If
+
+            Case OutputMode.Double
+                ' Each style carries a single thin side, and each one is applied only along its
+                ' own edge of the range.
+                Dim styleBorderRight As SLStyle = Options.Workbook.CreateStyle()
+                styleBorderRight.Border.RightBorder.BorderStyle = DocumentFormat.OpenXml.Spreadsheet.BorderStyleValues.Thin
+                Dim styleBorderLeft As SLStyle = Options.Workbook.CreateStyle()
+                styleBorderLeft.Border.LeftBorder.BorderStyle = DocumentFormat.OpenXml.Spreadsheet.BorderStyleValues.Thin
+                Dim styleBorderTop As SLStyle = Options.Workbook.CreateStyle()
+                styleBorderTop.Border.TopBorder.BorderStyle = DocumentFormat.OpenXml.Spreadsheet.BorderStyleValues.Thin
+                Dim styleBorderBottom As SLStyle = Options.Workbook.CreateStyle()
+                styleBorderBottom.Border.BottomBorder.BorderStyle = DocumentFormat.OpenXml.Spreadsheet.BorderStyleValues.Thin
+                For i As Integer = rowFrom To rowTo
+                    Options.Workbook.SetCellStyle(i, colTo, styleBorderRight)
+                Next
+                If rightOnly = False Then
+                    For i As Integer = rowFrom To rowTo
+                        Options.Workbook.SetCellStyle(i, colFrom, styleBorderLeft)
+                    Next
+                    For j As Integer = colFrom To colTo
+                        Dim styled As Boolean = Options.Workbook.SetCellStyle(rowFrom, j, styleBorderTop)
+                    Next
+                    For j As Integer = colFrom To colTo
+                        Dim styled As Boolean = Options.Workbook.SetCellStyle(rowTo, j, styleBorderBottom)
+                    Next
+                End If
+
+        End Select
+
+    End Sub
+
+#End If
+
+End Module
+End Namespace

@@ -1,0 +1,148 @@
+Imports SpreadsheetLight
+
+Namespace Accounting
+Partial Module DateRangeHelper
+
+    ''' <summary>
+    ''' Splits the span into whole years, months and leftover days, counting both the start and the
+    ''' end date as included.
+    ''' </summary>
+    Function DescribePeriod(ByVal startDate As Date, ByVal endDate As Date) As PeriodResult
+        Dim result As PeriodResult
+        Dim nr_of_days As Integer
+        Dim nr_of_months As Integer = 0
+        Dim nr_of_years As Integer = 0
+        Dim anchorDay As Integer
+        ' anchorDay is fixed here, before the loop, so every step passes the original start's day
+        ' rather than the day of the already shifted date.
+        If startDate.Day = DateTime.DaysInMonth(startDate.Year, startDate.Month) Then
+            anchorDay = 0
+        Else
+            anchorDay = startDate.Day
+        End If
+        ' A month is counted only while the day before the next step still falls on or before
+        ' endDate.
+        Do Until ScheduleModule.AddMonthsClamped(startDate, anchorDay).AddDays(-1) > endDate
+            nr_of_months += 1
+            ' Twelve months roll into a year, so Months stays between 0 and 11.
+            If nr_of_months = 12 Then
+                nr_of_years += 1
+                nr_of_months = 0
+            End If
+            startDate = ScheduleModule.AddMonthsClamped(startDate, anchorDay)
+        Loop
+        ' The +1 makes both ends count, so the 5th to the 7th gives 3. Days truncates, so any part
+        ' of a day from the times is dropped. A result of 0 or less leaves daysText empty.
+        nr_of_days = endDate.Subtract(startDate).Days + 1
+
+        Dim yearsText As String = ""
+        If nr_of_years = 1 Then
+            yearsText = StringTable.ReadString(9089)
+        ElseIf nr_of_years > 1 Then
+            yearsText = CStr(nr_of_years) & StringTable.ReadString(9102)
+        End If
+
+        Dim monthsText As String = ""
+        If nr_of_months = 1 Then
+            monthsText = StringTable.ReadString(9115)
+        ElseIf nr_of_months > 1 Then
+            monthsText = CStr(nr_of_months) & StringTable.ReadString(9130)
+        End If
+
+        Dim daysText As String = ""
+        If nr_of_days = 1 Then
+            daysText = StringTable.ReadString(9145)
+        ElseIf nr_of_days > 1 Then
+            daysText = CStr(nr_of_days) & StringTable.ReadString(9156)
+        End If
+
+        Dim description As String = yearsText & StringTable.ReadString(9167) & monthsText & StringTable.ReadString(9167) & daysText
+        ' Empty parts leave separators at either end, and the trims remove only commas and spaces
+        ' there.
+        description = description.TrimStart(New Char() {","c, " "c})
+        description = description.TrimEnd(New Char() {","c, " "c})
+        description = description.Replace(StringTable.ReadString(9172), StringTable.ReadString(9167))
+
+        result.Description = description
+        result.Years = nr_of_years
+        result.Months = nr_of_months
+        result.Days = nr_of_days
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' The result is at midnight, and the time of day of the input is dropped.
+    ''' </summary>
+    Function GetEndOfMonth(ByVal dateTime As Date) As Date
+        Dim d1 As New Date(dateTime.Year, dateTime.Month, Date.DaysInMonth(dateTime.Year, dateTime.Month))
+        Return d1
+    End Function
+
+    Friend Structure ExportContext
+        Public Mode As OutputMode
+        Public Canvas As Graphics
+        Public Workbook As SLDocument
+    End Structure
+
+    Enum CellAlignment
+        None = 0
+        First = 1
+        Second = 2
+        Third = 3
+    End Enum
+
+    Enum CellDataType
+        Pending = 0
+        Active = 1
+        Paused = 3
+        Completed = 4
+        Cancelled = 5
+        Failed = 6
+    End Enum
+
+    Enum CellBorder
+        [Short] = 11
+        [Long] = 14
+    End Enum
+
+    Friend Structure PeriodResult
+        Friend Description As String
+        Friend Years As Integer
+        Friend Months As Integer
+        Friend Days As Integer
+    End Structure
+
+    Friend Structure SampleStatistics
+        Friend Values As List(Of Decimal)
+        Friend Weights As List(Of Decimal)
+        Friend Sum As Decimal
+        Friend Average As Decimal
+        Friend Minimum As Decimal
+        Friend Maximum As Decimal
+        Friend Variance As Decimal
+        Friend Deviations As List(Of Decimal)
+        Friend Ranks As List(Of Decimal)
+        Friend Scores As List(Of Decimal)
+        Friend Samples As List(Of Decimal)
+        Friend Median As Decimal
+        Friend Range As Decimal
+        Friend Count As Integer
+    End Structure
+
+    Enum CellFill
+        Off = 0
+        [On] = 1
+    End Enum
+
+    Enum OutputMode
+        [Single] = 0
+        [Double] = 1
+    End Enum
+
+    Enum Choice
+        Primary = 0
+        Secondary = 1
+    End Enum
+
+End Module
+End Namespace

@@ -1,0 +1,525 @@
+Namespace Accounting
+Partial Module DateRangeHelper
+
+    ''' <summary>
+    ''' Writes one account's schedule, either drawn on Options.Canvas (Single) or as spreadsheet
+    ''' cells with a progress bar (Double). Rows are written top to bottom. Columns: 1 is the date
+    ''' or label, 2 to 9 the eight amounts, 10 to 16 the seven balances, 17 to 20 the notes.
+    ''' </summary>
+    Friend Sub ExportSchedule(ByRef clAccount As ScheduleModule.LedgerAccount)
+        Dim adjustRule As ScheduleModule.AdjustmentRule
+        Dim cDateCalc As Boolean = False
+        ' Accounts whose code equals the 7341 string take the start rule and the combined report
+        ' view. All other accounts take the end rule and the lease view.
+        If clAccount.Code = StringTable.ReadString(7341) Then
+            cDateCalc = True
+
+            ' In spreadsheet mode the rule comes from the settings dialog, so that dialog must
+            ' hold the rule before export. Otherwise the rule comes from the current page.
+            ' ScheduleModule.CurrentIndex must point at a valid page in every mode, since the loop
+            ' reads the fiscal start month from it.
+            If Options.Mode = DateRangeHelper.OutputMode.[Double] Then
+                adjustRule = Dialogs.Forms2.ScheduleSettings.StartRule
+            Else
+                Dim clRow = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                adjustRule = clRow.StartRule
+            End If
+        Else
+            If Options.Mode = DateRangeHelper.OutputMode.[Double] Then
+                adjustRule = Dialogs.Forms2.ScheduleSettings.EndRule
+            Else
+                Dim clRow = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                adjustRule = clRow.EndRule
+            End If
+        End If
+
+        ' Three tiers of running figures. Period figures are cleared after each monthly row, Year
+        ' figures after each literal year row, and Total figures never. The Sum values add every
+        ' entry's amounts. The Bal values are overwritten, so a summary row shows the latest
+        ' entry's balances rather than an addition.
+        Dim cPeriodSum1, cPeriodSum2, cPeriodSum3, cPeriodSum4, cPeriodSum5, cPeriodSum6, cPeriodSum7, cPeriodSum8 As Decimal
+        Dim cPeriodBal1, cPeriodBal2, cPeriodBal3, cPeriodBal4, cPeriodBal5, cPeriodBal6, cPeriodBal7 As Decimal
+        Dim cYearSum1, cYearSum2, cYearSum3, cYearSum4, cYearSum5, cYearSum6, cYearSum7, cYearSum8 As Decimal
+        Dim cYearBal1, cYearBal2, cYearBal3, cYearBal4, cYearBal5, cYearBal6, cYearBal7 As Decimal
+        Dim cTotalSum1, cTotalSum2, cTotalSum3, cTotalSum4, cTotalSum5, cTotalSum6, cTotalSum7, cTotalSum8 As Decimal
+        Dim cTotalBal1, cTotalBal2, cTotalBal3, cTotalBal4, cTotalBal5, cTotalBal6, cTotalBal7 As Decimal
+        Dim cResetPeriod As Boolean = False
+        Dim cNumFields1 As Integer
+        Dim cFirstRow As Integer
+        Dim cYearStartRow As Integer
+        ' Sizes later in this method are multiples of CellSize. Below 100000 in absolute value,
+        ' the measured text is a fixed sample string. Larger thresholds measure the formatted
+        ' signed threshold itself, so the cells widen to fit it. MeasureTrailingSpaces counts
+        ' trailing blanks in the width. The 10000 layout width stops the text from wrapping.
+        If Options.Mode = DateRangeHelper.OutputMode.[Single] Then
+            Dim cStringFormat As New StringFormat
+            cStringFormat.FormatFlags = StringFormatFlags.MeasureTrailingSpaces
+            Dim cThreshold As Decimal = Math.Abs(clAccount.Threshold)
+            If cThreshold < 100000 Then
+                CellSize = Options.Canvas.MeasureString(StringTable.ReadString(7396), BaseFont, 10000, cStringFormat)
+            Else
+                CellSize = Options.Canvas.MeasureString(clAccount.Threshold.ToString(StringTable.ReadString(7423)) + StringTable.ReadString(7440), BaseFont, 10000, cStringFormat)
+            End If
+        End If
+
+        ' cNumFields1 is the next free row, and every write below uses it. On screen the start is
+        ' 1 + 5, so data begins at row 6. For the spreadsheet, both account-block branches advance
+        ' the row twice before the +6. The non-cDateCalc branch writes its third row in place
+        ' without advancing. Data therefore starts at row 9 either way.
+        cNumFields1 = 1
+        Select Case Options.Mode
+            Case DateRangeHelper.OutputMode.[Single]
+                cNumFields1 += 5
+            Case DateRangeHelper.OutputMode.[Double]
+                If cDateCalc Then
+                    DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(7447), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(3, 3, cNumFields1, cNumFields1, StringTable.ReadString(7470), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(7533), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clAccount.StartDate), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
+                    cNumFields1 += 1
+                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(7574), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clAccount.EndDate), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
+                    cNumFields1 += 1
+                Else
+                    DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(7447), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(3, 3, cNumFields1, cNumFields1, StringTable.ReadString(7607) + clAccount.Code, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(7616), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clAccount.StartDate), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
+                    cNumFields1 += 1
+                    DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(7651), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(3, 3, cNumFields1, cNumFields1, StringTable.ReadString(7607) + clAccount.Schedule.ToString(), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(7674), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clAccount.EndDate), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
+                    cNumFields1 += 1
+                    DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(7705), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(clAccount.ClosingBalance), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Completed)
+                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(7734), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clAccount.Threshold), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                End If
+                cNumFields1 += 6
+        End Select
+
+        cFirstRow = cNumFields1
+        cYearStartRow = cNumFields1
+        ' Maximum is the last index the loop reaches. A ProgressBar rejects a negative Maximum, so
+        ' spreadsheet export needs at least one entry.
+        If Options.Mode = DateRangeHelper.OutputMode.[Double] Then Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Maximum = clAccount.Entries2.Count - 1
+
+        ' This is an index loop because the monthly rule looks one entry ahead.
+        For cFieldCount As Integer = 0 To clAccount.Entries2.Count - 1
+            Dim clPayment = clAccount.Entries2(cFieldCount)
+            cPeriodSum1 = cPeriodSum1 + clPayment.Totals.Amount1
+            cPeriodSum2 = cPeriodSum2 + clPayment.Totals.Amount2
+            cPeriodSum3 = cPeriodSum3 + clPayment.Totals.Amount3
+            cPeriodSum4 = cPeriodSum4 + clPayment.Totals.Amount4
+            cPeriodSum5 = cPeriodSum5 + clPayment.Totals.Amount5
+            cPeriodSum6 = cPeriodSum6 + clPayment.Totals.Amount6
+            cPeriodSum7 = cPeriodSum7 + clPayment.Totals.Amount7
+            cPeriodSum8 = cPeriodSum8 + clPayment.Totals.Amount8
+            cPeriodBal1 = clPayment.Totals.Balance1
+            cPeriodBal2 = clPayment.Totals.Balance2
+            cPeriodBal3 = clPayment.Totals.Balance3
+            cPeriodBal4 = clPayment.Totals.Balance4
+            cPeriodBal5 = clPayment.Totals.Balance5
+            cPeriodBal6 = clPayment.Totals.Balance6
+            cPeriodBal7 = clPayment.Totals.Balance7
+            cYearSum1 = cYearSum1 + clPayment.Totals.Amount1
+            cYearSum2 = cYearSum2 + clPayment.Totals.Amount2
+            cYearSum3 = cYearSum3 + clPayment.Totals.Amount3
+            cYearSum4 = cYearSum4 + clPayment.Totals.Amount4
+            cYearSum5 = cYearSum5 + clPayment.Totals.Amount5
+            cYearSum6 = cYearSum6 + clPayment.Totals.Amount6
+            cYearSum7 = cYearSum7 + clPayment.Totals.Amount7
+            cYearSum8 = cYearSum8 + clPayment.Totals.Amount8
+            cYearBal1 = clPayment.Totals.Balance1
+            cYearBal2 = clPayment.Totals.Balance2
+            cYearBal3 = clPayment.Totals.Balance3
+            cYearBal4 = clPayment.Totals.Balance4
+            cYearBal5 = clPayment.Totals.Balance5
+            cYearBal6 = clPayment.Totals.Balance6
+            cYearBal7 = clPayment.Totals.Balance7
+            cTotalSum1 = cTotalSum1 + clPayment.Totals.Amount1
+            cTotalSum2 = cTotalSum2 + clPayment.Totals.Amount2
+            cTotalSum3 = cTotalSum3 + clPayment.Totals.Amount3
+            cTotalSum4 = cTotalSum4 + clPayment.Totals.Amount4
+            cTotalSum5 = cTotalSum5 + clPayment.Totals.Amount5
+            cTotalSum6 = cTotalSum6 + clPayment.Totals.Amount6
+            cTotalSum7 = cTotalSum7 + clPayment.Totals.Amount7
+            cTotalSum8 = cTotalSum8 + clPayment.Totals.Amount8
+            cTotalBal1 = clPayment.Totals.Balance1
+            cTotalBal2 = clPayment.Totals.Balance2
+            cTotalBal3 = clPayment.Totals.Balance3
+            cTotalBal4 = clPayment.Totals.Balance4
+            cTotalBal5 = clPayment.Totals.Balance5
+            cTotalBal6 = clPayment.Totals.Balance6
+            cTotalBal7 = clPayment.Totals.Balance7
+            Dim cNotes As String = ""
+            ' Bits are tested in the order 1, 2, 4, 128, 16, 32, 8, 256, and the notes appear in
+            ' that order. Bit 64 and bits above 256 add no text.
+            If (clPayment.Totals.NoteFlags And 1) <> 0 Then cNotes += StringTable.ReadString(7769)
+            If (clPayment.Totals.NoteFlags And 2) <> 0 Then cNotes += StringTable.ReadString(7796)
+            If (clPayment.Totals.NoteFlags And 4) <> 0 Then cNotes += StringTable.ReadString(7837)
+            If (clPayment.Totals.NoteFlags And 128) <> 0 Then cNotes += StringTable.ReadString(7878)
+            If (clPayment.Totals.NoteFlags And 16) <> 0 Then cNotes += StringTable.ReadString(7899)
+            If (clPayment.Totals.NoteFlags And 32) <> 0 Then cNotes += StringTable.ReadString(7934)
+            If (clPayment.Totals.NoteFlags And 8) <> 0 Then cNotes += StringTable.ReadString(7973)
+            If (clPayment.Totals.NoteFlags And 256) <> 0 Then cNotes += StringTable.ReadString(8004)
+            ' Each note string is expected to end in a two-character separator, and the last two
+            ' characters are cut off. Example: flags 5 sets bits 1 and 4, so the 7769 and 7837
+            ' strings are joined in that order and the final two characters dropped. With no flags
+            ' the text stays empty and nothing is cut.
+            If cNotes <> "" Then cNotes = cNotes.Substring(0, cNotes.Length - 2)
+
+            ' The None rule writes one row per entry, with the notes in merged columns 17 to 20.
+            ' CStr formats dates and decimals in the current culture.
+            If adjustRule = ScheduleModule.AdjustmentRule.None Then
+                DrawCellText(1, 1, cNumFields1, cNumFields1, CStr(clPayment.Date), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
+                DrawCellText(2, 2, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(4, 4, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(5, 5, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(6, 6, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(8, 8, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(9, 9, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount8), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(10, 10, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(11, 11, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(12, 12, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(13, 13, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(14, 14, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(15, 15, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(16, 16, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                ' With no flags set, only the 8043 prefix is written.
+                DrawCellText(17, 20, cNumFields1, cNumFields1, StringTable.ReadString(8043) + cNotes, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+
+                cNumFields1 += 1
+
+            Else
+                If adjustRule = ScheduleModule.AdjustmentRule.Monthly Then
+                    Dim cTranCharge = GetEndOfMonth(clPayment.Date)
+
+                    ' The empty Then branch is the "month continues" case. While the next entry
+                    ' has the same month-end, nothing is written and the period sums keep growing.
+                    ' A row is written at the last entry, or when the next entry's month-end
+                    ' differs. AndAlso stops the look-ahead from indexing past the end on the last
+                    ' entry. Only adjacent entries merge, so Entries2 must be in date order to
+                    ' give one row per month.
+                    If cFieldCount <> clAccount.Entries2.Count - 1 AndAlso cTranCharge = GetEndOfMonth(clAccount.Entries2(cFieldCount + 1).Date) Then
+                    Else
+                        DrawCellText(1, 1, cNumFields1, cNumFields1, CStr(cTranCharge), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
+                        DrawCellText(2, 2, cNumFields1, cNumFields1, CStr(cPeriodSum1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(cPeriodSum2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(4, 4, cNumFields1, cNumFields1, CStr(cPeriodSum3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(5, 5, cNumFields1, cNumFields1, CStr(cPeriodSum4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(6, 6, cNumFields1, cNumFields1, CStr(cPeriodSum5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(cPeriodSum6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(8, 8, cNumFields1, cNumFields1, CStr(cPeriodSum7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(9, 9, cNumFields1, cNumFields1, CStr(cPeriodSum8), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(10, 10, cNumFields1, cNumFields1, CStr(cPeriodBal1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(11, 11, cNumFields1, cNumFields1, CStr(cPeriodBal2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(12, 12, cNumFields1, cNumFields1, CStr(cPeriodBal3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(13, 13, cNumFields1, cNumFields1, CStr(cPeriodBal4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(14, 14, cNumFields1, cNumFields1, CStr(cPeriodBal5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(15, 15, cNumFields1, cNumFields1, CStr(cPeriodBal6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(16, 16, cNumFields1, cNumFields1, CStr(cPeriodBal7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        ' The reset is deferred through cResetPeriod. The sums are cleared only
+                        ' after this row has been written, and before the next entry adds to them.
+                        cResetPeriod = True
+                        cNumFields1 += 1
+                    End If
+                End If
+
+            End If
+            If cResetPeriod Then
+                cPeriodSum1 = 0
+                cPeriodSum2 = 0
+                cPeriodSum3 = 0
+                cPeriodSum4 = 0
+                cPeriodSum5 = 0
+                cPeriodSum6 = 0
+                cPeriodSum7 = 0
+                cPeriodSum8 = 0
+                cResetPeriod = False
+            End If
+
+            Dim cLastTranEntry As Boolean = False
+            If cFieldCount = clAccount.Entries2.Count - 1 Then
+                cLastTranEntry = True
+            Else
+                ' A year also closes at a sequence break, but only when the breaking entry falls
+                ' in the fiscal start month. A break in any other month does not end the year. The
+                ' last entry always closes it.
+                If clAccount.IsSequenceBreak(cFieldCount) And clPayment.Date.Month = ScheduleModule.Pages(ScheduleModule.CurrentIndex).FiscalYearStartMonth Then cLastTranEntry = True
+            End If
+            If cLastTranEntry Then
+                ' cNumFields1 already points at the next free row, so cNumFields1 - 1 is the last
+                ' detail row. It is underlined before the year row goes beneath it. The Yearly
+                ' rule has no detail rows and skips this.
+                If adjustRule = ScheduleModule.AdjustmentRule.None Or adjustRule = ScheduleModule.AdjustmentRule.Monthly Then
+                    For cClearField As Integer = 2 To 16
+                        UnderlineRange(cClearField, cClearField, cNumFields1 - 1, False)
+                    Next
+                End If
+                Dim cYear As Integer = clPayment.Date.Year
+                Dim clPeriod = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                ' The label is the entry's calendar year, plus one when its month is later than
+                ' the fiscal start month. Example with start month 7: an entry in month 9 of year
+                ' Y gets Y+1. Month 7 of Y stays Y, because the test is strictly less. Month 3 of
+                ' Y also stays Y.
+                If clPeriod.FiscalYearStartMonth < clPayment.Date.Month Then cYear += 1
+                ' Literal year values are written on screen, and in both modes for the Yearly
+                ' rule. The Yearly rule writes no detail rows, so there is no range a formula
+                ' could cover. Only this branch clears the year sums. The year balances need no
+                ' clearing because the next entry overwrites them.
+                If Options.Mode = DateRangeHelper.OutputMode.[Single] Or adjustRule = ScheduleModule.AdjustmentRule.Yearly Then
+                    DrawCellText(1, 1, cNumFields1, cNumFields1, StringTable.ReadString(8054) + CStr(cYear) + StringTable.ReadString(5315), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(2, 2, cNumFields1, cNumFields1, CStr(cYearSum1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(cYearSum2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(4, 4, cNumFields1, cNumFields1, CStr(cYearSum3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(5, 5, cNumFields1, cNumFields1, CStr(cYearSum4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(6, 6, cNumFields1, cNumFields1, CStr(cYearSum5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(cYearSum6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(8, 8, cNumFields1, cNumFields1, CStr(cYearSum7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(9, 9, cNumFields1, cNumFields1, CStr(cYearSum8), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(10, 10, cNumFields1, cNumFields1, CStr(cYearBal1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(11, 11, cNumFields1, cNumFields1, CStr(cYearBal2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(12, 12, cNumFields1, cNumFields1, CStr(cYearBal3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(13, 13, cNumFields1, cNumFields1, CStr(cYearBal4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(14, 14, cNumFields1, cNumFields1, CStr(cYearBal5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(15, 15, cNumFields1, cNumFields1, CStr(cYearBal6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(16, 16, cNumFields1, cNumFields1, CStr(cYearBal7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    cYearSum1 = 0
+                    cYearSum2 = 0
+                    cYearSum3 = 0
+                    cYearSum4 = 0
+                    cYearSum5 = 0
+                    cYearSum6 = 0
+                    cYearSum7 = 0
+                    cYearSum8 = 0
+                Else
+                    ' Spreadsheet path for None and Monthly. The amount cells (2 to 9) become
+                    ' formulas over this year's detail rows, cYearStartRow to cNumFields1 - 1. The
+                    ' balance cells (10 to 16) reference only the last of those rows. Example:
+                    ' details on rows 9 to 20 and this year row on 21 give the range 9 to 20.
+                    ' cYearStartRow is moved past this row further down, so the next year's range
+                    ' does not include it.
+                    DrawCellText(1, 1, cNumFields1, cNumFields1, StringTable.ReadString(8054) + CStr(cYear), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(8069) + CStr(cYearStartRow) + StringTable.ReadString(8096) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(3, 3, cNumFields1, cNumFields1, StringTable.ReadString(8104) + CStr(cYearStartRow) + StringTable.ReadString(8131) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(4, 4, cNumFields1, cNumFields1, StringTable.ReadString(8136) + CStr(cYearStartRow) + StringTable.ReadString(8163) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(5, 5, cNumFields1, cNumFields1, StringTable.ReadString(8168) + CStr(cYearStartRow) + StringTable.ReadString(8195) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(8200) + CStr(cYearStartRow) + StringTable.ReadString(8227) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(7, 7, cNumFields1, cNumFields1, StringTable.ReadString(8232) + CStr(cYearStartRow) + StringTable.ReadString(8259) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(8, 8, cNumFields1, cNumFields1, StringTable.ReadString(8264) + CStr(cYearStartRow) + StringTable.ReadString(8291) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(9, 9, cNumFields1, cNumFields1, StringTable.ReadString(8296) + CStr(cYearStartRow) + StringTable.ReadString(8323) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(10, 10, cNumFields1, cNumFields1, StringTable.ReadString(8328) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(11, 11, cNumFields1, cNumFields1, StringTable.ReadString(8333) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(12, 12, cNumFields1, cNumFields1, StringTable.ReadString(8338) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(13, 13, cNumFields1, cNumFields1, StringTable.ReadString(8343) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(14, 14, cNumFields1, cNumFields1, StringTable.ReadString(8348) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(15, 15, cNumFields1, cNumFields1, StringTable.ReadString(8353) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(16, 16, cNumFields1, cNumFields1, StringTable.ReadString(8358) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                End If
+                ' After a year row that follows detail rows, the year row is underlined and one
+                ' blank row is skipped (+2). The next year's formula range starts below that blank
+                ' row. Under the Yearly rule, year rows follow each other with no gap.
+                If adjustRule = ScheduleModule.AdjustmentRule.None Or adjustRule = ScheduleModule.AdjustmentRule.Monthly Then
+                    For cClearField As Integer = 2 To 16
+                        UnderlineRange(cClearField, cClearField, cNumFields1, False)
+                    Next
+                    cNumFields1 += 2
+                    cYearStartRow = cNumFields1
+                Else
+                    cNumFields1 += 1
+                End If
+            End If
+            If Options.Mode = DateRangeHelper.OutputMode.[Double] Then
+                ' The bar is set to the index, stepped back one, then set to the index again. A
+                ' ProgressBar repaints a lowered value at once, while a raised value may animate
+                ' under visual styles. The back step therefore keeps the bar from trailing the
+                ' export. The back step is skipped for the first two entries.
+                Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = cFieldCount
+                If cFieldCount > 1 Then Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = cFieldCount - 1
+                Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = cFieldCount
+                Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Refresh()
+            End If
+        Next
+
+        ' Under the Yearly rule the underline is drawn only once, under the last year row. One
+        ' blank row is then left before the totals.
+        If adjustRule = ScheduleModule.AdjustmentRule.Yearly Then
+            For cClearField As Integer = 2 To 16
+                UnderlineRange(cClearField, cClearField, cNumFields1 - 1, False)
+            Next
+            cNumFields1 += 1
+        End If
+        ' Grand totals cover only the amount columns 2 to 9, and the balance columns get none. On
+        ' screen they are literal sums; the spreadsheet gets formulas.
+        Select Case Options.Mode
+            Case DateRangeHelper.OutputMode.[Single]
+                DrawCellText(1, 1, cNumFields1, cNumFields1, StringTable.ReadString(8363), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                DrawCellText(2, 2, cNumFields1, cNumFields1, CStr(cTotalSum1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(cTotalSum2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(4, 4, cNumFields1, cNumFields1, CStr(cTotalSum3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(5, 5, cNumFields1, cNumFields1, CStr(cTotalSum4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(6, 6, cNumFields1, cNumFields1, CStr(cTotalSum5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(cTotalSum6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(8, 8, cNumFields1, cNumFields1, CStr(cTotalSum7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(9, 9, cNumFields1, cNumFields1, CStr(cTotalSum8), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+
+            Case DateRangeHelper.OutputMode.[Double]
+                DrawCellText(1, 1, cNumFields1, cNumFields1, StringTable.ReadString(8378), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                ' The grand total ranges run from cFirstRow to cNumFields1 - 2. This skips the one
+                ' blank row above the totals and ends on the last year row. Example: last year row
+                ' 30, blank row 31, totals on 32 gives cFirstRow to 30. The None/Monthly path (+2
+                ' after the year row) and the Yearly path (+1 at the year row, +1 after the loop)
+                ' both leave exactly that one blank row.
+                DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(8391) + CStr(cFirstRow) + StringTable.ReadString(8096) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(3, 3, cNumFields1, cNumFields1, StringTable.ReadString(8439) + CStr(cFirstRow) + StringTable.ReadString(8131) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(4, 4, cNumFields1, cNumFields1, StringTable.ReadString(8478) + CStr(cFirstRow) + StringTable.ReadString(8163) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(5, 5, cNumFields1, cNumFields1, StringTable.ReadString(8517) + CStr(cFirstRow) + StringTable.ReadString(8195) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(8556) + CStr(cFirstRow) + StringTable.ReadString(8227) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(7, 7, cNumFields1, cNumFields1, StringTable.ReadString(8595) + CStr(cFirstRow) + StringTable.ReadString(8259) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(8, 8, cNumFields1, cNumFields1, StringTable.ReadString(8634) + CStr(cFirstRow) + StringTable.ReadString(8291) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(9, 9, cNumFields1, cNumFields1, StringTable.ReadString(8673) + CStr(cFirstRow) + StringTable.ReadString(8323) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+
+        End Select
+
+        ' After this, cNumFields1 is one past the total row. The borders and the picture box
+        ' height below depend on that final value.
+        For cRowCount As Integer = 2 To 9
+            UnderlineRange(cRowCount, cRowCount, cNumFields1, True)
+        Next
+        cNumFields1 += 1
+
+        ' Both calls start at the fixed row 5 in either mode and end at the final row.
+        DrawCellBorders(1, 1, 5, cNumFields1, True)
+        DrawCellBorders(9, 9, 5, cNumFields1, True)
+
+        ' The band is 20 cells wide. It starts 8% of a row above PageIndex and is 1.2 rows tall,
+        ' so it overhangs by 0.08 of a row above and 0.12 below. An alpha of 35 out of 255 lets
+        ' the text under it show.
+        If Options.Mode = DateRangeHelper.OutputMode.[Single] Then
+            Dim clRect As New Rectangle
+            clRect.Y = CInt(PageIndex - CellSize.Height * 0.08)
+            clRect.Height = CInt(CellSize.Height * 1.2)
+            clRect.X = 0
+            clRect.Width = CInt(CellSize.Width * 20)
+
+            Dim cShadeColor As Color = Color.FromArgb(35, 0, 0, 50)
+
+            Using cSolidBrush As New SolidBrush(cShadeColor)
+                Options.Canvas.FillRectangle(cSolidBrush, clRect)
+            End Using
+        End If
+
+        If Options.Mode = DateRangeHelper.OutputMode.[Single] Then
+            If cDateCalc Then
+                ' The origin moves down by minus the picture box's Top plus 10, and everything
+                ' drawn after this call uses the moved origin: the white block and the whole
+                ' header. When the surrounding panel scrolls, the box's Top goes negative, so the
+                ' header keeps its place at the visible top. The rows drawn earlier scroll away
+                ' beneath it. The header must stay after this call; drawn before it, the header
+                ' would scroll with the data.
+                Options.Canvas.TranslateTransform(0, -Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Top + 10)
+
+            Else
+                Options.Canvas.TranslateTransform(0, -Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Top + 10)
+            End If
+            ' Blanks the strip the header is about to cover, so data rows already drawn there do
+            ' not show through. It is measured in the translated coordinates. It starts 50 units
+            ' left of and above the origin, and reaches 100 cells across and 4.5 rows plus 50
+            ' down.
+            Options.Canvas.FillRectangle(Brushes.White, -50, -50, 100 * CellSize.Width, CSng(4.5 * CellSize.Height + 50))
+        End If
+
+        ' This is the header's top row: 5 for the spreadsheet, 2 on screen.
+        Dim cFixWidthSize As Integer = 0
+        Select Case Options.Mode
+            Case DateRangeHelper.OutputMode.[Double]
+                cFixWidthSize = 5
+            Case DateRangeHelper.OutputMode.[Single]
+                cFixWidthSize = 2
+        End Select
+
+        ' The header is drawn last, starting at row cFixWidthSize: row 5 in the spreadsheet and
+        ' row 2 on screen. This leaves one blank row above the first data row in both modes. Its
+        ' first row carries the group captions over columns 2 to 9 and 10 to 16. The next two rows
+        ' carry the column captions, and column 1 has a caption only on the third.
+        DrawCellText(2, 9, cFixWidthSize, cFixWidthSize, StringTable.ReadString(8712), DateRangeHelper.CellAlignment.Third, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        UnderlineRange(2, 9, cFixWidthSize, False)
+        DrawCellText(10, 16, cFixWidthSize, cFixWidthSize, StringTable.ReadString(8787), DateRangeHelper.CellAlignment.Third, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        UnderlineRange(10, 16, cFixWidthSize, False)
+        DrawCellText(1, 1, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8820), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(2, 2, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8829), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(2, 2, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8842), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(3, 3, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8853), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(3, 3, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8860), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(4, 4, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8871), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(4, 4, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(5, 5, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(5, 5, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8908), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(6, 6, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(6, 6, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(7, 7, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8942), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(7, 7, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(8, 8, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(8, 8, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(9, 9, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8959), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(9, 9, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8972), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        ' Balance columns 10 to 16 reuse the captions of amount columns 3 to 9, with column n
+        ' taking those of column n - 7. Column 2 has captions of its own.
+        DrawCellText(10, 10, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8853), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(10, 10, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8860), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(11, 11, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8871), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(11, 11, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(12, 12, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(12, 12, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8908), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(13, 13, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(13, 13, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(14, 14, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8942), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(14, 14, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(15, 15, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(15, 15, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(16, 16, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8959), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(16, 16, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8972), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+
+        ' Draws one underline under the header's last row, across columns 1 to 16.
+        For cLightLine As Integer = 1 To 16
+            UnderlineRange(cLightLine, cLightLine, cFixWidthSize + 2, False)
+        Next
+
+        ' The picture box is 20 cells wide, matching columns 1 to 20, and cNumFields1 + 1 rows
+        ' tall. It must therefore be sized after the last row is counted. Example: cNumFields1 40
+        ' and a 15-pixel row give 615 pixels.
+        If Options.Mode = DateRangeHelper.OutputMode.[Single] Then
+            If cDateCalc Then
+                Dim clCombineSize As New Size
+                clCombineSize.Width = CInt(CellSize.Width * 20)
+                clCombineSize.Height = CInt(CellSize.Height * (cNumFields1 + 1))
+                If Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Size <> clCombineSize Then Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Size = clCombineSize
+                ' A box that fits with 12 pixels on each side is centred. Example: a 1000-wide
+                ' panel and an 800-wide box give Left 100. A wider box has its Left capped at 12
+                ' but kept when lower, so a negative Left from scrolling is preserved.
+                If Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Width + 24 > Dialogs.Forms2.CombinedReportView.pnlCombinedAmort.ClientSize.Width Then
+                    If Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Left > 12 Then Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Left = 12
+                Else
+                    Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Left = CInt((Dialogs.Forms2.CombinedReportView.pnlCombinedAmort.ClientSize.Width - Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Width) / 2)
+                End If
+            Else
+                ' The lease view follows the same sizing and centring rules as the combined view.
+                Dim clLeaseSize As New Size
+                clLeaseSize.Width = CInt(CellSize.Width * 20)
+                clLeaseSize.Height = CInt(CellSize.Height * (cNumFields1 + 1))
+                If Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Size <> clLeaseSize Then Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Size = clLeaseSize
+                If Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Width + 24 > Dialogs.Forms2.LeaseReportView.pnlLeaseAmortNew.ClientSize.Width Then
+                    If Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Left > 12 Then Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Left = 12
+                Else
+                    Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Left = CInt((Dialogs.Forms2.LeaseReportView.pnlLeaseAmortNew.ClientSize.Width - Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Width) / 2)
+                End If
+            End If
+        End If
+    End Sub
+
+End Module
+End Namespace

@@ -1,0 +1,299 @@
+Namespace Accounting
+Partial Module ScheduleModule
+    Partial Public Structure LedgerAccount
+        Friend Code As String
+        Friend Schedule As AccountCategory
+        Friend StartDate As Date
+        Friend EndDate As Date
+        Friend IsOpen As Boolean
+        Friend LastPosted As Date
+        Friend IsFrozen As Boolean
+        Friend ReportDate As Date
+        Friend OpeningBalance As Decimal
+        Friend Entries As List(Of EntryLine)
+        Friend ClosingBalance As Decimal
+        Friend Label As String
+        Friend Grouping As AccrualPeriod
+        Friend Entries2 As List(Of DailyEntry)
+        Friend MinAmount As Decimal
+        Friend MaxAmount As Decimal
+        Friend Threshold As Decimal
+
+        ''' <summary>
+        ''' True when the entry at index is the last one or the next entry falls in another calendar
+        ''' month. Index must lie within Entries2. Only neighbours are compared, so the list is
+        ''' expected in date order.
+        ''' </summary>
+        Friend Function IsSequenceBreak(ByVal index As Integer) As Boolean
+
+            If index = Entries2.Count - 1 Then Return True
+            ' Year * 100 + month gives one key per calendar month. Month 12 and month 1 of the
+            ' following year give different keys, so a year change also counts as a break.
+            Dim currentPeriod As Integer = Entries2(index).Date.Year * 100 +
+                        Entries2(index).Date.Month
+
+            Dim nextPeriod As Integer = Entries2(index + 1).Date.Year * 100 +
+                    Entries2(index + 1).Date.Month
+
+            If (currentPeriod = nextPeriod) Then Return False
+
+            Return True
+
+        End Function
+
+        ''' <summary>
+        ''' Rebuilds summaries from the expanded schedule and returns True on any difference in
+        ''' count, or in Date, Amount, Repeats or Frequency at the same position. Position matters,
+        ''' and Entries must not be Nothing.
+        ''' </summary>
+        Friend Function HasSummaryChanges() As Boolean
+
+            'rent reconciliation should be saved if there are any changes
+
+            Dim summaryAccount As LedgerAccount
+            ' A fresh account is enough because BuildSummaries reads only Entries2. Its other
+            ' fields stay at their defaults.
+            summaryAccount = New LedgerAccount
+            summaryAccount.Entries2 = ExpandSchedule()
+            Dim list As List(Of EntryLine)
+            list = summaryAccount.BuildSummaries()
+
+            If list.Count <> Entries.Count Then Return True
+
+            For i = 0 To list.Count - 1
+                If list(i).Date = Entries(i).Date AndAlso
+                    list(i).Amount = Entries(i).Amount AndAlso
+                    list(i).Repeats = Entries(i).Repeats AndAlso
+                    list(i).Frequency = Entries(i).Frequency Then
+                Else
+                    Return True
+
+                End If
+
+            Next
+
+            Return False
+
+        End Function
+
+        ''' <summary>
+        ''' Folds Entries2 into runs of equal amount. Entries of 50 on three consecutive days give
+        ''' one line with the first day's date, Amount 50, Repeats 3 and Daily. A lone entry gives
+        ''' Repeats 1 and Unspecified. An empty Entries2 throws at Entries2(0).
+        ''' </summary>
+        Friend Function BuildSummaries() As List(Of EntryLine)
+            'eliminate from reconcil amount with all other values duplicates
+            Dim result As List(Of EntryLine) = New List(Of EntryLine)
+            Dim summary As EntryLine
+            summary = New EntryLine
+            Dim currentFrequency As Frequency
+            Dim firstDate As Date
+            Dim lastDate As Date
+            Dim entryDate As Date
+            ' Decimal.MinValue marks that no run has started yet, so an entry amount equal to it
+            ' would be taken as a fresh start.
+            Dim aggregate As Decimal = Decimal.MinValue
+            Dim entryAmount As Decimal
+            Dim repeatCount As Integer
+            Dim mergedEntries As List(Of DailyEntry)
+            mergedEntries = New List(Of DailyEntry)
+
+            If Entries2.Count = 1 Then
+                mergedEntries.Add(Entries2(0))
+            Else
+                Dim mergedEntry As DailyEntry
+                ' DailyEntry is a structure, so adding to mergedEntry.Amount changes the copy, not
+                ' Entries2. Only adjacent entries with the same date merge, so Entries2 must be
+                ' sorted by date.
+                mergedEntry = Entries2(0)
+                For index = 1 To Entries2.Count - 1
+                    If mergedEntry.Date = Entries2(index).Date Then
+                        mergedEntry.Amount += Entries2(index).Amount
+                    Else
+                        mergedEntries.Add(mergedEntry)
+                        mergedEntry = Entries2(index)
+
+                    End If
+
+                    ' The final merged entry is never followed by a date change, so it has to be
+                    ' added here.
+                    If index = Entries2.Count - 1 Then mergedEntries.Add(mergedEntry)
+                Next
+            End If
+
+            For index = 0 To mergedEntries.Count - 1
+
+                ' Invalid entries are skipped without closing the run. The next valid entry is
+                ' compared with the last valid date, so a gap normally ends a daily run.
+                If mergedEntries(index).IsValid Then
+                    entryDate = mergedEntries(index).Date
+                    entryAmount = mergedEntries(index).Amount
+
+                    If aggregate = Decimal.MinValue Then
+                        firstDate = entryDate
+                        lastDate = entryDate
+                        aggregate = entryAmount
+                        repeatCount = 1
+                        currentFrequency = Frequency.Unspecified
+                    Else
+                        If lastDate = entryDate And
+                            currentFrequency = Frequency.Unspecified Then
+
+                            'ok, same date, just increment
+                            aggregate += entryAmount
+                        Else
+                            'previous date is not in a row or now comes annual increases. first add aggregate from previous number to the result and then
+                            'start collecting new aggregate
+                            If entryAmount <> aggregate Then
+                                summary.Amount = aggregate
+                                summary.Date = firstDate
+                                summary.Repeats = repeatCount
+                                summary.Frequency = currentFrequency
+                                result.Add(summary)
+                                firstDate = entryDate
+                                lastDate = entryDate
+                                aggregate = entryAmount
+                                repeatCount = 1
+                                currentFrequency = Frequency.Unspecified
+
+                            Else
+
+                                Dim nextDay As Date = lastDate.AddDays(1)
+                                Dim nextWeek As Date = lastDate.AddDays(7)
+                                Dim previousMonth As Date = AddMonthsClamped(lastDate, -1)
+                                Dim previousYear As Date = AddYearsClamped(lastDate, -1)
+                                ' The second entry of a run fixes its frequency. Later entries
+                                ' must repeat that same step, or the run is closed.
+                                If currentFrequency = Frequency.Unspecified Then
+
+                                    If entryDate = nextDay Then
+                                        currentFrequency = Frequency.Daily
+                                        repeatCount += 1
+                                        lastDate = entryDate
+
+                                    ElseIf entryDate = nextWeek Then
+                                        currentFrequency = Frequency.Weekly
+                                        repeatCount += 1
+                                        lastDate = entryDate
+
+                                    ElseIf entryDate = previousMonth Then
+                                        currentFrequency = Frequency.Monthly
+                                        repeatCount += 1
+                                        lastDate = entryDate
+
+                                    ElseIf entryDate = previousYear Then
+                                        currentFrequency = Frequency.Yearly
+                                        repeatCount += 1
+                                        lastDate = entryDate
+
+                                    Else
+                                        summary.Amount = aggregate
+                                        summary.Date = firstDate
+                                        summary.Repeats = repeatCount
+                                        summary.Frequency = currentFrequency
+                                        result.Add(summary)
+                                        firstDate = entryDate
+                                        lastDate = entryDate
+                                        aggregate = entryAmount
+                                        repeatCount = 1
+                                        currentFrequency = Frequency.Unspecified
+                                    End If
+
+                                Else
+                                    Select Case currentFrequency
+                                        Case Frequency.Daily
+                                            If entryDate = nextDay Then
+                                                repeatCount += 1
+                                                lastDate = entryDate
+                                            Else
+                                                summary.Amount = aggregate
+                                                summary.Date = firstDate
+                                                summary.Repeats = repeatCount
+                                                summary.Frequency = currentFrequency
+                                                result.Add(summary)
+                                                firstDate = entryDate
+                                                lastDate = entryDate
+                                                aggregate = entryAmount
+                                                repeatCount = 1
+                                                currentFrequency = Frequency.Unspecified
+                                            End If
+                                        Case Frequency.Weekly
+                                            If entryDate = nextWeek Then
+                                                repeatCount += 1
+                                                lastDate = entryDate
+                                            Else
+                                                summary.Amount = aggregate
+                                                summary.Date = firstDate
+                                                summary.Repeats = repeatCount
+                                                summary.Frequency = currentFrequency
+                                                result.Add(summary)
+                                                firstDate = entryDate
+                                                lastDate = entryDate
+                                                aggregate = entryAmount
+                                                repeatCount = 1
+                                                currentFrequency = Frequency.Unspecified
+                                            End If
+                                        Case Frequency.Monthly
+                                            If entryDate = previousMonth Then
+                                                repeatCount += 1
+                                                lastDate = entryDate
+                                            Else
+                                                summary.Amount = aggregate
+                                                summary.Date = firstDate
+                                                summary.Repeats = repeatCount
+                                                summary.Frequency = currentFrequency
+                                                result.Add(summary)
+                                                firstDate = entryDate
+                                                lastDate = entryDate
+                                                aggregate = entryAmount
+                                                repeatCount = 1
+                                                currentFrequency = Frequency.Unspecified
+                                            End If
+                                        Case Else
+                                            If entryDate = previousYear Then
+                                                repeatCount += 1
+                                                lastDate = entryDate
+                                            Else
+                                                summary.Amount = aggregate
+                                                summary.Date = firstDate
+                                                summary.Repeats = repeatCount
+                                                summary.Frequency = currentFrequency
+                                                result.Add(summary)
+                                                firstDate = entryDate
+                                                lastDate = entryDate
+                                                aggregate = entryAmount
+                                                repeatCount = 1
+                                                currentFrequency = Frequency.Unspecified
+                                            End If
+
+                                    End Select
+
+                                End If
+
+                            End If
+
+                        End If
+
+                    End If
+
+                End If
+
+            Next 'index
+
+            'add last 
+            summary = New EntryLine
+
+            ' The last open run is added unconditionally. If no entry was valid, this is a single
+            ' line with Amount Decimal.MinValue, Repeats 0, and default Date and Frequency values.
+            summary.Amount = aggregate
+            summary.Date = firstDate
+            summary.Repeats = repeatCount
+            summary.Frequency = currentFrequency
+            result.Add(summary)
+
+            Return result
+        End Function
+    End Structure
+
+End Module
+End Namespace

@@ -1,0 +1,740 @@
+Namespace Accounting
+    Partial Module ScheduleModule
+
+        Partial Friend Structure ExportBatch
+
+
+            ''' <summary>
+            ''' Rebuilds the schedule and per-period totals for one account, or for every account
+            ''' when accountIndex is negative. The date scans assume Entries2 is in ascending date
+            ''' order.
+            ''' </summary>
+            Friend Sub ProcessSchedules(ByVal accountIndex As Integer)
+
+                Dim i As Integer
+                Dim z As Integer
+
+                ' A negative index selects the whole collection, and i then serves as the loop
+                ' counter.
+                If accountIndex < 0 Then
+                    i = 0
+                    z = Accounts.Count - 1
+                Else
+                    i = accountIndex
+                    z = accountIndex
+                End If
+
+                For i = i To z
+
+                    Dim account As LedgerAccount = Accounts(i)
+
+                    With account
+
+                        ' MaxAmount is the plain sum of the scheduled amounts. Every entry
+                        ' inserted afterwards has a zero amount, so none of them change it.
+                        .Entries2 = .ExpandSchedule()
+                        .MaxAmount = 0
+
+                        For Each item In .Entries2
+                            .MaxAmount += item.Amount
+                        Next item
+
+                        'BEGIN THIS BLOCK PREPARES DATES
+                        For k = 0 To .Entries2.Count - 1
+                            ' Insert a zero-amount entry dated StartDate just before the first
+                            ' entry dated after StartDate. When every entry is on or before
+                            ' StartDate, nothing is inserted.
+                            If .StartDate < .Entries2(k).Date Then
+                                'there must always be a pmt on first day of lease trmn
+                                'if no 1st pmt date found then insert one
+                                Dim newEntry As New DailyEntry
+                                newEntry.Amount = 0
+                                newEntry.Date = .StartDate
+                                .Entries2.Insert(k, newEntry)
+                                Exit For
+                            End If
+                        Next k
+
+                        Dim priorDate As Date
+
+                        ' priorDate starts one period (a year or a month) before StartDate. When
+                        ' that lands on the 1st, it moves back one more day to the end of the
+                        ' preceding month.
+                        If .Grouping = AccrualPeriod.Yearly Then
+                            priorDate = AddYearsClamped(.StartDate, -1)
+                            If priorDate.Day = 1 Then
+                                priorDate = priorDate.AddDays(-1)
+                            End If
+                        Else
+                            priorDate = AddMonthsClamped(.StartDate, -1)
+                            If priorDate.Day = 1 Then
+                                priorDate = priorDate.AddDays(-1)
+                            End If
+                        End If
+
+                        Dim j As Integer = 0
+                        While j < .Entries2.Count
+                            If .Entries2(j).Date <= .StartDate Then
+                                j += 1
+
+                            ElseIf priorDate < .Entries2(j).Date Then
+                                Dim newEntry As New DailyEntry
+                                newEntry.IsClosed = True
+                                newEntry.Date = priorDate
+                                newEntry.Amount = 0
+                                .Entries2.Insert(j, newEntry)
+                                j += 1
+                                If .Grouping = AccrualPeriod.Yearly Then
+                                    priorDate = AddYearsClamped(priorDate, -1)
+                                Else
+                                    priorDate = AddMonthsClamped(priorDate, -1)
+                                End If
+
+                            ElseIf priorDate = .Entries2(j).Date Then
+                                If .Grouping = AccrualPeriod.Yearly Then
+                                    priorDate = AddYearsClamped(priorDate, -1)
+                                Else
+                                    priorDate = AddMonthsClamped(priorDate, -1)
+                                End If
+                                j += 1
+                            Else
+                                If .Grouping = AccrualPeriod.Yearly Then
+                                    priorDate = AddYearsClamped(.Entries2(j).Date, -1)
+                                Else
+                                    priorDate = AddMonthsClamped(.Entries2(j).Date, -1)
+                                End If
+                                j += 1
+                            End If
+
+                        End While
+                        'END THIS BLOCK PREPARES DATES
+
+                        'BEGIN THIS BLOCK CALCULATES BASE RENT
+                        Dim bIsLeapYear As Boolean
+
+                        For j = 1 To .Entries2.Count - 1
+                            Dim current As DailyEntry = .Entries2(j)
+                            Dim previous As DailyEntry = .Entries2(j - 1)
+                            ' Sequence is the gap in days from the previous entry; for example, 15
+                            ' Jan to 15 Feb gives 31.
+                            current.Sequence = current.Date.Subtract(previous.Date).Days
+
+                            bIsLeapYear = False
+                            Dim leapDate As Date = previous.Date
+                            Dim nextDate As Date = current.Date
+                            leapDate = leapDate.AddDays(1)
+                            ' Look for 29 Feb from the day after the previous date up to the day
+                            ' before the current one. When the gap is a single day, the current
+                            ' date itself gets checked once, because the body runs before the
+                            ' test.
+                            Do
+                                If leapDate.Month = 2 And leapDate.Day = 29 Then
+                                    bIsLeapYear = True
+                                    Exit Do
+                                End If
+                                leapDate = leapDate.AddDays(1)
+                            Loop While leapDate < nextDate
+
+                            ' The period counts as annual (IsReversed) when the gap is a full
+                            ' year: 365 days, or 366 if a 29 Feb falls inside. A period starting
+                            ' on the 1st counts as annual one day sooner, e.g. 1 Jan 2023 to 31
+                            ' Dec 2023 is 364 days.
+                            If (current.Sequence = 365 And bIsLeapYear = False) Or (current.Sequence = 366 And bIsLeapYear = True) Or
+                                (previous.Date.Day = 1 And current.Sequence = 364 And bIsLeapYear = False) Or
+                                (previous.Date.Day = 1 And current.Sequence = 365 And bIsLeapYear = True) Then
+                                current.IsPosted = False 'annual
+                                current.IsReversed = True
+                            Else
+                                current.IsReversed = False
+                                Dim dayAfter As Date
+                                dayAfter = previous.Date.AddDays(1)
+                                ' Otherwise the period is monthly (IsPosted) when the gap equals
+                                ' the length of the month in which the period begins. For example,
+                                ' 31 Jan to 29 Feb 2024 begins on 1 Feb, which has 29 days, and
+                                ' the gap is 29. Any other gap is discounted by its actual days.
+                                If DateTime.DaysInMonth(dayAfter.Year, dayAfter.Month) = current.Sequence Then
+                                    current.IsPosted = True 'monthly
+                                Else
+                                    current.IsPosted = False
+                                End If
+                            End If
+
+                            .Entries2(j) = current
+                        Next j
+
+                        ' ClosingBalance is used here as an annual rate. Entries are discounted
+                        ' from the last one back towards StartDate, and each step adds the value
+                        ' carried from the later entry.
+                        Dim rate As Decimal = .ClosingBalance
+                        Dim carried As Decimal = 0
+                        Dim baseRent As Decimal
+
+                        For j = .Entries2.Count - 2 To 0 Step -1
+                            Dim laterEntry As DailyEntry = .Entries2(j + 1)
+                            Dim earlierEntry As DailyEntry = .Entries2(j)
+
+                            If laterEntry.IsPosted = True Then
+                                ' Monthly periods use rate/12, annual periods use the full rate,
+                                ' and all other periods use rate × days/365. For example, with
+                                ' rate 0.12, a monthly payment of 1010.00 and nothing carried,
+                                ' 1010 / 1.01 = 1000.00.
+                                baseRent = (carried + laterEntry.Amount) / (1 + (rate / 12))
+                            ElseIf laterEntry.IsReversed = True Then
+                                baseRent = (carried + laterEntry.Amount) / (1 + rate)
+                            Else 'less than month day
+                                baseRent = (carried + laterEntry.Amount) / (1 + ((rate * laterEntry.Sequence) / 365))
+                            End If
+
+                            baseRent = Math.Round(baseRent, 2)
+                            ' Credit is the interest part of this step. In the example above it is
+                            ' -1000.00 + 1010.00 + 0 = 10.00. Each step is rounded to cents before
+                            ' its value is carried back.
+                            laterEntry.Credit = Math.Round(((baseRent * -1) + laterEntry.Amount + carried), 2)
+                            carried = baseRent
+                            .Entries2(j) = earlierEntry
+                            .Entries2(j + 1) = laterEntry
+
+                            ' Stop once the earlier entry is the StartDate entry, so entries
+                            ' before the start are never discounted and baseRent ends as the value
+                            ' at StartDate. With fewer than two entries the loop does not run and
+                            ' baseRent stays 0.
+                            If earlierEntry.Date = .StartDate Then
+                                Exit For
+                            End If
+                        Next j
+
+                        .Threshold = baseRent
+
+                        'BEGIN PREP FOR PREVIOUS QUARTERS BASERENT ADJ
+                        Dim baseRentTotal As Decimal = baseRent
+
+                        ' Amounts dated on or before StartDate are added undiscounted. For
+                        ' example, a present value of 1000.00 plus a 200.00 prepayment gives
+                        ' 1200.00.
+                        For j = 0 To .Entries2.Count - 1
+                            Dim priorEntry As DailyEntry = .Entries2(j)
+                            If priorEntry.Date <= .StartDate Then
+                                baseRentTotal = baseRentTotal + priorEntry.Amount
+                            End If
+                        Next j
+                        'END PREP FOR PREVIOUS QUARTERS BASERENT ADJ
+
+                        Dim firstEntry As DailyEntry = .Entries2(0)
+                        Dim firstDate As Date = firstEntry.Date
+                        ' Month-end marker entries are inserted starting from the end of the first
+                        ' entry's month. Markers that fall before a payment dated after StartDate
+                        ' are flagged IsHoliday and later carry retro amounts.
+                        Dim monthEnd As Date = New Date(firstDate.Year, firstDate.Month,
+                                                        DateTime.DaysInMonth(firstDate.Year, firstDate.Month)) 'first pmt
+
+                        j = 0
+                        While j < .Entries2.Count
+                            Dim monthEntry As DailyEntry = .Entries2(j)
+
+                            If monthEnd < monthEntry.Date Then
+                                'month end comes before this payment
+                                Dim monthEndEntry As New DailyEntry
+                                If .Entries2(j).Date > .StartDate Then
+                                    monthEndEntry.IsHoliday = True
+                                End If
+
+                                monthEndEntry.Date = monthEnd
+                                monthEndEntry.Amount = 0
+                                .Entries2.Insert(j, monthEndEntry)
+                                j += 1
+                                monthEnd = AddMonthsClamped(monthEnd, 0)
+                            ElseIf monthEnd = .Entries2(j).Date Then
+                                monthEnd = AddMonthsClamped(monthEnd, 0)
+                                j += 1
+                            Else
+                                j += 1
+                            End If
+                        End While
+
+                        'get last date and add entries up to end of lease date
+                        Dim lastEntry As DailyEntry = .Entries2.Last
+                        ' The schedule must end on a month end, so a zero-amount closing entry is
+                        ' appended when the last entry is not one.
+                        If Not lastEntry.IsMonthEnd() Then
+                            Dim closingEntry As New DailyEntry
+                            closingEntry.IsHoliday = False
+                            closingEntry.Date = New Date(lastEntry.Date.Year, lastEntry.Date.Month,
+                                                         DateTime.DaysInMonth(lastEntry.Date.Year, lastEntry.Date.Month))
+                            closingEntry.Amount = 0
+                            .Entries2.Add(closingEntry)
+                        End If
+
+                        lastEntry = .Entries2.Last
+                        Dim lastDate As Date = lastEntry.Date
+                        'while lease trmn > last computed date, add another entry
+                        While .LastPosted > lastDate
+                            Dim extraEntry As New DailyEntry
+                            extraEntry.IsHoliday = False
+                            extraEntry.Date = AddMonthsClamped(lastDate, 0)
+                            extraEntry.Amount = 0
+                            .Entries2.Add(extraEntry)
+                            lastDate = extraEntry.Date
+                        End While
+                        'END THIS BLOCK CALCULATES BASE RENT
+
+                        'BEGIN THIS BLOCK CALCULATES RETROS
+                        Dim retroStart As Date = .StartDate
+                        Dim retroApplied As Decimal
+                        Dim runningBalance As Decimal
+                        ' The loop starts at 1, so entry 0 never receives a retro debit or a
+                        ' balance.
+                        For j = 1 To .Entries2.Count - 1
+                            Dim entry As DailyEntry = .Entries2(j)
+                            If entry.IsHoliday = True Then
+                                Dim holidayDate As Date = entry.Date
+                                Dim found As Boolean
+                                Dim retroEndDate As Date
+                                Dim retroCredit As Decimal
+                                ' Each month end is measured against the next valid or closed
+                                ' entry and that entry's Credit.
+                                For k As Integer = j + 1 To .Entries2.Count - 1
+                                    found = .Entries2(k).IsValid Or
+                                        .Entries2(k).IsClosed
+                                    If found = True Then
+                                        retroEndDate = .Entries2(k).Date
+                                        retroCredit = .Entries2(k).Credit
+                                        Exit For
+                                    End If
+                                Next k
+
+                                Dim daysInPeriod As Integer = retroEndDate.Subtract(retroStart).Days
+                                Dim daysToHoliday As Integer = holidayDate.Subtract(retroStart).Days
+
+                                Dim proratedCredit As Decimal
+                                ' The prorated credit is cumulative from retroStart, and only the
+                                ' increment over what earlier month ends already took is posted.
+                                ' For a Credit of 30.00 over a 30-day period, day 10 gives 10.00
+                                ' and day 20 gives 20.00 - 10.00 = 10.00.
+                                proratedCredit = System.Math.Round((retroCredit * daysToHoliday) / daysInPeriod, 2)
+                                Dim retroAmount As Decimal = System.Math.Round(proratedCredit - retroApplied, 2)
+
+                                retroApplied += retroAmount
+                                'this is last months retro
+
+                                entry.Debit = retroAmount
+                            Else
+                                If entry.IsValid = True Or entry.IsClosed = True Then
+                                    ' The valid or closed entry takes the rest of its own Credit
+                                    ' (30.00 - 20.00 = 10.00 in the example above), so its
+                                    ' month-end parts and this entry sum to the Credit. The next
+                                    ' period then starts from this date.
+                                    entry.Debit = entry.Credit - retroApplied
+                                    retroApplied = 0
+                                    retroStart = entry.Date
+                                End If
+                            End If
+
+                            runningBalance = runningBalance + entry.Debit
+                            ' Positive amounts pay down the running balance, which never drops
+                            ' below zero. An overpayment is not carried forward as credit to later
+                            ' entries.
+                            If entry.Amount > 0 Then
+                                If entry.Amount >= runningBalance Then
+                                    runningBalance = 0
+                                Else
+                                    runningBalance = runningBalance - entry.Amount
+                                End If
+                            End If
+                            entry.Balance = runningBalance
+                            .Entries2(j) = entry
+                        Next j
+
+                        Dim termStart As Date = .StartDate
+                        ' This counts months in the term as a fraction. A start on 16 Apr gives
+                        ' (30 - 16 + 1) / 30 = 0.5 of April, an end on 10 Jun gives 10 / 30 of
+                        ' June, and May is one full month, so the term is about 1.83 months.
+                        Dim firstMonthFraction As Single = (DateTime.DaysInMonth(termStart.Year, termStart.Month) -
+                                                           termStart.Day + 1) / DateTime.DaysInMonth(termStart.Year, termStart.Month)
+                        'first month
+                        Dim termEnd As Date = .LastPosted
+                        Dim lastMonthFraction As Single = (termEnd.Day) / DateTime.DaysInMonth(termEnd.Year, termEnd.Month)
+                        'lease trmn month 
+
+                        Dim fullMonths As Integer = 0
+                        ' When the term starts and ends in the same month, the whole term is one
+                        ' fraction and no last-month fraction is added. For example, the 5th to
+                        ' the 14th of a 30-day month gives 10 / 30.
+                        If termStart.Year = termEnd.Year And termStart.Month = termEnd.Month Then
+                            'base dt is same as trmn dt in same month yr
+                            firstMonthFraction =
+                               ((termEnd.Day - termStart.Day) + 1) / DateTime.DaysInMonth(termEnd.Year, termEnd.Month)
+                            lastMonthFraction = 0
+                        Else
+                            ' Counting from the 15th means AddMonths never has to shorten the day
+                            ' for a short month. Only months strictly between the start month and
+                            ' the end month are counted as full.
+                            Dim monthCursor As New Date(termStart.Year, termStart.Month, 15)
+                            monthCursor = monthCursor.AddMonths(1)
+
+                            Do Until monthCursor.Year = termEnd.Year And monthCursor.Month = termEnd.Month
+                                fullMonths += 1
+                                monthCursor = monthCursor.AddMonths(1)
+                            Loop
+                        End If
+                        'months in term including partial first and last months
+                        Dim totalMonths As Single = firstMonthFraction + fullMonths + lastMonthFraction
+                        ' monthlyBase spreads the base rent total, and monthlyMax the scheduled
+                        ' amounts, evenly over the fractional month count.
+                        Dim monthlyBase As Decimal = Math.Round(System.Convert.ToSingle(baseRentTotal) / totalMonths, 2)
+                        Dim monthlyMax As Decimal = Math.Round(System.Convert.ToSingle(.MaxAmount) / totalMonths, 2)
+                        Dim maxAllocated As Decimal = 0
+                        Dim feeTotal As Decimal = 0
+                        Dim baseRemaining As Decimal = baseRentTotal
+                        Dim maxRemaining As Decimal = .MaxAmount
+
+                        Dim termEndMonth As New Date(.LastPosted.Year, .LastPosted.Month,
+                                                     DateTime.DaysInMonth(.LastPosted.Year, .LastPosted.Month))
+
+                        Dim accumulatedDebit As Decimal
+                        For j = 0 To .Entries2.Count - 1
+                            Dim entry As DailyEntry = .Entries2(j)
+                            accumulatedDebit += entry.Debit
+                            'just incs retro hist exp
+
+                            If .IsSequenceBreak(j) = True Then
+                                ' Straight-line amounts are assigned only at sequence breaks from
+                                ' StartDate through the end of the termination month.
+                                If entry.Date >= .StartDate AndAlso entry.Date <= termEndMonth Then
+                                    'in termn
+                                    If entry.Date.Month = termStart.Month And entry.Date.Year = termStart.Year Then
+                                        'base month
+                                        Dim monthShare As Decimal = Math.Round(System.Convert.ToSingle(monthlyMax) * firstMonthFraction, 2)
+                                        ' The start month gets only its fraction of the monthly
+                                        ' share. Finance accounts take the fee straight from
+                                        ' monthlyBase. Other accounts take the share less the
+                                        ' debits accumulated since the previous break.
+                                        maxAllocated = maxAllocated + monthShare
+                                        maxRemaining = maxRemaining - monthShare
+                                        If .Schedule = AccountCategory.Finance Then
+                                            entry.Fee = Math.Round(System.Convert.ToSingle(monthlyBase) * firstMonthFraction, 2)
+                                            feeTotal += entry.Fee
+                                            baseRemaining -= entry.Fee
+                                        Else
+                                            entry.Fee = Math.Round(monthShare - accumulatedDebit, 2)
+                                            feeTotal += entry.Fee
+                                            baseRemaining -= entry.Fee
+                                        End If
+                                    Else
+                                        ' The termination month takes whatever is left of
+                                        ' MaxAmount and of the base total. Rounding left over from
+                                        ' earlier months lands here, and the fees assigned in the
+                                        ' term add up to baseRentTotal.
+                                        If entry.Date.Month = termEnd.Month And entry.Date.Year = termEnd.Year Then
+                                            'lease trmn month
+                                            Dim monthShare As Decimal = Math.Round(maxRemaining, 2)
+                                            maxAllocated = maxAllocated + monthShare
+                                            maxRemaining = maxRemaining - monthShare
+                                            entry.Fee = baseRemaining
+                                            feeTotal += entry.Fee
+                                            baseRemaining -= entry.Fee
+                                        Else
+                                            'not base or trmn month
+                                            Dim monthShare As Decimal = Math.Round(monthlyMax, 2)
+                                            maxAllocated = maxAllocated + monthShare
+                                            maxRemaining = maxRemaining - monthShare
+                                            If .Schedule = AccountCategory.Finance Then
+                                                entry.Fee = Math.Round(monthlyBase, 2)
+                                                feeTotal += entry.Fee
+                                                baseRemaining -= entry.Fee
+                                            Else
+                                                entry.Fee = Math.Round(monthShare - accumulatedDebit, 2)
+                                                feeTotal += entry.Fee
+                                                baseRemaining -= entry.Fee
+                                            End If
+                                        End If
+                                    End If
+                                End If
+                                ' accumulatedDebit restarts at every sequence break, whether or
+                                ' not the break is inside the term.
+                                accumulatedDebit = 0
+                            End If
+                            .Entries2(j) = entry
+                        Next j
+
+                        ' A frozen account gets a marker entry at ReportDate. It is placed before
+                        ' the first entry dated after ReportDate, or at the end if there is none,
+                        ' and copies the balance of the entry before it.
+                        If .IsFrozen = True Then 'is flagged at bstrmn
+                            Dim insertAt As Integer = -1
+                            For j = 0 To .Entries2.Count - 1
+                                'find pmt after bstrmn
+                                If .Entries2(j).Date > .ReportDate Then
+                                    insertAt = j
+                                    Exit For
+                                End If
+                            Next j 'insert bstrmn in
+                            If insertAt = -1 Then insertAt = .Entries2.Count
+                            'following pmt was after
+                            Dim frozenEntry As New DailyEntry
+                            frozenEntry.Date = .ReportDate
+                            frozenEntry.IsWeekend = True
+                            ' At least one entry must come before the insertion point, because
+                            ' index insertAt - 1 is read.
+                            frozenEntry.Balance = .Entries2(insertAt - 1).Balance
+
+                            .Entries2.Insert(insertAt, frozenEntry)
+                            'add it before next pmt & copy balance going fwd
+                        End If
+                        Dim cIsBasePeriodOrPriorToBase As Boolean = False
+
+                        Dim batchTotals As New PeriodTotals
+                        For j = 0 To .Entries2.Count - 1
+                            ' Totals are rebuilt from zero for each entry.
+                            batchTotals.Reset()
+                            Dim entry As DailyEntry = .Entries2(j)
+                            If entry.Date < .StartDate Then
+                                'pmt is before lease trmn
+                                If entry.IsValid = True Then
+                                    If entry.Amount < 0 Then
+                                        'credit
+                                        batchTotals.AddBatch(2, -entry.Amount, entry.Amount,
+                                             0, 0, 0, 0, 0)
+                                    Else
+                                        'debit
+                                        batchTotals.AddBatch(8, -entry.Amount, entry.Amount,
+                                             0, 0, 0, 0, 0)
+                                    End If
+                                End If
+                            Else
+                                If entry.Date = .StartDate Then
+                                    If entry.Amount < 0 Then
+                                        'credit
+                                        batchTotals.AddBatch(2, -entry.Amount, entry.Amount,
+                                            0, 0, 0, 0, 0)
+                                    ElseIf entry.Amount > 0 Then
+                                        'debit
+                                        batchTotals.AddBatch(1, -entry.Amount, entry.Amount,
+                                            0, 0, 0, 0, 0)
+                                    End If
+                                    ' When several entries share StartDate, only the last of them
+                                    ' adds the base-period cash adjustment with Threshold.
+                                    If j <> .Entries2.Count - 1 Then
+                                        Dim nextEntry As DailyEntry = .Entries2(j + 1)
+                                        If nextEntry.Date = .StartDate Then
+                                            'only add one base rent
+                                        Else
+                                            'add cash adjustment for base period
+                                            batchTotals.AddBatch(4, -entry.Amount,
+                                                                 entry.Amount + .Threshold, 0, -.Threshold, 0, 0, 0)
+                                        End If
+                                    Else
+                                        'add cash adjustment for base period
+                                        batchTotals.AddBatch(4, -entry.Amount, entry.Amount + .Threshold,
+                                                             0, -.Threshold, 0, 0, 0)
+                                    End If
+
+                                Else
+                                    ' At the frozen marker, the next debit and the next fee are
+                                    ' prorated up to the marker, counting both end days. For a
+                                    ' period starting 1 Mar, a next debit of 31.00 on 31 Mar and a
+                                    ' marker on 10 Mar, that is 10 of 31 days, or 10.00.
+                                    If .IsFrozen = True AndAlso entry.IsWeekend = True Then 'IS LAST PER IN AN AMENDMENT AT STRT BSTRMN
+
+                                        Dim nextDebit As Decimal = 0
+                                        Dim proratedDebit As Decimal = 0
+                                        Dim periodStart As Date
+                                        ' The period starts at the nearest earlier entry that has
+                                        ' a debit, or else at StartDate.
+                                        For p = j - 1 To 0 Step -1
+                                            'go back to the trmn before bstrmn
+                                            If .Entries2(p).Debit <> 0 Or .Entries2(p).Date = .StartDate Then
+                                                periodStart = .Entries2(p).Date
+                                                Exit For
+                                            End If
+                                        Next p
+
+                                        ' Nothing is prorated when that period would start on the
+                                        ' marker date itself.
+                                        If periodStart = entry.Date Then
+                                            'do nothing
+                                        Else
+                                            Dim nextDebitDate As Date
+                                            For k As Integer = j + 1 To .Entries2.Count - 1
+                                                If .Entries2(k).Debit <> 0 Then
+                                                    nextDebitDate = .Entries2(k).Date
+                                                    nextDebit = .Entries2(k).Debit
+                                                    Exit For
+                                                End If
+                                            Next k
+                                            'days in period working back
+                                            Dim periodDays As Integer = nextDebitDate.Subtract(periodStart).Days + 1
+                                            Dim daysIn As Integer = entry.Date.Subtract(periodStart).Days + 1
+                                            proratedDebit = Math.Round((nextDebit * daysIn) / periodDays, 2)
+                                            entry.Balance = entry.Balance + proratedDebit
+                                            entry.Debit = proratedDebit
+
+                                            If proratedDebit <> 0 Then
+                                                If .Schedule = AccountCategory.Finance Then
+                                                    batchTotals.AddBatch(16, 0, 0, 0, -proratedDebit, 0,
+                                                                         proratedDebit, 0)
+                                                Else
+                                                    batchTotals.AddBatch(16, 0, 0, 0, -proratedDebit, 0,
+                                                                         0, proratedDebit)
+                                                End If
+                                            End If
+                                        End If
+
+                                        Dim nextFee As Decimal = 0
+                                        Dim proratedFee As Decimal = 0
+                                        For p = j - 1 To 0 Step -1
+                                            If .Entries2(p).Fee <> 0 Or .Entries2(p).Date = .StartDate Then
+                                                periodStart = .Entries2(p).Date
+                                                'is that the pmt before
+                                                Exit For
+                                            End If
+                                        Next p
+
+                                        If periodStart = entry.Date Then
+                                            'if this trmn is bstrmn then nothing to prorate
+                                        Else
+                                            Dim nextFeeDate As Date
+                                            For k As Integer = j + 1 To .Entries2.Count - 1
+                                                'next past pmt till now
+                                                If .Entries2(k).Fee <> 0 Then
+                                                    nextFeeDate = .Entries2(k).Date
+                                                    nextFee = .Entries2(k).Fee
+                                                    Exit For
+                                                End If
+                                            Next k
+                                            Dim feePeriodDays As Integer = nextFeeDate.Subtract(periodStart).Days + 1
+                                            'days in period working back
+                                            Dim feeDaysIn As Integer = entry.Date.Subtract(periodStart).Days + 1
+                                            proratedFee = Math.Round((nextFee * feeDaysIn) / feePeriodDays, 2)
+                                        End If
+
+                                        If proratedFee <> 0 Then
+                                            'only add a tran line if unaccounted
+                                            If .Schedule = AccountCategory.Finance Then
+                                                batchTotals.AddBatch(128, 0, 0, -proratedFee, 0,
+                                                                     proratedFee, 0, 0)
+                                            Else
+                                                batchTotals.AddBatch(128, 0, 0, -proratedFee, 0,
+                                                                     0, 0, proratedFee)
+                                            End If
+                                        End If
+
+                                        batchTotals.AddAmount(-.OpeningBalance)
+
+                                        'drop the entries after this one
+                                        For x = .Entries2.Count - 1 To j + 1 Step -1
+                                            .Entries2.RemoveAt(j)
+                                        Next x
+                                        ' This flag ends the loop after the marker's totals are
+                                        ' stored, and MinAmount takes their running total.
+                                        cIsBasePeriodOrPriorToBase = True
+
+                                    Else
+                                        If entry.IsValid = True Or entry.IsClosed = True Then
+                                            If entry.IsClosed = True Then
+                                                If .Schedule = AccountCategory.Finance Then
+                                                    batchTotals.AddBatch(32, 0, 0, 0, -entry.Debit, 0,
+                                                        entry.Debit, 0)
+                                                Else
+                                                    batchTotals.AddBatch(32, 0, 0, 0, -entry.Debit,
+                                                             0, 0, entry.Debit)
+                                                End If
+                                            Else
+                                                Dim batchKind As Integer = 0
+                                                If entry.Amount < 0 Then
+                                                    batchKind = 2
+                                                ElseIf entry.Amount > 0 Then
+                                                    batchKind = 8
+                                                End If
+
+                                                ' A nonzero debit adds 16 to the credit or debit
+                                                ' code, so both are recorded in one batch.
+                                                If entry.Debit <> 0 Then batchKind += 16
+
+                                                ' Throughout this loop, Finance accounts put a debit
+                                                ' in the sixth amount argument and a fee in the
+                                                ' fifth. Other accounts put both in the seventh.
+                                                If .Schedule = AccountCategory.Finance Then
+                                                    batchTotals.AddBatch(batchKind, -entry.Amount,
+                                                        0, 0, entry.Amount - entry.Debit, 0, entry.Debit, 0)
+                                                Else
+                                                    batchTotals.AddBatch(batchKind, -entry.Amount,
+                                                        0, 0, entry.Amount - entry.Debit, 0, 0, entry.Debit)
+                                                End If
+                                            End If
+
+                                            If .IsSequenceBreak(j) AndAlso entry.Fee <> 0 Then
+                                                If .Schedule = AccountCategory.Finance Then
+                                                    batchTotals.AddBatch(128, 0, 0, -entry.Fee,
+                                                        0, entry.Fee, 0, 0)
+                                                Else
+                                                    batchTotals.AddBatch(128, 0, 0, -entry.Fee, 0,
+                                                        0, 0, entry.Fee)
+                                                End If
+                                            End If
+
+                                        Else
+                                            If entry.IsHoliday = True Then
+                                                If entry.Debit <> 0 Then
+                                                    If .Schedule = AccountCategory.Finance Then
+                                                        batchTotals.AddBatch(16, 0, 0, 0, -entry.Debit, 0,
+                                                            entry.Debit, 0)
+                                                    Else
+                                                        batchTotals.AddBatch(16, 0, 0, 0, -entry.Debit, 0,
+                                                             0, entry.Debit)
+                                                    End If
+                                                End If
+
+                                                If .IsSequenceBreak(j) AndAlso entry.Fee <> 0 Then
+                                                    If .Schedule = AccountCategory.Finance Then
+                                                        batchTotals.AddBatch(128, 0, 0, -entry.Fee,
+                                                         0, entry.Fee, 0, 0)
+                                                    Else
+                                                        batchTotals.AddBatch(128, 0, 0, -entry.Fee, 0,
+                                                         0, 0, entry.Fee)
+                                                    End If
+                                                End If
+                                            ElseIf .IsSequenceBreak(j) AndAlso Not entry.Fee = 0 Then
+                                                If .Schedule = AccountCategory.Finance Then
+                                                    batchTotals.AddBatch(128, 0, 0, -entry.Fee, 0,
+                                                     entry.Fee, 0, 0)
+                                                Else
+                                                    batchTotals.AddBatch(128, 0, 0, -entry.Fee,
+                                                        0, 0, 0, entry.Fee)
+                                                End If
+                                            End If
+                                        End If
+
+                                        If j = .Entries2.Count - 1 Then Call batchTotals.AddAmount(0)
+                                    End If
+                                End If
+                            End If
+
+                            entry.Totals = batchTotals
+                            .Entries2(j) = entry
+                            If cIsBasePeriodOrPriorToBase = True Then
+                                .MinAmount = batchTotals.RunningTotal
+                                Exit For
+                            End If
+
+                            ' Reserves are cleared only after the totals are stored on the entry,
+                            ' and only at a sequence break in the fiscal-year start month.
+                            If .IsSequenceBreak(j) = True And entry.Date.Month = FiscalYearStartMonth Then
+                                batchTotals.ClearReserves()
+                            End If
+
+                        Next j
+
+                    End With
+
+                    ' Stores the edited account back at index i.
+                    Accounts(i) = account
+                Next i
+
+
+            End Sub
+
+        End Structure
+
+
+    End Module
+End Namespace

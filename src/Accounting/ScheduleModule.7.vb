@@ -1,0 +1,149 @@
+Namespace Accounting
+Partial Module ScheduleModule
+
+    Partial Public Structure LedgerAccount
+        ''' <summary>
+        ''' Expands every line into one entry per repeat, then sorts all entries by date. Lines with
+        ''' a zero amount add nothing, and a Repeats of zero or less also adds nothing.
+        ''' </summary>
+        Friend Function ExpandSchedule() As List(Of DailyEntry)
+            Dim result As New List(Of DailyEntry)
+            For Each line In Me.Entries
+                If line.Amount = 0 Then Continue For
+                'The day of month for final output entry.
+                Dim dayOfMonth As Integer = 0
+                ' Example: 31 Jan is a month-end, so dayOfMonth is 0; 30 Jan gives 30.
+                If line.Date.Day = Date.DaysInMonth(line.Date.Year, line.Date.Month) Then
+                    dayOfMonth = 0 'Is month-end date, keep generating month-end dates.
+                Else
+                    dayOfMonth = line.Date.Day 'Not month-end date, keep generating same day-of-month as source.
+                End If
+                ' dayOfMonth is fixed from the source date and passed on every step, not re-read
+                ' from nextDate.
+                Dim nextDate As Date = line.Date
+                For index As Integer = 1 To line.Repeats
+                    Dim entry As New DailyEntry
+                    entry.Date = nextDate
+                    entry.Amount = line.Amount
+                    entry.IsValid = True
+                    result.Add(entry)
+                    ' Unspecified or unlisted frequencies leave nextDate unchanged, so every
+                    ' repeat gets the source date.
+                    Select Case line.Frequency
+                        Case Frequency.Daily
+                            nextDate = nextDate.AddDays(1)
+                        Case Frequency.Weekly
+                            nextDate = nextDate.AddDays(7)
+                        Case Frequency.Fortnightly
+                            nextDate = nextDate.AddDays(14)
+                        Case Frequency.Monthly
+                            nextDate = AddMonthsClamped(nextDate, dayOfMonth)
+                        Case Frequency.Quarterly
+                            ' Three one-month steps, each given the same dayOfMonth.
+                            nextDate = AddMonthsClamped(nextDate, dayOfMonth)
+                            nextDate = AddMonthsClamped(nextDate, dayOfMonth)
+                            nextDate = AddMonthsClamped(nextDate, dayOfMonth)
+                        Case Frequency.Yearly
+                            ' Twelve one-month steps, each given the same dayOfMonth.
+                            For monthIndex As Integer = 1 To 12
+                                nextDate = AddMonthsClamped(nextDate, dayOfMonth)
+                            Next
+                    End Select
+                Next
+            Next
+            ' List.Sort is not stable, so entries sharing a date may come out in any order.
+            Dim sortComparison As Comparison(Of DailyEntry) = Function(first As DailyEntry, second As DailyEntry) first.Date.CompareTo(second.Date)
+            result.Sort(sortComparison)
+            Return result
+        End Function
+    End Structure
+
+    Public Enum AccountCategory
+        Operating
+        Finance
+    End Enum
+
+    Friend Structure EntryLine
+        Friend [Date] As Date
+        Friend Amount As Decimal
+        Friend Repeats As Integer
+        Friend Frequency As Frequency
+    End Structure
+
+    Friend Structure LedgerLine
+        Friend Description As String
+        Friend Debit As Decimal
+        Friend Credit As Decimal
+        Friend Balance As Decimal
+        Friend Tax As Decimal
+    End Structure
+
+    Friend Structure AmountTotals
+        Friend Low As Decimal
+        Friend High As Decimal
+    End Structure
+
+    Friend Structure MonthlySummary
+        Friend Opening As Decimal
+        Friend Closing As Decimal
+        Friend Minimum As Decimal
+        Friend Maximum As Decimal
+        Friend Average As Decimal
+        Friend Total As Decimal
+    End Structure
+
+    Friend Structure PeriodTotals2
+        Public First As Decimal
+        Public Second As Decimal
+        Public Third As Decimal
+        Public Fourth As Decimal
+    End Structure
+
+    Friend Structure FloatRectangle
+        Friend X As Single
+        Friend Y As Single
+        Friend Width As Single
+        Friend Height As Single
+    End Structure
+
+    Friend Enum AccrualPeriod
+        Monthly
+        Yearly
+    End Enum
+
+    Friend Enum AdjustmentRule
+        None = 0
+        Monthly = 1
+        Yearly = 2
+    End Enum
+
+    Friend Enum Frequency
+        ''' <summary>
+        ''' Daily starts at 0, so the following members take 1 to 5.
+        ''' </summary>
+        Unspecified = -1
+        Daily = 0
+        Weekly
+        Fortnightly
+        Monthly
+        Quarterly
+        Yearly
+    End Enum
+
+    Friend Enum Frequency2
+        Off
+        [On]
+    End Enum
+
+    Friend Enum Options
+        Option1 = 1
+        Option2 = 2
+        Option3 = 4
+        Option4 = 8
+        Option5 = 16
+        Option6 = 32
+        Option7 = 128
+        Option8 = 256
+    End Enum
+End Module
+End Namespace

@@ -1,0 +1,443 @@
+#Region "Imports statements"
+
+Imports System.IO
+Imports Microsoft.VisualBasic
+
+#End Region
+
+Namespace Accounting
+Partial Module ScheduleModule
+
+#Region "Objects to save"
+
+    ''' <summary>
+    ''' Index into Pages of the page that the Friend helpers below read and write. It must point at
+    ''' an existing page before any of them runs.
+    ''' </summary>
+    Friend CurrentIndex As Int32
+
+    ''' <summary>
+    ''' ExportBatch is a structure, so Pages(i) hands back a copy. A change to a page sticks only
+    ''' once that copy is stored back into Pages, as MarkCurrentModified and SetCurrentEntryIndex
+    ''' do.
+    ''' </summary>
+    Friend Pages As New List(Of ExportBatch)
+    Friend PendingPages As New List(Of ExportBatch)
+
+    Partial Friend Structure ExportBatch
+        Friend Rate As Single
+        Friend Name As String
+        Friend Accounts As List(Of LedgerAccount)
+        Friend Year As Int32
+        Friend FiscalYearStartMonth As Int32
+        Friend StartRule As AdjustmentRule
+        Friend EndRule As AdjustmentRule
+        Friend Frequency As Frequency2
+        Friend SelectedEntryIndex As Int32
+        Friend Section As LedgerAccount
+        Friend IsDirty As Boolean
+        Friend BaseName As String
+        Friend FolderPath As String
+        Friend FilePath As String
+        Friend FileHandle As FileStream
+        Friend IsModified As Boolean
+
+        ''' <summary>
+        ''' The selection is moved to the last account only when it now points past the end. When
+        ''' the list becomes empty, SelectedEntryIndex is left as it was.
+        ''' </summary>
+        Friend Sub RemoveEntryAt(ByVal index As Int32)
+            Accounts.RemoveAt(index)
+            If Accounts.Count > 0 Then
+                If SelectedEntryIndex <= Accounts.Count - 1 Then
+                Else
+                    SetCurrentEntryIndex(
+                        Accounts.Count - 1 _
+                        )
+                End If
+            End If
+        End Sub
+
+        Friend Sub AddEntry()
+            Dim account As LedgerAccount
+
+            account = New LedgerAccount
+
+            account.Label = StringTable.ReadString(16118)
+            ' Scale 2 makes this 0.05.
+            account.ClosingBalance = New Decimal(5, 0, 0, False, 2)
+            account.Schedule = AccountCategory.Finance
+            account.StartDate = New Date(Now.Year, 1, 1)
+            ' Going back one day and then forward three years turns Y-01-01 into (Y+2)-12-31. That
+            ' matches the 36 monthly repeats of the default line.
+            account.EndDate = account.StartDate.AddDays(-1).AddYears(3)
+            account.IsOpen = True
+            account.LastPosted = account.EndDate
+            account.IsFrozen = False
+            account.ReportDate = Date.Today
+            account.Entries2 = New List(Of DailyEntry)
+            account.Entries = New List(Of EntryLine)
+            account.Grouping = AccrualPeriod.Monthly
+            Dim line As EntryLine
+            line = New EntryLine
+            line.Repeats = 36
+            line.Frequency = ScheduleModule.Frequency.Monthly
+            line.Amount = New Decimal(1000)
+            line.Date = account.StartDate
+            account.Entries.Add(line)
+
+            Dim codePrefix As String
+            codePrefix = StringTable.ReadString(16143)
+            Dim number As Integer = 1
+            Dim code As String = codePrefix + StringTable.ReadString(16164) +
+                                 Convert.ToString(
+                                     number) + StringTable.ReadString(8101)
+
+            Dim found As Boolean
+
+            ' A full pass over Accounts is repeated until it finds no match. A code raised partway
+            ' through a pass may equal one already passed, so one pass is not enough.
+            Do
+                found = False
+
+                For Each existing As LedgerAccount In Accounts
+                    If (existing.Code = code) Then
+                        found = True
+                        number += 1
+                        code = codePrefix +
+                               StringTable.ReadString(
+                                   16164) +
+                               Convert.ToString(
+                                   number) +
+                               StringTable.ReadString(
+                                   8101)
+                    End If
+                Next
+
+            Loop Until found = False
+
+            account.Code = code
+            Accounts.Add(account)
+
+            ' SetCurrentEntryIndex writes to Pages(CurrentIndex), so the selection lands on the
+            ' current page.
+            SetCurrentEntryIndex(
+                Accounts.Count - 1)
+        End Sub
+    End Structure
+
+    Friend Sub MarkCurrentModified()
+        Dim page As ExportBatch
+
+        ' Read, change, write back. Setting the field on Pages(CurrentIndex) directly would only
+        ' change a temporary copy.
+        page = Pages(CurrentIndex)
+        page.IsModified = True
+        Pages(CurrentIndex) = page
+    End Sub
+
+    Friend Sub AddPage()
+        Dim counter As Integer = 1
+        Dim pageName As String
+        pageName = StringTable.ReadString(15862)
+        ' With no pages the base name is used as is. Otherwise the scan restarts after each
+        ' collision until no page has the candidate name.
+        If (Pages.Count > 0) Then
+            Dim unique As Boolean
+
+            Do
+                unique = True
+
+                For i As Int32 = 0 To Pages.Count - 1
+                    Dim existing As ExportBatch =
+                            Pages(i)
+                    If existing.Name = pageName Then
+                        counter += 1
+                        ' The counter starts at 1, so the first collision yields the name built
+                        ' with 2.
+                        pageName =
+                            StringTable.ReadString(15897) + Convert.ToString(counter) +
+                            StringTable.ReadString(8101)
+                        unique = False
+                        Exit For
+                    End If
+                Next
+
+            Loop Until unique = True
+        End If
+
+        Dim newPage As New ExportBatch
+        newPage.Rate = DateRangeHelper.ZoomFactor
+        newPage.Year = Today.Year
+        ' GetFiscalYear puts months up to and including this value in the date's own year. With
+        ' 12, every date maps to its calendar year.
+        newPage.FiscalYearStartMonth = 12
+        newPage.Frequency = Frequency2.Off
+        newPage.Accounts = New List(Of LedgerAccount)
+        newPage.Section = New LedgerAccount
+        newPage.Section.Entries2 = New List(Of DailyEntry)
+        newPage.Name = pageName
+        newPage.BaseName = pageName
+        newPage.FilePath =
+            AmortizationForm.Io.FileSystem.CombinePath(AppState.Settings.LastFileOpenFolder,
+                                   pageName + StringTable.ReadString(15928))
+        newPage.FolderPath = AppState.Settings.LastFileOpenFolder
+        newPage.IsModified = False
+
+        Pages.Add(newPage)
+        ' The new page becomes the current page.
+        CurrentIndex = Pages.Count - 1
+    End Sub
+
+    Friend Sub SetCurrentEntryIndex(ByVal index As Int32)
+        ' An index outside the current page's accounts is ignored without an error. With no
+        ' accounts, nothing changes.
+        If (index >= 0 And
+            index <=
+            Pages(CurrentIndex).Accounts.Count - 1) Then
+            Dim page As ExportBatch
+
+            page = Pages(CurrentIndex)
+            page.SelectedEntryIndex = index
+            Pages(CurrentIndex) = page
+        End If
+    End Sub
+
+    Friend Function GetCurrentEntryIndex() As Int32
+        Return Pages(CurrentIndex).SelectedEntryIndex
+    End Function
+
+    ''' <summary>
+    ''' True only when every listed field matches and Entries match line by line in the same order.
+    ''' Entries2 takes no part in the comparison.
+    ''' </summary>
+    Public Function AreEntriesEqual(ByVal first As LedgerAccount,
+                                    ByVal second As LedgerAccount) As Boolean
+        Dim result As Boolean
+
+        result = False
+
+        If (first.Label = second.Label) Then
+            If (first.Grouping = second.Grouping) Then
+                If (first.Threshold = second.Threshold) Then
+                    If (first.ClosingBalance = second.ClosingBalance) Then
+                        If (first.MinAmount = second.MinAmount) Then
+                            If _
+                                first.StartDate =
+                                second.StartDate Then
+                                If _
+                                    first.EndDate =
+                                    second.EndDate Then
+                                    If (first.Code = second.Code) Then
+                                        If (first.IsFrozen =
+                                           second.IsFrozen) Then
+                                            If _
+                                                first.OpeningBalance =
+                                                second.OpeningBalance Then
+                                                If first.ReportDate =
+                                                   second.ReportDate Then
+                                                    If first.Schedule _
+                                                        = second.Schedule Then
+                                                        If first.LastPosted =
+                                                           second.LastPosted Then
+                                                            If (first.IsOpen =
+                                                               second.IsOpen) Then
+                                                                If _
+                                                                    first.Entries.Count =
+                                                                    second.Entries.Count Then
+                                                                    Dim allEqual As Boolean
+                                                                    allEqual = True
+
+                                                                    ' Lines are compared by position, so the same lines
+                                                                    ' in another order count as different.
+                                                                    For i As Int32 =
+                                                                        0 To _
+                                                                        first.Entries.Count -
+                                                                        1
+                                                                        If (first.Entries(i).Date =
+                                                                           second.Entries(i).Date) Then
+                                                                            If _
+                                                                                first.Entries(i).Amount =
+                                                                                second.Entries(i).Amount Then
+                                                                                If first.Entries(i).Repeats =
+                                                                                   second.Entries(i).Repeats Then
+                                                                                    If first.Entries(i).Frequency <>
+                                                                                       second.Entries(i).Frequency Then
+                                                                                        allEqual = False
+                                                                                        Exit For
+                                                                                    End If
+                                                                                Else
+                                                                                    allEqual = False
+                                                                                    Exit For
+                                                                                End If
+                                                                            Else
+                                                                                allEqual = False
+                                                                                Exit For
+                                                                            End If
+                                                                        Else
+                                                                            allEqual = False
+                                                                            Exit For
+                                                                        End If
+                                                                    Next
+
+                                                                    If allEqual = True Then
+                                                                        result = True
+                                                                    End If
+                                                                End If
+                                                            End If
+                                                        End If
+                                                    End If
+                                                End If
+                                            End If
+                                        End If
+                                    End If
+                                End If
+                            End If
+                        End If
+                    End If
+                End If
+            End If
+        End If
+
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Moves startDate on by exactly one month. A dayOfMonth of -1 derives the day from startDate,
+    ''' 0 means the last day of the target month, and any other value is clamped to that month's
+    ''' length. Passing the original day on every call keeps clamped months from drifting. From Jan
+    ''' 31 with 31, the result is Feb 28, and from Feb 28 with 31 it is Mar 31.
+    ''' </summary>
+    Public Function AddMonthsClamped(ByVal startDate As Date,
+                                     ByVal dayOfMonth As Int32) As Date
+        Dim result As Date
+        Dim day As Int32
+        Dim month As Int32
+        Dim year As Int32
+
+        day = startDate.Day
+        month = startDate.Month
+        year = startDate.Year
+
+        ' A start on the last day of its month is kept at month-end. From Feb 28 in a non-leap
+        ' year, -1 yields Mar 31, not Mar 28.
+        If dayOfMonth = -1 Then
+            If startDate.Day =
+               Date.DaysInMonth(startDate.Year, startDate.Month) Then
+                dayOfMonth = 0
+            Else
+                dayOfMonth = startDate.Day
+            End If
+        End If
+
+        If dayOfMonth = 0 Then
+            month += 1
+            ' December rolls over into January of the next year.
+            If month = 13 Then
+                month = 1
+                year += 1
+            End If
+            day = Date.DaysInMonth(year, month)
+
+        Else
+            month += 1
+            If month = 13 Then
+                month = 1
+                year += 1
+            End If
+
+            day = dayOfMonth
+
+            ' Other negative values get past this check and make New Date throw
+            ' ArgumentOutOfRangeException.
+            If day > Date.DaysInMonth(year, month) Then
+                day = Date.DaysInMonth(year, month)
+            End If
+        End If
+
+        result = New Date(year, month, day)
+
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Moves startDate on by one year in the same month, with the same meanings for -1, 0 and other
+    ''' values as AddMonthsClamped.
+    ''' </summary>
+    Public Function AddYearsClamped(ByVal startDate As Date,
+                                    ByVal dayOfMonth As Int32) As Date
+        Dim result As Date
+        Dim day As Int32
+        Dim month As Int32
+        Dim year As Int32
+
+        day = startDate.Day
+        month = startDate.Month
+        year = startDate.Year
+
+        ' Feb 29 counts as month-end and yields Feb 28 of the next year. Feb 28 in a non-leap year
+        ' yields Feb 29 when the next year is a leap year.
+        If dayOfMonth = -1 Then
+            If startDate.Day =
+               Date.DaysInMonth(startDate.Year, startDate.Month) Then
+                dayOfMonth = 0
+            Else
+                dayOfMonth = startDate.Day
+            End If
+        End If
+
+        If dayOfMonth = 0 Then
+            year += 1
+            day = Date.DaysInMonth(year, month)
+
+        Else
+            year += 1
+            day = dayOfMonth
+
+            ' Only February can need clamping here, for example 29 into a non-leap year becomes
+            ' 28.
+            If day > Date.DaysInMonth(year, month) Then
+                day = Date.DaysInMonth(year, month)
+            End If
+        End If
+
+        result = New Date(year, month, day)
+
+        Return result
+    End Function
+
+    ''' <summary>
+    ''' Months after fiscalYearStartMonth belong to the next fiscal year. With 6, a July date in
+    ''' year Y gives Y+1 and a June date gives Y.
+    ''' </summary>
+    Friend Function GetFiscalYear(ByVal value As Date,
+                                  ByVal fiscalYearStartMonth As Int32) As Int32
+        If value.Month <= fiscalYearStartMonth Then
+            Return value.Year
+        Else
+            Return value.Year + 1
+        End If
+    End Function
+
+    ''' <summary>
+    ''' Entries and Entries2 on the returned value are replaced with new List instances filled from
+    ''' source.
+    ''' </summary>
+    Friend Function CloneEntry(ByVal source As LedgerAccount) As LedgerAccount
+        Dim clone As LedgerAccount = source
+
+        With clone
+            .Entries = New List(Of EntryLine)
+            .Entries.AddRange(source.Entries)
+
+            .Entries2 = New List(Of DailyEntry)
+            .Entries2.AddRange(source.Entries2)
+        End With
+
+        Return clone
+    End Function
+
+#End Region
+
+End Module
+End Namespace
