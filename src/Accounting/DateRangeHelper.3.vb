@@ -94,6 +94,7 @@ Partial Module DateRangeHelper
     Enum CellDataType
         Pending = 0
         Active = 1
+        Scheduled = 2
         Paused = 3
         Completed = 4
         Cancelled = 5
@@ -132,6 +133,7 @@ Partial Module DateRangeHelper
     Enum CellFill
         Off = 0
         [On] = 1
+        Header = 2
     End Enum
 
     Enum OutputMode

@@ -19,14 +19,14 @@ Partial Module DateRangeHelper
             ' ScheduleModule.CurrentIndex must point at a valid page in every mode, since the loop
             ' reads the fiscal start month from it.
             If Options.Mode = DateRangeHelper.OutputMode.[Double] Then
-                adjustRule = Dialogs.Forms2.ScheduleSettings.StartRule
+                adjustRule = My.Forms.frmExportToExcel._selectedConsolidatedLevel
             Else
                 Dim clRow = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
                 adjustRule = clRow.StartRule
             End If
         Else
             If Options.Mode = DateRangeHelper.OutputMode.[Double] Then
-                adjustRule = Dialogs.Forms2.ScheduleSettings.EndRule
+                adjustRule = My.Forms.frmExportToExcel._selectedLeaseLevel
             Else
                 Dim clRow = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
                 adjustRule = clRow.EndRule
@@ -103,67 +103,67 @@ Partial Module DateRangeHelper
         cYearStartRow = cNumFields1
         ' Maximum is the last index the loop reaches. A ProgressBar rejects a negative Maximum, so
         ' spreadsheet export needs at least one entry.
-        If Options.Mode = DateRangeHelper.OutputMode.[Double] Then Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Maximum = clAccount.Entries2.Count - 1
+        If Options.Mode = DateRangeHelper.OutputMode.[Double] Then My.Forms.frmExportStatus.pgbExportStatus.Maximum = clAccount.Entries2.Count - 1
 
         ' This is an index loop because the monthly rule looks one entry ahead.
         For cFieldCount As Integer = 0 To clAccount.Entries2.Count - 1
             Dim clPayment = clAccount.Entries2(cFieldCount)
-            cPeriodSum1 = cPeriodSum1 + clPayment.Totals.Amount1
-            cPeriodSum2 = cPeriodSum2 + clPayment.Totals.Amount2
-            cPeriodSum3 = cPeriodSum3 + clPayment.Totals.Amount3
-            cPeriodSum4 = cPeriodSum4 + clPayment.Totals.Amount4
-            cPeriodSum5 = cPeriodSum5 + clPayment.Totals.Amount5
-            cPeriodSum6 = cPeriodSum6 + clPayment.Totals.Amount6
-            cPeriodSum7 = cPeriodSum7 + clPayment.Totals.Amount7
-            cPeriodSum8 = cPeriodSum8 + clPayment.Totals.Amount8
-            cPeriodBal1 = clPayment.Totals.Balance1
-            cPeriodBal2 = clPayment.Totals.Balance2
-            cPeriodBal3 = clPayment.Totals.Balance3
-            cPeriodBal4 = clPayment.Totals.Balance4
-            cPeriodBal5 = clPayment.Totals.Balance5
-            cPeriodBal6 = clPayment.Totals.Balance6
-            cPeriodBal7 = clPayment.Totals.Balance7
-            cYearSum1 = cYearSum1 + clPayment.Totals.Amount1
-            cYearSum2 = cYearSum2 + clPayment.Totals.Amount2
-            cYearSum3 = cYearSum3 + clPayment.Totals.Amount3
-            cYearSum4 = cYearSum4 + clPayment.Totals.Amount4
-            cYearSum5 = cYearSum5 + clPayment.Totals.Amount5
-            cYearSum6 = cYearSum6 + clPayment.Totals.Amount6
-            cYearSum7 = cYearSum7 + clPayment.Totals.Amount7
-            cYearSum8 = cYearSum8 + clPayment.Totals.Amount8
-            cYearBal1 = clPayment.Totals.Balance1
-            cYearBal2 = clPayment.Totals.Balance2
-            cYearBal3 = clPayment.Totals.Balance3
-            cYearBal4 = clPayment.Totals.Balance4
-            cYearBal5 = clPayment.Totals.Balance5
-            cYearBal6 = clPayment.Totals.Balance6
-            cYearBal7 = clPayment.Totals.Balance7
-            cTotalSum1 = cTotalSum1 + clPayment.Totals.Amount1
-            cTotalSum2 = cTotalSum2 + clPayment.Totals.Amount2
-            cTotalSum3 = cTotalSum3 + clPayment.Totals.Amount3
-            cTotalSum4 = cTotalSum4 + clPayment.Totals.Amount4
-            cTotalSum5 = cTotalSum5 + clPayment.Totals.Amount5
-            cTotalSum6 = cTotalSum6 + clPayment.Totals.Amount6
-            cTotalSum7 = cTotalSum7 + clPayment.Totals.Amount7
-            cTotalSum8 = cTotalSum8 + clPayment.Totals.Amount8
-            cTotalBal1 = clPayment.Totals.Balance1
-            cTotalBal2 = clPayment.Totals.Balance2
-            cTotalBal3 = clPayment.Totals.Balance3
-            cTotalBal4 = clPayment.Totals.Balance4
-            cTotalBal5 = clPayment.Totals.Balance5
-            cTotalBal6 = clPayment.Totals.Balance6
-            cTotalBal7 = clPayment.Totals.Balance7
+            cPeriodSum1 = cPeriodSum1 + clPayment.Totals.Gross
+            cPeriodSum2 = cPeriodSum2 + clPayment.Totals.Net
+            cPeriodSum3 = cPeriodSum3 + clPayment.Totals.Tax
+            cPeriodSum4 = cPeriodSum4 + clPayment.Totals.Discount
+            cPeriodSum5 = cPeriodSum5 + clPayment.Totals.Interest
+            cPeriodSum6 = cPeriodSum6 + clPayment.Totals.Penalty
+            cPeriodSum7 = cPeriodSum7 + clPayment.Totals.Refund
+            cPeriodSum8 = cPeriodSum8 + clPayment.Totals.Outstanding
+            cPeriodBal1 = clPayment.Totals.NetReserve
+            cPeriodBal2 = clPayment.Totals.TaxReserve
+            cPeriodBal3 = clPayment.Totals.DiscountReserve
+            cPeriodBal4 = clPayment.Totals.InterestReserve
+            cPeriodBal5 = clPayment.Totals.PenaltyReserve
+            cPeriodBal6 = clPayment.Totals.RefundReserve
+            cPeriodBal7 = clPayment.Totals.OutstandingReserve
+            cYearSum1 = cYearSum1 + clPayment.Totals.Gross
+            cYearSum2 = cYearSum2 + clPayment.Totals.Net
+            cYearSum3 = cYearSum3 + clPayment.Totals.Tax
+            cYearSum4 = cYearSum4 + clPayment.Totals.Discount
+            cYearSum5 = cYearSum5 + clPayment.Totals.Interest
+            cYearSum6 = cYearSum6 + clPayment.Totals.Penalty
+            cYearSum7 = cYearSum7 + clPayment.Totals.Refund
+            cYearSum8 = cYearSum8 + clPayment.Totals.Outstanding
+            cYearBal1 = clPayment.Totals.NetReserve
+            cYearBal2 = clPayment.Totals.TaxReserve
+            cYearBal3 = clPayment.Totals.DiscountReserve
+            cYearBal4 = clPayment.Totals.InterestReserve
+            cYearBal5 = clPayment.Totals.PenaltyReserve
+            cYearBal6 = clPayment.Totals.RefundReserve
+            cYearBal7 = clPayment.Totals.OutstandingReserve
+            cTotalSum1 = cTotalSum1 + clPayment.Totals.Gross
+            cTotalSum2 = cTotalSum2 + clPayment.Totals.Net
+            cTotalSum3 = cTotalSum3 + clPayment.Totals.Tax
+            cTotalSum4 = cTotalSum4 + clPayment.Totals.Discount
+            cTotalSum5 = cTotalSum5 + clPayment.Totals.Interest
+            cTotalSum6 = cTotalSum6 + clPayment.Totals.Penalty
+            cTotalSum7 = cTotalSum7 + clPayment.Totals.Refund
+            cTotalSum8 = cTotalSum8 + clPayment.Totals.Outstanding
+            cTotalBal1 = clPayment.Totals.NetReserve
+            cTotalBal2 = clPayment.Totals.TaxReserve
+            cTotalBal3 = clPayment.Totals.DiscountReserve
+            cTotalBal4 = clPayment.Totals.InterestReserve
+            cTotalBal5 = clPayment.Totals.PenaltyReserve
+            cTotalBal6 = clPayment.Totals.RefundReserve
+            cTotalBal7 = clPayment.Totals.OutstandingReserve
             Dim cNotes As String = ""
             ' Bits are tested in the order 1, 2, 4, 128, 16, 32, 8, 256, and the notes appear in
             ' that order. Bit 64 and bits above 256 add no text.
-            If (clPayment.Totals.NoteFlags And 1) <> 0 Then cNotes += StringTable.ReadString(7769)
-            If (clPayment.Totals.NoteFlags And 2) <> 0 Then cNotes += StringTable.ReadString(7796)
-            If (clPayment.Totals.NoteFlags And 4) <> 0 Then cNotes += StringTable.ReadString(7837)
-            If (clPayment.Totals.NoteFlags And 128) <> 0 Then cNotes += StringTable.ReadString(7878)
-            If (clPayment.Totals.NoteFlags And 16) <> 0 Then cNotes += StringTable.ReadString(7899)
-            If (clPayment.Totals.NoteFlags And 32) <> 0 Then cNotes += StringTable.ReadString(7934)
-            If (clPayment.Totals.NoteFlags And 8) <> 0 Then cNotes += StringTable.ReadString(7973)
-            If (clPayment.Totals.NoteFlags And 256) <> 0 Then cNotes += StringTable.ReadString(8004)
+            If (clPayment.Totals.Count And 1) <> 0 Then cNotes += StringTable.ReadString(7769)
+            If (clPayment.Totals.Count And 2) <> 0 Then cNotes += StringTable.ReadString(7796)
+            If (clPayment.Totals.Count And 4) <> 0 Then cNotes += StringTable.ReadString(7837)
+            If (clPayment.Totals.Count And 128) <> 0 Then cNotes += StringTable.ReadString(7878)
+            If (clPayment.Totals.Count And 16) <> 0 Then cNotes += StringTable.ReadString(7899)
+            If (clPayment.Totals.Count And 32) <> 0 Then cNotes += StringTable.ReadString(7934)
+            If (clPayment.Totals.Count And 8) <> 0 Then cNotes += StringTable.ReadString(7973)
+            If (clPayment.Totals.Count And 256) <> 0 Then cNotes += StringTable.ReadString(8004)
             ' Each note string is expected to end in a two-character separator, and the last two
             ' characters are cut off. Example: flags 5 sets bits 1 and 4, so the 7769 and 7837
             ' strings are joined in that order and the final two characters dropped. With no flags
@@ -174,21 +174,21 @@ Partial Module DateRangeHelper
             ' CStr formats dates and decimals in the current culture.
             If adjustRule = ScheduleModule.AdjustmentRule.None Then
                 DrawCellText(1, 1, cNumFields1, cNumFields1, CStr(clPayment.Date), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
-                DrawCellText(2, 2, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(4, 4, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(5, 5, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(6, 6, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(8, 8, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(9, 9, cNumFields1, cNumFields1, CStr(clPayment.Totals.Amount8), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(10, 10, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(11, 11, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(12, 12, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(13, 13, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(14, 14, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(15, 15, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(16, 16, cNumFields1, cNumFields1, CStr(clPayment.Totals.Balance7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(2, 2, cNumFields1, cNumFields1, CStr(clPayment.Totals.Gross), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(clPayment.Totals.Net), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(4, 4, cNumFields1, cNumFields1, CStr(clPayment.Totals.Tax), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(5, 5, cNumFields1, cNumFields1, CStr(clPayment.Totals.Discount), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(6, 6, cNumFields1, cNumFields1, CStr(clPayment.Totals.Interest), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clPayment.Totals.Penalty), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(8, 8, cNumFields1, cNumFields1, CStr(clPayment.Totals.Refund), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(9, 9, cNumFields1, cNumFields1, CStr(clPayment.Totals.Outstanding), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(10, 10, cNumFields1, cNumFields1, CStr(clPayment.Totals.NetReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(11, 11, cNumFields1, cNumFields1, CStr(clPayment.Totals.TaxReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(12, 12, cNumFields1, cNumFields1, CStr(clPayment.Totals.DiscountReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(13, 13, cNumFields1, cNumFields1, CStr(clPayment.Totals.InterestReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(14, 14, cNumFields1, cNumFields1, CStr(clPayment.Totals.PenaltyReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(15, 15, cNumFields1, cNumFields1, CStr(clPayment.Totals.RefundReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(16, 16, cNumFields1, cNumFields1, CStr(clPayment.Totals.OutstandingReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
                 ' With no flags set, only the 8043 prefix is written.
                 DrawCellText(17, 20, cNumFields1, cNumFields1, StringTable.ReadString(8043) + cNotes, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
 
@@ -338,10 +338,10 @@ Partial Module DateRangeHelper
                 ' ProgressBar repaints a lowered value at once, while a raised value may animate
                 ' under visual styles. The back step therefore keeps the bar from trailing the
                 ' export. The back step is skipped for the first two entries.
-                Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = cFieldCount
-                If cFieldCount > 1 Then Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = cFieldCount - 1
-                Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = cFieldCount
-                Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Refresh()
+                My.Forms.frmExportStatus.pgbExportStatus.Value = cFieldCount
+                If cFieldCount > 1 Then My.Forms.frmExportStatus.pgbExportStatus.Value = cFieldCount - 1
+                My.Forms.frmExportStatus.pgbExportStatus.Value = cFieldCount
+                My.Forms.frmExportStatus.pgbExportStatus.Refresh()
             End If
         Next
 
@@ -421,10 +421,10 @@ Partial Module DateRangeHelper
                 ' header keeps its place at the visible top. The rows drawn earlier scroll away
                 ' beneath it. The header must stay after this call; drawn before it, the header
                 ' would scroll with the data.
-                Options.Canvas.TranslateTransform(0, -Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Top + 10)
+                Options.Canvas.TranslateTransform(0, -My.Forms.MainForm.pbCombinedAmort.Top + 10)
 
             Else
-                Options.Canvas.TranslateTransform(0, -Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Top + 10)
+                Options.Canvas.TranslateTransform(0, -My.Forms.frmEditLease.pbLeaseAmort.Top + 10)
             End If
             ' Blanks the strip the header is about to cover, so data rows already drawn there do
             ' not show through. It is measured in the translated coordinates. It starts 50 units
@@ -497,25 +497,25 @@ Partial Module DateRangeHelper
                 Dim clCombineSize As New Size
                 clCombineSize.Width = CInt(CellSize.Width * 20)
                 clCombineSize.Height = CInt(CellSize.Height * (cNumFields1 + 1))
-                If Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Size <> clCombineSize Then Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Size = clCombineSize
+                If My.Forms.MainForm.pbCombinedAmort.Size <> clCombineSize Then My.Forms.MainForm.pbCombinedAmort.Size = clCombineSize
                 ' A box that fits with 12 pixels on each side is centred. Example: a 1000-wide
                 ' panel and an 800-wide box give Left 100. A wider box has its Left capped at 12
                 ' but kept when lower, so a negative Left from scrolling is preserved.
-                If Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Width + 24 > Dialogs.Forms2.CombinedReportView.pnlCombinedAmort.ClientSize.Width Then
-                    If Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Left > 12 Then Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Left = 12
+                If My.Forms.MainForm.pbCombinedAmort.Width + 24 > My.Forms.MainForm.pnlCombinedAmort.ClientSize.Width Then
+                    If My.Forms.MainForm.pbCombinedAmort.Left > 12 Then My.Forms.MainForm.pbCombinedAmort.Left = 12
                 Else
-                    Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Left = CInt((Dialogs.Forms2.CombinedReportView.pnlCombinedAmort.ClientSize.Width - Dialogs.Forms2.CombinedReportView.pbCombinedAmort.Width) / 2)
+                    My.Forms.MainForm.pbCombinedAmort.Left = CInt((My.Forms.MainForm.pnlCombinedAmort.ClientSize.Width - My.Forms.MainForm.pbCombinedAmort.Width) / 2)
                 End If
             Else
                 ' The lease view follows the same sizing and centring rules as the combined view.
                 Dim clLeaseSize As New Size
                 clLeaseSize.Width = CInt(CellSize.Width * 20)
                 clLeaseSize.Height = CInt(CellSize.Height * (cNumFields1 + 1))
-                If Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Size <> clLeaseSize Then Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Size = clLeaseSize
-                If Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Width + 24 > Dialogs.Forms2.LeaseReportView.pnlLeaseAmortNew.ClientSize.Width Then
-                    If Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Left > 12 Then Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Left = 12
+                If My.Forms.frmEditLease.pbLeaseAmort.Size <> clLeaseSize Then My.Forms.frmEditLease.pbLeaseAmort.Size = clLeaseSize
+                If My.Forms.frmEditLease.pbLeaseAmort.Width + 24 > My.Forms.frmEditLease.pnlLeaseAmortNew.ClientSize.Width Then
+                    If My.Forms.frmEditLease.pbLeaseAmort.Left > 12 Then My.Forms.frmEditLease.pbLeaseAmort.Left = 12
                 Else
-                    Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Left = CInt((Dialogs.Forms2.LeaseReportView.pnlLeaseAmortNew.ClientSize.Width - Dialogs.Forms2.LeaseReportView.pbLeaseAmort.Width) / 2)
+                    My.Forms.frmEditLease.pbLeaseAmort.Left = CInt((My.Forms.frmEditLease.pnlLeaseAmortNew.ClientSize.Width - My.Forms.frmEditLease.pbLeaseAmort.Width) / 2)
                 End If
             End If
         End If

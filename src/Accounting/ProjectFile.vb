@@ -188,9 +188,9 @@ Module ProjectFile
 
                             'create new binary reader
                             reader = New IO.BinaryReader(memory)
-                            Dialogs.Forms2.CombinedReportView.Cursor = Cursors.WaitCursor
+                            My.Forms.MainForm.Cursor = Cursors.WaitCursor
                             batch = TransferState(Nothing)                  'read the file to memory
-                            Dialogs.Forms2.CombinedReportView.Cursor = Cursors.Default
+                            My.Forms.MainForm.Cursor = Cursors.Default
 
                             reader.Close()
                             reader.Dispose()

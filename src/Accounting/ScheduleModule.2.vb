@@ -712,7 +712,7 @@ Namespace Accounting
                             entry.Totals = batchTotals
                             .Entries2(j) = entry
                             If cIsBasePeriodOrPriorToBase = True Then
-                                .MinAmount = batchTotals.RunningTotal
+                                .MinAmount = batchTotals.OutstandingReserve
                                 Exit For
                             End If
 

@@ -103,7 +103,7 @@ Partial Module ScheduleModule
                             .Totals.Interest += m.Totals.Interest
                             .Totals.Penalty += m.Totals.Penalty
                             .Totals.Refund += m.Totals.Refund
-                            .Totals.OtherCharges += m.Totals.OtherCharges
+                            .Totals.Outstanding += m.Totals.Outstanding
 
                             ' Count is merged with Or rather than added.
                             .Totals.Count = .Totals.Count Or m.Totals.Count
@@ -150,16 +150,16 @@ Partial Module ScheduleModule
                     interestYtd += .Totals.Interest
                     penaltyYtd += .Totals.Penalty
                     refundYtd += .Totals.Refund
-                    otherYtd += .Totals.OtherCharges
+                    otherYtd += .Totals.Outstanding
 
-                    .Totals.NetToDate = netTotal
-                    .Totals.TaxToDate = taxTotal
-                    .Totals.DiscountToDate = discountTotal
+                    .Totals.NetReserve = netTotal
+                    .Totals.TaxReserve = taxTotal
+                    .Totals.DiscountReserve = discountTotal
 
-                    .Totals.InterestYearToDate = interestYtd
-                    .Totals.PenaltyYearToDate = penaltyYtd
-                    .Totals.RefundYearToDate = refundYtd
-                    .Totals.OtherChargesYearToDate = otherYtd
+                    .Totals.InterestReserve = interestYtd
+                    .Totals.PenaltyReserve = penaltyYtd
+                    .Totals.RefundReserve = refundYtd
+                    .Totals.OutstandingReserve = otherYtd
                 End With
                 ' Write the entry back so the to-date fields are kept.
                 e.Entries2(i) = current
@@ -176,17 +176,17 @@ Partial Module ScheduleModule
 
         Sub ExportWorkbook()
 
-            Dialogs.Forms2.ExportProgressForm.lblExportStatus.Text = StringTable.ReadString(16167)
-            Dialogs.Forms2.ExportProgressForm.Refresh()
+            My.Forms.frmExportStatus.lblExportStatus.Text = StringTable.ReadString(16167)
+            My.Forms.frmExportStatus.Refresh()
 
-            DateRangeHelper.Options.Document = New SLDocument
+            DateRangeHelper.Options.Workbook = New SLDocument
 
-            Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Visible = True
-            Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = 0
-            Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Refresh()
+            My.Forms.frmExportStatus.pgbExportStatus.Visible = True
+            My.Forms.frmExportStatus.pgbExportStatus.Value = 0
+            My.Forms.frmExportStatus.pgbExportStatus.Refresh()
 
-            Dialogs.Forms2.ExportProgressForm.lblExportStatus.Text = StringTable.ReadString(16202)
-            Dialogs.Forms2.ExportProgressForm.Refresh()
+            My.Forms.frmExportStatus.lblExportStatus.Text = StringTable.ReadString(16202)
+            My.Forms.frmExportStatus.Refresh()
 
             '1) create the summary schedule
             WriteSectionSheet(0, Me.Section)
@@ -195,13 +195,13 @@ Partial Module ScheduleModule
             Dim sheetNumber As Integer = 0   'created detail schedule count number
             For Each account As ScheduleModule.LedgerAccount In Me.Accounts
 
-                Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = 0
-                Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Refresh()
+                My.Forms.frmExportStatus.pgbExportStatus.Value = 0
+                My.Forms.frmExportStatus.pgbExportStatus.Refresh()
 
-                Dialogs.Forms2.ExportProgressForm.lblExportStatus.Text = StringTable.ReadString(16279) & _
+                My.Forms.frmExportStatus.lblExportStatus.Text = StringTable.ReadString(16279) & _
                     sheetNumber + 1 & StringTable.ReadString(16296) & Me.Accounts.Count & StringTable.ReadString(12962) & account.Code
 
-                Dialogs.Forms2.ExportProgressForm.Refresh()
+                My.Forms.frmExportStatus.Refresh()
 
                 ' The increment comes before the call, so detail sheets are numbered 1 to N and
                 ' sheet 0 stays the combined section.
@@ -209,17 +209,17 @@ Partial Module ScheduleModule
                 WriteSectionSheet(sheetNumber, account)
             Next
 
-            Dialogs.Forms2.ExportProgressForm.lblExportStatus.Text = StringTable.ReadString(16305)
-            Dialogs.Forms2.ExportProgressForm.Refresh()
+            My.Forms.frmExportStatus.lblExportStatus.Text = StringTable.ReadString(16305)
+            My.Forms.frmExportStatus.Refresh()
 
             SetupSummarySheet()
 
-            Dialogs.Forms2.ExportProgressForm.lblExportStatus.Text = StringTable.ReadString(16354)
-            Dialogs.Forms2.ExportProgressForm.Refresh()
+            My.Forms.frmExportStatus.lblExportStatus.Text = StringTable.ReadString(16354)
+            My.Forms.frmExportStatus.Refresh()
 
             ' This runs only after every other sheet exists, so the workbook is never left without
             ' a worksheet.
-            Dim crT As Boolean = DateRangeHelper.Options.Document.DeleteWorksheet(StringTable.ReadString(16383))
+            Dim crT As Boolean = DateRangeHelper.Options.Workbook.DeleteWorksheet(StringTable.ReadString(16383))
 
             Dim oname As String = Pages(CurrentIndex).BaseName
             Dim fn As String = IO.Path.Combine(Pages(CurrentIndex).FolderPath, _
@@ -234,9 +234,9 @@ Partial Module ScheduleModule
             End While
 
             ' Save before Dispose, because the document cannot be written after it is disposed.
-            DateRangeHelper.Options.Document.SaveAs(fn)
+            DateRangeHelper.Options.Workbook.SaveAs(fn)
 
-            DateRangeHelper.Options.Document.Dispose()
+            DateRangeHelper.Options.Workbook.Dispose()
             Dim ur As System.Diagnostics.Process = System.Diagnostics.Process.Start(StringTable.ReadString(16425), StringTable.ReadString(16444) + fn + StringTable.ReadString(16444))
 
         End Sub
@@ -255,26 +255,26 @@ Partial Module ScheduleModule
 
             Dim sheetName As String
             sheetName = (sheetNumber).ToString + StringTable.ReadString(6302) + _
-                filtered.Substring(0, Math.Min(20, filtered.Length))
-            Dim cadd As Boolean = DateRangeHelper.Options.Document.AddWorksheet(sheetName)
-            Dim bb As Boolean = DateRangeHelper.Options.Document.SelectWorksheet(sheetName)
+                filtered.Substring(0, System.Math.Min(20, filtered.Length))
+            Dim cadd As Boolean = DateRangeHelper.Options.Workbook.AddWorksheet(sheetName)
+            Dim bb As Boolean = DateRangeHelper.Options.Workbook.SelectWorksheet(sheetName)
             ' Width and date format are set on columns 1 to 16 before ExportSchedule writes the
             ' rows.
-            DateRangeHelper.Options.Document.SetColumnWidth(1, 16, 15.5)
+            DateRangeHelper.Options.Workbook.SetColumnWidth(1, 16, 15.5)
 
-            Dim scd As SLStyle = DateRangeHelper.Options.Document.CreateStyle()
+            Dim scd As SLStyle = DateRangeHelper.Options.Workbook.CreateStyle()
             scd.FormatCode = DateRangeHelper.DefaultFormatCode
-            DateRangeHelper.Options.Document.SetColumnStyle(1, 16, scd)
+            DateRangeHelper.Options.Workbook.SetColumnStyle(1, 16, scd)
 
             DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Double
-            DateRangeHelper.Options.Document = DateRangeHelper.Options.Document
+            DateRangeHelper.Options.Workbook = DateRangeHelper.Options.Workbook
 
             DateRangeHelper.ExportSchedule(account)
 
             ' Keeps the first 8 rows and the first 2 columns in view while scrolling.
-            DateRangeHelper.Options.Document.FreezePanes(8, 2)
+            DateRangeHelper.Options.Workbook.FreezePanes(8, 2)
 
-            Dim ppp As SLPageSettings = DateRangeHelper.Options.Document.GetPageSettings
+            Dim ppp As SLPageSettings = DateRangeHelper.Options.Workbook.GetPageSettings
             'setup the page
             ppp.ScalePage(1, 999)
 
@@ -283,32 +283,32 @@ Partial Module ScheduleModule
             ppp.RightMargin = 0.5
             ppp.BottomMargin = 0.5
             ppp.Orientation = Spreadsheet.OrientationValues.Landscape
-            DateRangeHelper.Options.Document.SetPageSettings(ppp)
+            DateRangeHelper.Options.Workbook.SetPageSettings(ppp)
 
         End Sub
 
         Sub SetupSummarySheet()
 
-            Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Maximum = 120
-            Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = 0
-            Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Refresh()
+            My.Forms.frmExportStatus.pgbExportStatus.Maximum = 120
+            My.Forms.frmExportStatus.pgbExportStatus.Value = 0
+            My.Forms.frmExportStatus.pgbExportStatus.Refresh()
 
-            Dim lTab As Boolean = DateRangeHelper.Options.Document.AddWorksheet(StringTable.ReadString(15256))
-            Dim bb As Boolean = DateRangeHelper.Options.Document.SelectWorksheet(StringTable.ReadString(15256))
+            Dim lTab As Boolean = DateRangeHelper.Options.Workbook.AddWorksheet(StringTable.ReadString(15256))
+            Dim bb As Boolean = DateRangeHelper.Options.Workbook.SelectWorksheet(StringTable.ReadString(15256))
 
             ' The summary sheet is added last but moved to index 0 so it is the first tab.
-            DateRangeHelper.Options.Document.MoveWorksheet(StringTable.ReadString(15256), 0)
-            Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = 20
+            DateRangeHelper.Options.Workbook.MoveWorksheet(StringTable.ReadString(15256), 0)
+            My.Forms.frmExportStatus.pgbExportStatus.Value = 20
 
-            Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Value = 19
-            Dialogs.Forms2.ExportProgressForm.pgbExportStatus.Refresh()
+            My.Forms.frmExportStatus.pgbExportStatus.Value = 19
+            My.Forms.frmExportStatus.pgbExportStatus.Refresh()
 
-            DateRangeHelper.Options.Document.SetColumnWidth(1, 8, 14.5)
+            DateRangeHelper.Options.Workbook.SetColumnWidth(1, 8, 14.5)
 
             DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Double
-            Dialogs.Forms2.CombinedReportView.WriteSummary()
+            My.Forms.MainForm.PopulateDisclosures()
 
-            Dim ppp As SLPageSettings = DateRangeHelper.Options.Document.GetPageSettings
+            Dim ppp As SLPageSettings = DateRangeHelper.Options.Workbook.GetPageSettings
             'setup the page
             ppp.ScalePage(1, 999)
 
@@ -317,7 +317,7 @@ Partial Module ScheduleModule
             ppp.RightMargin = 0.5
             ppp.BottomMargin = 0.5
             ppp.Orientation = Spreadsheet.OrientationValues.Landscape
-            DateRangeHelper.Options.Document.SetPageSettings(ppp)
+            DateRangeHelper.Options.Workbook.SetPageSettings(ppp)
 
         End Sub
 

@@ -139,11 +139,11 @@ Partial Module ScheduleModule
 
 
                                         t2.Debit +=
-                                            t11.Totals.Principal
+                                            t11.Totals.NetReserve
 
 
                                         t2.Balance +=
-                                            t11.Totals.Charge
+                                            t11.Totals.TaxReserve
 
 
                                         t9 = True
@@ -162,11 +162,11 @@ Partial Module ScheduleModule
                             If t9 = False Then
 
                                 t2.Debit +=
-                                    t3.Entries2.Last.Totals.Principal
+                                    t3.Entries2.Last.Totals.NetReserve
 
 
                                 t2.Balance +=
-                                    t3.Entries2.Last.Totals.Charge
+                                    t3.Entries2.Last.Totals.TaxReserve
 
                             End If
 
@@ -188,11 +188,11 @@ Partial Module ScheduleModule
                                         month Then
 
                                         t2.Credit +=
-                                            t11.Totals.Principal
+                                            t11.Totals.NetReserve
 
 
                                         t2.Tax +=
-                                            t11.Totals.Charge
+                                            t11.Totals.TaxReserve
 
 
                                         t9 = True
@@ -209,11 +209,11 @@ Partial Module ScheduleModule
                             If t9 = False Then
 
                                 t2.Credit +=
-                                    t3.Entries2.Last.Totals.Principal
+                                    t3.Entries2.Last.Totals.NetReserve
 
 
                                 t2.Tax +=
-                                    t3.Entries2.Last.Totals.Charge
+                                    t3.Entries2.Last.Totals.TaxReserve
 
                             End If
 
@@ -328,11 +328,11 @@ Partial Module ScheduleModule
 
                                     Case AccountCategory.Finance
 
-                                        t5 = t9.Totals.Outstanding
+                                        t5 = t9.Totals.DiscountReserve
 
                                     Case AccountCategory.Operating
 
-                                        t5 = t9.Totals.Outstanding
+                                        t5 = t9.Totals.DiscountReserve
 
 
                                 End Select
@@ -385,11 +385,11 @@ Partial Module ScheduleModule
 
                                     Case AccountCategory.Finance
 
-                                        t6 = t11.Totals.Outstanding
+                                        t6 = t11.Totals.DiscountReserve
 
                                     Case AccountCategory.Operating
 
-                                        t6 = t11.Totals.Outstanding
+                                        t6 = t11.Totals.DiscountReserve
 
                                 End Select
 
@@ -523,7 +523,7 @@ Partial Module ScheduleModule
                         ' Fourth is overwritten rather than summed. It ends as Remaining of the
                         ' last in-range entry of the last account.
                         t1.Fourth =
-                            t7.Totals.Remaining
+                            t7.Totals.OutstandingReserve
 
                     End If
 
@@ -596,7 +596,7 @@ Partial Module ScheduleModule
                                     Else
 
                                         t12 =
-                                            t10.Totals.Outstanding
+                                            t10.Totals.DiscountReserve
 
                                         t13 = year
                                         t14 = month
@@ -652,7 +652,7 @@ Partial Module ScheduleModule
                                     Else
 
                                         t12 =
-                                            t10.Totals.Outstanding
+                                            t10.Totals.DiscountReserve
 
                                         t13 = year
                                         t14 = month

@@ -179,9 +179,9 @@ Partial Module ScheduleModule
         newPage.Name = pageName
         newPage.BaseName = pageName
         newPage.FilePath =
-            AmortizationForm.Io.FileSystem.CombinePath(AppState.Settings.LastFileOpenFolder,
+            My.Computer.FileSystem.CombinePath(My.Settings.LastFileOpenFolder,
                                    pageName + StringTable.ReadString(15928))
-        newPage.FolderPath = AppState.Settings.LastFileOpenFolder
+        newPage.FolderPath = My.Settings.LastFileOpenFolder
         newPage.IsModified = False
 
         Pages.Add(newPage)

@@ -10,7 +10,7 @@ Partial Public Class MainForm
     Private Sub RebuildPortfolioMenu()
         'enable or disable file saving buttons according to what leases are loaded
         'empty existing leases from the portfolio menu item
-        For i As Integer = menuItemPortfolio.DropDownItems.Count - 1 To 5 Step -1
+        For i As Integer = menuItemPortfolio.DropDownItems.Count - 1 To 7 Step -1
             menuItemPortfolio.DropDownItems.RemoveAt(i)
         Next
         If ScheduleModule.Pages.Count > 0 Then
@@ -352,7 +352,7 @@ Partial Public Class MainForm
                     ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = leasePortfolio
                 End If
                 RefreshLayout()
-                AppProject.Settings.LastFileOpenFolder = leasePortfolio.FolderPath
+                My.Settings.LastFileOpenFolder = leasePortfolio.FolderPath
 
             End If
             ' A Cancel from the dialog reaches ClosePortfolio, which then keeps the portfolio
@@ -452,7 +452,7 @@ Partial Public Class MainForm
         menuItemFileNew.Click
 
         If SuppressEvents Then Exit Sub
-        NewFile()
+        NewPortfolio()
 
     End Sub
 
@@ -460,7 +460,7 @@ Partial Public Class MainForm
         menuItemFileOpen.Click
 
         If SuppressEvents Then Exit Sub
-        OpenFile()
+        OpenPortfolio()
 
     End Sub
 
@@ -485,6 +485,14 @@ Partial Public Class MainForm
 
         If SuppressEvents Then Exit Sub
         Dim response As DialogResult = SavePortfolio(True)
+
+    End Sub
+
+    Private Sub OnExitClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles _
+        menuItemFileExit.Click
+
+        If SuppressEvents Then Exit Sub
+        Me.Close()
 
     End Sub
 

@@ -174,11 +174,11 @@ Partial Public Class MainForm
 
         If SuppressEvents Then Exit Sub
 
-        ' ShowDialog blocks until the export dialog closes, so TurnExtras(False) runs only after
+        ' ShowDialog blocks until the export dialog closes, so ShadeForm(False) runs only after
         ' it.
-        TurnExtras(True)
-        Dialogs.Forms2.ExportDialog.ShowDialog()
-        TurnExtras(False)
+        ShadeForm(True)
+        My.Forms.frmExportToExcel.ShowDialog()
+        ShadeForm(False)
 
     End Sub
 
@@ -189,10 +189,10 @@ Partial Public Class MainForm
 
             ' The shared settings must get this event's Graphics each time, because e.Graphics is
             ' only valid during this Paint call.
-            DateRangeHelper.GraphicsSettings.CurrentTab = DateRangeHelper.OutputMode.Single
-            DateRangeHelper.GraphicsSettings.Graphics = e.Graphics
+            DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single
+            DateRangeHelper.Options.Canvas = e.Graphics
 
-            DateRangeHelper.GraphicsSettings.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
+            DateRangeHelper.Options.Canvas.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
 
             ' Nothing is drawn while the panel is hidden, there are no pages, or the current page
             ' has no accounts.
@@ -212,10 +212,10 @@ Partial Public Class MainForm
         Dim g As System.Drawing.Graphics = e.Graphics
         ' Same setup as the amortization graph, but disclosures are drawn on every paint without
         ' the count checks.
-        DateRangeHelper.GraphicsSettings.CurrentTab = DateRangeHelper.OutputMode.Single
-        DateRangeHelper.GraphicsSettings.Graphics = e.Graphics
+        DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single
+        DateRangeHelper.Options.Canvas = e.Graphics
 
-        DateRangeHelper.GraphicsSettings.Graphics.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
+        DateRangeHelper.Options.Canvas.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
         PopulateDisclosures()
     End Sub
 

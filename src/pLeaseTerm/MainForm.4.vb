@@ -24,7 +24,7 @@ Partial Public Class MainForm
                 Case btnConsolidated.Name
                     ' The consolidated tab of the current page is prepared before its panel is
                     ' made visible.
-                    ScheduleModule.Pages(ScheduleModule.CurrentIndex).ConsolidatedTab()
+                    ScheduleModule.Pages(ScheduleModule.CurrentIndex).MergeSections()
                     oButton.BackColor = Color.LightGray
 
                     btnListOfLeases.BackColor = SystemColors.Control

@@ -725,7 +725,7 @@ Partial Class MainForm
 		Me.btnListOfLeases.Name = "btnListOfLeases"
 		Me.btnListOfLeases.Size = New System.Drawing.Size(159, 35)
 		Me.btnListOfLeases.TabIndex = 10012
-		Me.btnListOfLeases.Tag = "XXX"
+		Me.btnListOfLeases.Tag = "True"
 		Me.btnListOfLeases.Text = "List of Leases"
 		Me.btnListOfLeases.UseVisualStyleBackColor = True
 		'

@@ -130,10 +130,10 @@ Partial Public Class MainForm
         ScheduleModule.SetCurrentEntryIndex(leaseTag)
 
         ' The dialog gets a clone, taken before it opens, of the current lease.
-        Dialogs.Forms2.LeaseReportView._lease = ScheduleModule.CloneEntry(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()))
+        My.Forms.frmEditLease._lease = ScheduleModule.CloneEntry(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()))
 
         ShadeForm(True)
-        If (Dialogs.Forms2.LeaseReportView.ShowDialog() = DialogResult.Cancel) Then
+        If (My.Forms.frmEditLease.ShowDialog() = DialogResult.Cancel) Then
             ' cancelRemove is set for a lease that was just added, so Cancel deletes it.
             If (cancelRemove = True) Then
                 ScheduleModule.Pages(ScheduleModule.CurrentIndex).RemoveEntryAt(ScheduleModule.GetCurrentEntryIndex())
@@ -141,7 +141,7 @@ Partial Public Class MainForm
                 RefreshLayout()
             Else
                 ' Cancel on an existing lease writes the dialog's _lease back over the entry.
-                ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = Dialogs.Forms2.LeaseReportView._lease
+                ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = My.Forms.frmEditLease._lease
                 RefreshLayout()
             End If
         Else

@@ -39,14 +39,23 @@ Partial Public Class MainForm
             End
         End If
 
+        CompleteLoad()
+
+    End Sub
+
+    ''' <summary>
+    ''' The rest of the form's load, run right after the expiry check.
+    ''' </summary>
+    Friend Sub CompleteLoad()
+
         ' set the headers to no visual style so that we can change their colors
         grdLeases.EnableHeadersVisualStyles = False
 
         ' An empty setting falls back to the user's Documents folder, so the open dialog always
         ' starts in a real folder.
-        If AppProject.Settings.LastFileOpenFolder = "" Then AppProject.Settings.LastFileOpenFolder = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
+        If My.Settings.LastFileOpenFolder = "" Then My.Settings.LastFileOpenFolder = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
 
-        Me.frmFileOpen.InitialDirectory = AppProject.Settings.LastFileOpenFolder
+        Me.frmFileOpen.InitialDirectory = My.Settings.LastFileOpenFolder
 
         ' auto-size the comboboxes
         Me.pnlFYEMonth.Size = New Size(cmbFYEMonth.Width + 2, cmbFYEMonth.Height + 2)
@@ -107,7 +116,7 @@ Partial Public Class MainForm
 
         ' This acts only on the page at ScheduleModule.CurrentIndex, so that index must point into
         ' Pages before this is called.
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).SetCurrentLease(LeaseNumber)
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex).ProcessSchedules(LeaseNumber)
 
         If Refresh Then RefreshLayout()
 

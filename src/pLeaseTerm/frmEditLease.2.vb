@@ -14,6 +14,15 @@ Partial Public Class frmEditLease
             End
         End If
 
+        CompleteLoad()
+
+    End Sub
+
+    ''' <summary>
+    ''' The rest of the form's load, run right after the expiry check.
+    ''' </summary>
+    Friend Sub CompleteLoad()
+
         ToolTip.SetToolTip(txtLeaseName, "Enter a name for this lease. It should match the name used for the Right to Use (RTU) asset")
         ToolTip.SetToolTip(cmbAssetClass, "Identify the type of asset class for the Right to Use Asset.")
         ToolTip.SetToolTip(cmbLeaseModifications, "If this schedule is a reassessment due to a lease modification, choose the appropriate treatment here. New payments added in the modification must be entered manually.")

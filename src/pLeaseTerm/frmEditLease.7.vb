@@ -52,8 +52,8 @@ Partial Class frmEditLease
         ' These options are shared, so they are set again on every paint. The Graphics object is
         ' only valid for the duration of this Paint event.
         DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single
-        DateRangeHelper.Options.Graphics = e.Graphics
-        DateRangeHelper.Options.Graphics.TextRenderingHint = System.Drawing.Text.TextRenderingHint.ClearTypeGridFit
+        DateRangeHelper.Options.Canvas = e.Graphics
+        DateRangeHelper.Options.Canvas.TextRenderingHint = System.Drawing.Text.TextRenderingHint.ClearTypeGridFit
         ' With no pages or no accounts there is nothing to draw, and the picture stays blank.
         If ScheduleModule.Pages.Count > 0 Then
             If ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts.Count > 0 Then

@@ -1,5 +1,4 @@
 Imports Accounting
-Imports Accounting.Dialogs.Forms2
 
 Namespace pLeaseTerm
 Public Class frmExportToExcel
@@ -12,19 +11,19 @@ Public Class frmExportToExcel
         ' One pixel of border on each side, e.g. a 125x31 combo gives a 127x33 panel.
         pnlDisclosureYear.Size = New Size(cmbDisclosureYear.Width + 2, cmbDisclosureYear.Height + 2)
         cmbDisclosureYear.Items.Clear()
-        For Each disclosureYear As Object In CombinedReportView.cmbDisclosureYear.Items
+        For Each disclosureYear As Object In My.Forms.MainForm.cmbDisclosureYear.Items
             cmbDisclosureYear.Items.Add(disclosureYear)
         Next
-        cmbDisclosureYear.Text = CombinedReportView.cmbDisclosureYear.Text
+        cmbDisclosureYear.Text = My.Forms.MainForm.cmbDisclosureYear.Text
 
 
-        optConsolidatedDetail.Checked = CombinedReportView.rbtCombinedDetail.Checked
-        optConsolidatedMonthly.Checked = CombinedReportView.rbtCombinedMonthly.Checked
-        optConsolidatedAnnually.Checked = CombinedReportView.rbtCombinedAnnually.Checked
+        optConsolidatedDetail.Checked = My.Forms.MainForm.rbtCombinedDetail.Checked
+        optConsolidatedMonthly.Checked = My.Forms.MainForm.rbtCombinedMonthly.Checked
+        optConsolidatedAnnually.Checked = My.Forms.MainForm.rbtCombinedAnnually.Checked
 
-        optLeaseDetail.Checked = LeaseReportView.rbtLeaseDetail.Checked
-        optLeaseMonthly.Checked = LeaseReportView.rbtLeaseMonthly.Checked
-        optLeaseAnnually.Checked = LeaseReportView.rbtLeaseAnnually.Checked
+        optLeaseDetail.Checked = My.Forms.frmEditLease.rbtLeaseDetail.Checked
+        optLeaseMonthly.Checked = My.Forms.frmEditLease.rbtLeaseMonthly.Checked
+        optLeaseAnnually.Checked = My.Forms.frmEditLease.rbtLeaseAnnually.Checked
 
 
         btnClose.Select()
@@ -53,11 +52,11 @@ Public Class frmExportToExcel
 
 
         Me.Cursor = Cursors.WaitCursor
-        ExportProgressForm.pgbExportStatus.Visible = False
-        ExportProgressForm.Show()
+        My.Forms.frmExportStatus.pgbExportStatus.Visible = False
+        My.Forms.frmExportStatus.Show()
         ' Centres the progress window over this dialog, e.g. X 100, width 500, progress width 300
         ' gives X 200.
-        ExportProgressForm.Location = New Point(CInt(Me.Location.X + (Me.Width - ExportProgressForm.Width) / 2), CInt(Me.Location.Y + (Me.Height - ExportProgressForm.Height) / 2))
+        My.Forms.frmExportStatus.Location = New Point(CInt(Me.Location.X + (Me.Width - My.Forms.frmExportStatus.Width) / 2), CInt(Me.Location.Y + (Me.Height - My.Forms.frmExportStatus.Height) / 2))
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).MergeSections()
         Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         batch.Year = disclosureYear
@@ -67,7 +66,7 @@ Public Class frmExportToExcel
         batch.ExportWorkbook()
         Me.Cursor = Cursors.Default
 
-        ExportProgressForm.Close()
+        My.Forms.frmExportStatus.Close()
 
     End Sub
 

@@ -1,0 +1,155 @@
+Imports Accounting
+
+Namespace pLeaseTerm
+Partial Public Class MainForm
+    Inherits System.Windows.Forms.Form
+
+    ''' <summary>
+    ''' Draws the current portfolio's disclosures for its disclosure Year, at the end of its
+    ''' fiscal-year-end month, through DrawCellText in whatever Options.Mode the caller set: on
+    ''' pbDisclosures in screen mode, into the selected sheet in spreadsheet mode. Labels take
+    ''' columns 1 and 2, figures columns 3 to 8.
+    ''' </summary>
+    Friend Sub PopulateDisclosures()
+        If ScheduleModule.Pages.Count = 0 Then Exit Sub
+        Dim page As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim year As Integer = page.Year
+        Dim month As Integer = page.FiscalYearStartMonth
+        Dim row As Integer = 1
+
+        If DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single Then
+            DateRangeHelper.CellSize = DateRangeHelper.Options.Canvas.MeasureString("(000,000,000.00)  ", DateRangeHelper.BaseFont)
+            DateRangeHelper.CellSize.Height *= 1.3F
+        End If
+
+        Dim title = Sub(text As String, size As DateRangeHelper.CellBorder)
+                        DateRangeHelper.DrawCellText(1, 8, row, row, text, DateRangeHelper.CellAlignment.First, size, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    End Sub
+        Dim label = Sub(text As String, fill As DateRangeHelper.CellFill)
+                        DateRangeHelper.DrawCellText(1, 2, row, row, text, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, fill, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                    End Sub
+        Dim heading = Sub(column As Integer, text As String)
+                          DateRangeHelper.DrawCellText(column, column, row, row, text, DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                      End Sub
+        Dim amount = Sub(column As Integer, value As Decimal)
+                         DateRangeHelper.DrawCellText(column, column, row, row, CStr(value), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                     End Sub
+
+        title("Lease disclosures", DateRangeHelper.CellBorder.Long)
+        row += 1
+        title("Fiscal year ended " & DateRangeHelper.GetEndOfMonth(New Date(year, month, 1)).ToShortDateString(), DateRangeHelper.CellBorder.Short)
+        row += 2
+
+        ' Lease cost for the fiscal year.
+        Dim cost As ScheduleModule.PeriodTotals2 = page.SumYearToDate(year, month)
+        label("Lease cost", DateRangeHelper.CellFill.On)
+        row += 1
+        label("Finance lease amortisation", DateRangeHelper.CellFill.Off) : amount(3, cost.First) : row += 1
+        label("Finance lease interest", DateRangeHelper.CellFill.Off) : amount(3, cost.Second) : row += 1
+        label("Operating lease cost", DateRangeHelper.CellFill.Off) : amount(3, cost.Third) : row += 1
+        label("Termination loss (gain)", DateRangeHelper.CellFill.Off) : amount(3, cost.Fourth)
+        DateRangeHelper.UnderlineRange(3, 3, row, False)
+        row += 1
+        label("Total lease cost", DateRangeHelper.CellFill.On) : amount(3, cost.First + cost.Second + cost.Third + cost.Fourth)
+        DateRangeHelper.UnderlineRange(3, 3, row, True)
+        row += 2
+
+        ' Right-of-use assets by asset class; the last row is the total.
+        label("Right-of-use assets", DateRangeHelper.CellFill.On)
+        heading(3, "Finance") : heading(4, "Amortisation") : heading(5, "Operating") : heading(6, "Amortisation")
+        DateRangeHelper.UnderlineRange(3, 6, row, False)
+        row += 1
+        Dim assets As List(Of ScheduleModule.LedgerLine) = page.BuildReportRows(year, month)
+        For index As Integer = 0 To assets.Count - 1
+            Dim line As ScheduleModule.LedgerLine = assets(index)
+            If index = assets.Count - 1 Then
+                DateRangeHelper.UnderlineRange(3, 6, row - 1, False)
+                label("Total", DateRangeHelper.CellFill.On)
+            ElseIf line.Debit = 0 AndAlso line.Balance = 0 AndAlso line.Credit = 0 AndAlso line.Tax = 0 Then
+                Continue For
+            Else
+                label(line.Description, DateRangeHelper.CellFill.Off)
+            End If
+            amount(3, line.Debit) : amount(4, line.Balance) : amount(5, line.Credit) : amount(6, line.Tax)
+            row += 1
+        Next
+        row += 1
+
+        ' Lease liabilities at the year end, split into the part due within a year and the rest.
+        Dim liabilities As ScheduleModule.MonthlySummary = page.SummarizeMonth(year, month, False)
+        label("Lease liabilities", DateRangeHelper.CellFill.On)
+        heading(3, "Finance") : heading(4, "Operating")
+        DateRangeHelper.UnderlineRange(3, 4, row, False)
+        row += 1
+        label("Current", DateRangeHelper.CellFill.Off) : amount(3, liabilities.Opening) : amount(4, liabilities.Maximum) : row += 1
+        label("Non-current", DateRangeHelper.CellFill.Off) : amount(3, liabilities.Closing) : amount(4, liabilities.Average)
+        DateRangeHelper.UnderlineRange(3, 4, row, False)
+        row += 1
+        label("Total", DateRangeHelper.CellFill.On) : amount(3, liabilities.Minimum) : amount(4, liabilities.Total)
+        row += 2
+
+        ' Balance-weighted averages.
+        Dim trend As ScheduleModule.FloatRectangle = page.ComputeTrend(year, month)
+        label("Weighted averages", DateRangeHelper.CellFill.On)
+        heading(3, "Finance") : heading(4, "Operating")
+        DateRangeHelper.UnderlineRange(3, 4, row, False)
+        row += 1
+        label("Remaining term (months)", DateRangeHelper.CellFill.Off)
+        amount(3, Math.Round(CDec(trend.X), 1)) : amount(4, Math.Round(CDec(trend.Y), 1))
+        row += 1
+        label("Discount rate (%)", DateRangeHelper.CellFill.Off)
+        amount(3, Math.Round(CDec(trend.Width) * 100, 2)) : amount(4, Math.Round(CDec(trend.Height) * 100, 2))
+        row += 2
+
+        ' Maturity analysis of the payments after the year end, with their principal and interest.
+        Dim maturity As DateRangeHelper.SampleStatistics = page.BuildSummary()
+        label("Maturity analysis", DateRangeHelper.CellFill.On)
+        heading(3, "Finance") : heading(4, "Principal") : heading(5, "Interest")
+        heading(6, "Operating") : heading(7, "Principal") : heading(8, "Interest")
+        DateRangeHelper.UnderlineRange(3, 8, row, False)
+        row += 1
+        For index As Integer = 0 To 5
+            ' Slot 5 of each list, and every slot after it, is past the fifth year.
+            Dim later As Integer = If(index = 5, Integer.MaxValue, 1)
+            label(If(index = 5, "Thereafter", CStr(year + 1 + index)), DateRangeHelper.CellFill.Off)
+            amount(3, maturity.Values(index))
+            amount(4, maturity.Deviations.Skip(index).Take(later).Sum())
+            amount(5, maturity.Ranks.Skip(index).Take(later).Sum())
+            amount(6, maturity.Weights(index))
+            amount(7, maturity.Scores.Skip(index).Take(later).Sum())
+            amount(8, maturity.Samples.Skip(index).Take(later).Sum())
+            row += 1
+        Next
+        DateRangeHelper.UnderlineRange(3, 8, row - 1, False)
+        label("Total payments", DateRangeHelper.CellFill.On)
+        amount(3, maturity.Values.Sum()) : amount(4, maturity.Deviations.Sum()) : amount(5, maturity.Ranks.Sum())
+        amount(6, maturity.Weights.Sum()) : amount(7, maturity.Scores.Sum()) : amount(8, maturity.Samples.Sum())
+        row += 1
+        label("Less interest", DateRangeHelper.CellFill.Off) : amount(3, maturity.Sum) : amount(6, maturity.Average)
+        DateRangeHelper.UnderlineRange(3, 3, row, False) : DateRangeHelper.UnderlineRange(6, 6, row, False)
+        row += 1
+        label("Present value", DateRangeHelper.CellFill.On)
+        amount(3, maturity.Values.Sum() - maturity.Sum) : amount(6, maturity.Weights.Sum() - maturity.Average)
+        DateRangeHelper.UnderlineRange(3, 3, row, True) : DateRangeHelper.UnderlineRange(6, 6, row, True)
+        row += 2
+
+        ' Present value of every lease at its commencement, by category.
+        Dim commencement As ScheduleModule.AmountTotals = page.TotalByCategory()
+        label("Present value at commencement", DateRangeHelper.CellFill.On)
+        amount(3, commencement.Low) : amount(6, commencement.High)
+
+        ' The picture box is 8 cells wide and row + 1 rows tall, centred in its panel like the
+        ' schedule boxes.
+        If DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single Then
+            Dim boxSize As New Size(CInt(DateRangeHelper.CellSize.Width * 8), CInt(DateRangeHelper.CellSize.Height * (row + 1)))
+            If pbDisclosures.Size <> boxSize Then pbDisclosures.Size = boxSize
+            If pbDisclosures.Width + 24 > pnlDisclosures.ClientSize.Width Then
+                If pbDisclosures.Left > 12 Then pbDisclosures.Left = 12
+            Else
+                pbDisclosures.Left = CInt((pnlDisclosures.ClientSize.Width - pbDisclosures.Width) / 2)
+            End If
+        End If
+    End Sub
+
+End Class
+End Namespace

@@ -1,0 +1,108 @@
+''' <summary>
+''' The schedule engine every job rests on, checked against figures worked out by hand for a
+''' finance lease from 31 Jan to 30 Apr 2024 at 12% (1% a month) with payments of 1010 on each
+''' month end from February to April.
+''' </summary>
+Public Class ScheduleEngineTests
+
+    Public Sub New()
+        NewPortfolio()
+        AddWorkedLease()
+    End Sub
+
+    <Fact>
+    Public Sub ProcessSchedules_DiscountsPaymentsAndBooksEachMonth()
+        Dim lease = TestSupport.Lease(0)
+        ' 1010 / 1.01 = 1000.00; (1000 + 1010) / 1.01 = 1990.10; (1990.10 + 1010) / 1.01 = 2970.40.
+        Assert.Equal(2970.4D, lease.Threshold)
+        Assert.Equal(3030D, lease.MaxAmount)
+        Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#}, lease.Entries2.Select(Function(e) e.Date).ToArray())
+        ' Interest: 2970.40 x 1% = 29.70, then 1990.10 x 1% = 19.90, then 10.00.
+        Assert.Equal({0D, 29.7D, 19.9D, 10D}, lease.Entries2.Select(Function(e) e.Debit).ToArray())
+
+        Dim opening = lease.Entries2(0).Totals
+        Assert.Equal(2970.4D, opening.NetReserve)           ' right-of-use asset
+        Assert.Equal(-2970.4D, opening.DiscountReserve)     ' lease liability
+
+        ' February: payment 1010 = interest 29.70 + principal 980.30; amortisation is the monthly
+        ' share of 2970.40 over 1/31 + 2 + 1 months, 979.60.
+        Dim february = lease.Entries2(1).Totals
+        Assert.Equal(-1010D, february.Gross)
+        Assert.Equal(980.3D, february.Discount)
+        Assert.Equal(29.7D, february.Penalty)
+        Assert.Equal(979.6D, february.Interest)
+        Assert.Equal(-979.6D, february.TaxReserve)
+        Assert.Equal(-1990.1D, february.DiscountReserve)
+        Assert.Equal(24 + 128, february.Count)
+
+        ' April closes the lease: the liability is paid off, and the 31.60 the start month's share
+        ' left on the asset is written off.
+        Dim april = lease.Entries2(3).Totals
+        Assert.Equal(0D, april.DiscountReserve)
+        Assert.Equal(0D, april.NetReserve)
+        Assert.Equal(31.6D, april.Outstanding)
+        Assert.Equal(31.6D, april.OutstandingReserve)
+        Assert.Equal(59.6D, april.PenaltyReserve)
+    End Sub
+
+    <Fact>
+    Public Sub ProcessSchedules_TerminationProratesToTheMarkerAndBooksTheGainOrLoss()
+        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim lease = page.Accounts(0)
+        lease.IsFrozen = True
+        lease.ReportDate = #3/15/2024#
+        lease.OpeningBalance = 500D
+        page.Accounts(0) = lease
+        page.ProcessSchedules(0)
+        lease = TestSupport.Lease(0)
+
+        ' The schedule stops at the marker.
+        Assert.Equal(#3/15/2024#, lease.Entries2.Last().Date)
+        Assert.Equal(3, lease.Entries2.Count)
+        Dim marker = lease.Entries2.Last().Totals
+        ' 16 of the 32 days from 29 Feb to 31 Mar: interest 19.90 / 2 = 9.95, amortisation
+        ' 979.60 / 2 = 489.80.
+        Assert.Equal(9.95D, marker.Penalty)
+        Assert.Equal(489.8D, marker.Interest)
+        ' Loss = consideration 500 + asset (2970.40 - 1469.40) - liability (1990.10 + 9.95) = 0.95.
+        Assert.Equal(0.95D, lease.MinAmount)
+        Assert.Equal(0.95D, marker.OutstandingReserve)
+    End Sub
+
+    <Fact>
+    Public Sub MergeSections_AddsTheLeasesDateByDate()
+        AddLease(ScheduleModule.AccountCategory.Operating, #2/29/2024#, #5/31/2024#, 0.12D, #3/31/2024#, 3, 1010D)
+        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        page.MergeSections()
+        Dim section = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Section
+        Dim first = TestSupport.Lease(0), second = TestSupport.Lease(1)
+
+        Assert.Equal(#1/31/2024#, section.StartDate)
+        Assert.Equal(#5/31/2024#, section.EndDate)
+        Assert.Equal(first.Threshold + second.Threshold, section.Threshold)
+        ' One entry per date, in order.
+        Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#, #5/31/2024#}, section.Entries2.Select(Function(e) e.Date).ToArray())
+        ' March carries both leases' payments.
+        Assert.Equal(-2020D, section.Entries2(2).Totals.Gross)
+        ' The balances run over the whole schedule.
+        Dim allEntries = first.Entries2.Concat(second.Entries2)
+        Assert.Equal(allEntries.Sum(Function(e) e.Totals.Discount), section.Entries2.Last().Totals.DiscountReserve)
+        Assert.Equal(allEntries.Where(Function(e) e.Date <= #2/29/2024#).Sum(Function(e) e.Totals.Net), section.Entries2(1).Totals.NetReserve)
+    End Sub
+
+    <Fact>
+    Public Sub DateRules()
+        ' One month on, clamped to the target month, with -1 taking the start's own day and 0
+        ' the month end.
+        Assert.Equal(#2/29/2024#, ScheduleModule.AddMonthsClamped(#1/31/2024#, 31))
+        Assert.Equal(#3/31/2023#, ScheduleModule.AddMonthsClamped(#2/28/2023#, -1))
+        Assert.Equal(#3/28/2024#, ScheduleModule.AddMonthsClamped(#2/28/2024#, -1))
+        Assert.Equal(#1/15/2025#, ScheduleModule.AddMonthsClamped(#12/15/2024#, 15))
+        Assert.Equal(#2/28/2025#, ScheduleModule.AddYearsClamped(#2/29/2024#, -1))
+        Assert.Equal(#2/29/2028#, ScheduleModule.AddYearsClamped(#2/28/2027#, 0))
+        ' Months after the year-end month belong to the next fiscal year.
+        Assert.Equal(2024, ScheduleModule.GetFiscalYear(#6/30/2024#, 6))
+        Assert.Equal(2025, ScheduleModule.GetFiscalYear(#7/1/2024#, 6))
+    End Sub
+
+End Class

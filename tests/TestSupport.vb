@@ -1,0 +1,50 @@
+' The program keeps its portfolios in shared module state, so tests run one at a time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Builds portfolios and leases the way the program's own New buttons do.
+''' </summary>
+Friend Module TestSupport
+
+    ''' <summary>Closes every portfolio and opens one new, empty one.</summary>
+    Friend Function NewPortfolio() As ScheduleModule.ExportBatch
+        For Each page In ScheduleModule.Pages
+            If page.FileHandle IsNot Nothing Then page.FileHandle.Dispose()
+        Next
+        ScheduleModule.Pages.Clear()
+        If My.MySettings.Default.LastFileOpenFolder = "" Then My.MySettings.Default.LastFileOpenFolder = Path.GetTempPath()
+        ScheduleModule.AddPage()
+        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+    End Function
+
+    ''' <summary>
+    ''' Adds a lease through AddEntry, then sets its dates, rate and one payment line.
+    ''' </summary>
+    Friend Sub AddLease(category As ScheduleModule.AccountCategory, startDate As Date, endDate As Date, rate As Decimal,
+                        firstPayment As Date, repeats As Integer, amount As Decimal)
+        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        page.AddEntry()
+        page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim lease = page.Accounts.Last()
+        lease.Schedule = category
+        lease.StartDate = startDate
+        lease.EndDate = endDate
+        lease.LastPosted = endDate
+        lease.ClosingBalance = rate
+        lease.Entries(0) = New ScheduleModule.EntryLine With {.Date = firstPayment, .Repeats = repeats, .Amount = amount, .Frequency = ScheduleModule.Frequency.Monthly}
+        page.Accounts(page.Accounts.Count - 1) = lease
+        page.ProcessSchedules(page.Accounts.Count - 1)
+    End Sub
+
+    Friend Function Lease(index As Integer) As ScheduleModule.LedgerAccount
+        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(index)
+    End Function
+
+    ''' <summary>
+    ''' The worked lease: finance, 31 Jan to 30 Apr 2024 at 12%, three month-end payments of 1010.
+    ''' </summary>
+    Friend Sub AddWorkedLease()
+        AddLease(ScheduleModule.AccountCategory.Finance, #1/31/2024#, #4/30/2024#, 0.12D, #2/29/2024#, 3, 1010D)
+    End Sub
+
+End Module
