@@ -48,3 +48,19 @@ Friend Module TestSupport
     End Sub
 
 End Module
+
+''' <summary>
+''' Runs a form's own event handler, as a click or a load would.
+''' </summary>
+Friend Module Handlers
+
+    Friend Sub Raise(target As Object, handler As String, Optional args As EventArgs = Nothing)
+        Dim method = target.GetType().GetMethod(handler, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public)
+        Try
+            method.Invoke(target, {Nothing, If(args, EventArgs.Empty)})
+        Catch ex As Reflection.TargetInvocationException
+            Throw ex.InnerException
+        End Try
+    End Sub
+
+End Module

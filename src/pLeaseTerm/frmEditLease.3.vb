@@ -22,7 +22,7 @@ Partial Public Class frmEditLease
                 cmbLeaseType.Enabled = False
         End Select
 
-        txtDiscountRate.Text = lease_item.ClosingBalance.ToString("0.0") & "%"
+        txtDiscountRate.Text = (lease_item.ClosingBalance * 100).ToString("0.0###") & "%"
 
         ' Any other category leaves the combo on its previous selection.
         Select Case lease_item.Schedule
@@ -94,15 +94,15 @@ Partial Public Class frmEditLease
         txtLeaseTermMonths.Text = ymd.Months
         txtLeaseTermDays.Text = ymd.Days
 
-        lblTotalPaymentsAmount.Text = lease_item.MaxAmount.ToString("0.00") & "%"
-        lblDiscountedValueAmount.Text = lease_item.Threshold.ToString("0.00") & "%"
+        lblTotalPaymentsAmount.Text = lease_item.MaxAmount.ToString("0.00")
+        lblDiscountedValueAmount.Text = lease_item.Threshold.ToString("0.00")
 
-        cmbAssetClass.Text = "%" & lease_item.Label
+        cmbAssetClass.Text = lease_item.Label
 
         If lease_item.Grouping = ScheduleModule.AccrualPeriod.Yearly Then
             cmbCompoundingPeriod.Text = "Annually"
         Else
-            cmbCompoundingPeriod.Text = "Semiannually"
+            cmbCompoundingPeriod.Text = "Monthly"
         End If
 
         ' This reads the same page as lease above.
@@ -238,10 +238,10 @@ Partial Public Class frmEditLease
                     .TypeLabel.Text = "Annually"
                 Else
                     Dim i As Integer
-                    i = .TypeComboBox.Items.Add("Even")
+                    i = .TypeComboBox.Items.Add("Daily")
+                    i = .TypeComboBox.Items.Add("Weekly")
+                    .TypeComboBox.Items.Add("Fortnightly")
                     i = .TypeComboBox.Items.Add("Monthly")
-                    .TypeComboBox.Items.Add("Quarterly")
-                    i = .TypeComboBox.Items.Add("Semiannually")
                     i = .TypeComboBox.Items.Add(StringTable.ReadString(5549))
                     .TypeComboBox.Items.Add("Annually")
                     ' The item order above must match the numbering of Frequency; an index outside

@@ -70,8 +70,13 @@ Namespace SpreadsheetLight
             Return True
         End Function
 
+        ''' <summary>Writes text; text that starts with "=" is a formula.</summary>
         Public Function SetCellValue(row As Integer, column As Integer, text As String) As Boolean
-            _sheet.Cell(row, column).SetValue(text)
+            If text.StartsWith("=") Then
+                _sheet.Cell(row, column).FormulaA1 = text
+            Else
+                _sheet.Cell(row, column).SetValue(text)
+            End If
             Return True
         End Function
 
