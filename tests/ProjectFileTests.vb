@@ -1,0 +1,138 @@
+''' <summary>
+''' The portfolio file: what Save writes is what Open reads back, and the version 1 layout still
+''' opens. Then the page and lease rules the main window rests on.
+''' </summary>
+Public Class ProjectFileTests
+    Implements IDisposable
+
+    Private ReadOnly _file As String = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".lpf")
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        NewPortfolio()
+        File.Delete(_file)
+    End Sub
+
+    <Fact>
+    Public Sub SaveThenOpen_GivesBackThePortfolio()
+        NewPortfolio()
+        AddWorkedLease()
+        AddLease(ScheduleModule.AccountCategory.Operating, #2/15/2024#, #5/14/2024#, 0.08D, #2/15/2024#, 3, 1000D)
+        Dim page = ScheduleModule.Pages(0)
+        Dim lease = page.Accounts(1)
+        lease.IsFrozen = True
+        lease.ReportDate = #3/20/2024#
+        lease.OpeningBalance = 250D
+        lease.IsOpen = False
+        lease.LastPosted = #12/31/2025#
+        lease.Grouping = ScheduleModule.AccrualPeriod.Yearly
+        lease.Label = "Vehicles"
+        lease.Entries.Add(New ScheduleModule.EntryLine With {.Date = #6/1/2024#, .Amount = 50D, .Repeats = 4, .Frequency = ScheduleModule.Frequency.Weekly})
+        page.Accounts(1) = lease
+        page.Name = "Saved"
+        page.Year = 2025
+        page.FiscalYearStartMonth = 6
+        page.Frequency = ScheduleModule.Frequency2.On
+        page.StartRule = ScheduleModule.AdjustmentRule.Monthly
+        page.EndRule = ScheduleModule.AdjustmentRule.Yearly
+        page.ProcessSchedules(-1)
+        ScheduleModule.Pages(0) = page
+
+        Assert.True(ProjectFile.Save(page, _file))
+        ' The saved file stays held, and a second save reuses the handle.
+        Assert.True(page.IsDirty)
+        Assert.True(ProjectFile.Save(page, _file))
+        page.FileHandle.Dispose()
+
+        ProjectFile.Open(_file)
+        Assert.Equal(1, ScheduleModule.CurrentIndex)
+        ' Opening computes the schedules, as the main window does.
+        My.MyProject.Forms.MainForm.SelectLease(-1, False)
+        Dim opened = ScheduleModule.Pages(1)
+        Assert.Equal({"Saved", "2025", "6", "On", "Monthly", "Yearly"}, {opened.Name, CStr(opened.Year), CStr(opened.FiscalYearStartMonth), opened.Frequency.ToString(), opened.StartRule.ToString(), opened.EndRule.ToString()})
+        Assert.Equal(Path.GetFileNameWithoutExtension(_file), opened.BaseName)
+        Assert.Equal(2, opened.Accounts.Count)
+        For index As Integer = 0 To 1
+            Assert.True(ScheduleModule.AreEntriesEqual(page.Accounts(index), opened.Accounts(index)))
+        Next
+        opened.FileHandle.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub Open_ReadsTheVersionOneLayout()
+        Using memory As New MemoryStream(), writer As New BinaryWriter(memory)
+            writer.Write(1.0F)
+            writer.Write(0)                         ' selected lease
+            writer.Write("Old")
+            writer.Write(1)                         ' one lease
+            writer.Write("Lease A")
+            writer.Write(#1/31/2024#.Ticks)
+            writer.Write(#4/30/2024#.Ticks)
+            writer.Write(1)                         ' one payment line
+            writer.Write(#2/29/2024#.Ticks)
+            writer.Write(1010D)
+            writer.Write(3)
+            writer.Write(CInt(ScheduleModule.Frequency.Monthly))
+            writer.Write(3030D)                     ' total payments
+            writer.Write(0.12D)                     ' rate
+            writer.Write(2970.4D)                   ' present value
+            writer.Write("Buildings")
+            writer.Write(True)                      ' yearly grouping
+            writer.Write(CInt(ScheduleModule.AccountCategory.Operating))
+            writer.Write(2024)
+            writer.Write(3)
+            writer.Write(True)                      ' frequency On
+            writer.Write("Elsewhere")
+            writer.Write("/nowhere")
+            writer.Write("/nowhere/Elsewhere.lpf")
+            writer.Flush()
+            Using target = File.Create(_file), compressor As New Compression.DeflateStream(target, Compression.CompressionMode.Compress)
+                compressor.Write(memory.ToArray(), 0, CInt(memory.Length))
+            End Using
+        End Using
+        NewPortfolio()
+        ProjectFile.Open(_file)
+        Dim opened = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Assert.Equal("Old", opened.Name)
+        Assert.Equal(ScheduleModule.Frequency2.On, opened.Frequency)
+        Assert.Equal(3, opened.FiscalYearStartMonth)
+        ' The stored paths give way to where the file was opened from.
+        Assert.Equal(_file, opened.FilePath)
+        Dim lease = opened.Accounts.Single()
+        Assert.Equal({"Lease A", "Buildings", "Yearly", "Operating"}, {lease.Code, lease.Label, lease.Grouping.ToString(), lease.Schedule.ToString()})
+        Assert.True(lease.IsOpen)
+        Assert.Equal(#4/30/2024#, lease.LastPosted)
+        Assert.Equal(1010D, lease.Entries.Single().Amount)
+        opened.FileHandle.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub PageAndLeaseRules()
+        NewPortfolio()
+        ' Names stay unique even where the hidden base names read as empty text.
+        ScheduleModule.AddPage()
+        ScheduleModule.AddPage()
+        Assert.Equal(3, ScheduleModule.Pages.Select(Function(p) p.Name).Distinct().Count())
+        AddWorkedLease()
+        AddWorkedLease()
+        AddWorkedLease()
+        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Assert.Equal(3, page.Accounts.Select(Function(a) a.Code).Distinct().Count())
+
+        ' Lines in another order are another schedule.
+        Dim reordered = ScheduleModule.CloneEntry(page.Accounts(0))
+        Assert.True(ScheduleModule.AreEntriesEqual(page.Accounts(0), reordered))
+        reordered.Entries.Insert(0, New ScheduleModule.EntryLine With {.Date = #1/31/2024#, .Amount = 5D, .Repeats = 1})
+        page.Accounts(0).Entries.Add(reordered.Entries(0))
+        reordered.Entries.RemoveAt(reordered.Entries.Count - 1)
+        Assert.False(ScheduleModule.AreEntriesEqual(page.Accounts(0), reordered))
+
+        ' Removing a lease moves the selection only when it would point past the end.
+        Assert.Equal(2, ScheduleModule.GetCurrentEntryIndex())
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex).RemoveEntryAt(0)
+        Assert.Equal(1, ScheduleModule.GetCurrentEntryIndex())
+        ScheduleModule.SetCurrentEntryIndex(0)
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex).RemoveEntryAt(1)
+        Assert.Equal(0, ScheduleModule.GetCurrentEntryIndex())
+    End Sub
+
+End Class
