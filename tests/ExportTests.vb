@@ -30,12 +30,19 @@ Public Class ExportTests
     ''' the program named by a hidden string, which is empty here, so that last step throws.
     ''' </summary>
     Private Function Export(leaseLevel As RadioButton) As XLWorkbook
-        Dim dialog = My.MyProject.Forms.frmExportToExcel
-        dialog.cmbDisclosureYear.Items.Clear()
-        dialog.cmbDisclosureYear.Items.Add(2024)
-        dialog.cmbDisclosureYear.SelectedIndex = 0
-        dialog.optConsolidatedDetail.Checked = True
+        ' The main window's year and consolidated level, and the edit dialog's lease level, set
+        ' with the main window's own handlers held off.
+        Dim main = My.MyProject.Forms.MainForm
+        main.SuppressEvents = True
+        main.cmbDisclosureYear.Items.Clear()
+        main.cmbDisclosureYear.Items.Add(2024)
+        main.cmbDisclosureYear.SelectedIndex = 0
+        main.rbtCombinedDetail.Checked = True
         leaseLevel.Checked = True
+        Dim dialog = My.MyProject.Forms.frmExportToExcel
+        Raise(dialog, "frmExportToExcel_Load")
+        Assert.Equal("2024", dialog.cmbDisclosureYear.Text)
+        Assert.True(dialog.optConsolidatedDetail.Checked)
         Dim failure = Record.Exception(Sub() Raise(dialog, "btnExport_Click"))
         Assert.IsType(Of InvalidOperationException)(failure)
         Dim saved = Directory.GetFiles(_folder, "*.xlsx").OrderBy(Function(f) File.GetLastWriteTimeUtc(f)).Last()
@@ -48,7 +55,7 @@ Public Class ExportTests
 
     <Fact>
     Public Sub Export_AtDetail_WritesEveryEntryOfEachLease()
-        Using book = Export(My.MyProject.Forms.frmExportToExcel.optLeaseDetail)
+        Using book = Export(My.MyProject.Forms.frmEditLease.rbtLeaseDetail)
             Assert.True(File.Exists(Path.Combine(_folder, "Portfolio.xlsx")))
             ' Sheet1 stays because the sheet to delete is named by a hidden string; the lease
             ' sheets are named by their number alone.
@@ -76,7 +83,7 @@ Public Class ExportTests
         Dim lease = TestSupport.Lease(1)
         Dim monthEnds = lease.Entries2.Select(Function(e) DateRangeHelper.GetEndOfMonth(e.Date)).Distinct().ToList()
         Assert.True(monthEnds.Count < lease.Entries2.Count)
-        Using book = Export(My.MyProject.Forms.frmExportToExcel.optLeaseMonthly)
+        Using book = Export(My.MyProject.Forms.frmEditLease.rbtLeaseMonthly)
             ' The summary lands on the last sheet, so the first lease's sheet is read.
             Dim sheet = book.Worksheet("1")
             Dim first = TestSupport.Lease(0)
@@ -86,7 +93,7 @@ Public Class ExportTests
             Next
             Assert.Equal("2024", Text(sheet, 9 + firstMonths.Count, 1))
         End Using
-        Using book = Export(My.MyProject.Forms.frmExportToExcel.optLeaseAnnually)
+        Using book = Export(My.MyProject.Forms.frmEditLease.rbtLeaseAnnually)
             ' A second export finds the first name taken.
             Assert.True(File.Exists(Path.Combine(_folder, "Portfolio(1).xlsx")))
             Dim sheet = book.Worksheet("1")

@@ -55,6 +55,22 @@ Public Class MainFormTests
     End Sub
 
     <Fact>
+    Public Sub PortfolioMenu_SwitchesPortfoliosAndKeepsItsOwnItems()
+        Raise(_form, "btnNewPortfolio_Click")
+        Assert.Equal(1, ScheduleModule.CurrentIndex)
+        Dim items = _form.menuItemPortfolio.DropDownItems
+        Assert.Contains(_form.menuItemFileExit, items.Cast(Of ToolStripItem)())
+        ' The heading and one item per portfolio follow the menu's own items.
+        Assert.Equal(7 + 1 + 2, items.Count)
+        ' The menu's own items carry the tag CompleteLoad gives them, which the handler skips.
+        _form.menuItemFileNew.Tag = My.Resources.LeaseAccStandardIFRS16
+        Raise(_form, "OnPortfolioMenuItemClick", New ToolStripItemClickedEventArgs(_form.menuItemFileNew))
+        Assert.Equal(1, ScheduleModule.CurrentIndex)
+        Raise(_form, "OnPortfolioMenuItemClick", New ToolStripItemClickedEventArgs(items(8)))
+        Assert.Equal(0, ScheduleModule.CurrentIndex)
+    End Sub
+
+    <Fact>
     Public Sub FileExit_ClosesEveryUnmodifiedPortfolio()
         ScheduleModule.AddPage()
         Assert.Equal(2, ScheduleModule.Pages.Count)
