@@ -76,7 +76,7 @@ Public Class DisclosureTests
         Assert.Equal(29.9D, Figures(sheet, "Maturity analysis", "Less interest")(3))
         Assert.Equal({1000D, 0D, 0D, 1990.1D, 0D, 0D}, Figures(sheet, "Maturity analysis", "Present value"))
 
-        Assert.Equal({2970.4D, 0D, 0D, 2970.4D, 0D, 0D}, Figures(sheet, "Present value at commencement", "Present value at commencement"))
+        Assert.Equal({2970.4D, 0D, 0D, 2970.4D, 0D, 0D}, Figures(sheet, "Value at commencement", "Value at commencement"))
     End Sub
 
     <Fact>

@@ -135,7 +135,7 @@ Partial Public Class MainForm
 
         ' Present value of every lease at its commencement, by category.
         Dim commencement As ScheduleModule.AmountTotals = page.TotalByCategory()
-        label("Present value at commencement", DateRangeHelper.CellFill.On)
+        label("Value at commencement", DateRangeHelper.CellFill.On)
         amount(3, commencement.Low) : amount(6, commencement.High)
 
         ' The picture box is 8 cells wide and row + 1 rows tall, centred in its panel like the

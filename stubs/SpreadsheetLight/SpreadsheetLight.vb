@@ -10,7 +10,6 @@ Namespace SpreadsheetLight
 
     Public Enum SLHorizontalTextAlignmentValues
         General
-        Left
         Center
         Right
     End Enum
