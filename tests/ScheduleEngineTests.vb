@@ -91,6 +91,29 @@ Public Class ScheduleEngineTests
     End Sub
 
     <Fact>
+    Public Sub SortAndMerge_FoldsTheExpandedScheduleBackIntoRuns()
+        Dim line = Function(start As Date, amount As Decimal, repeats As Integer, frequency As ScheduleModule.Frequency) _
+            New ScheduleModule.EntryLine With {.Date = start, .Amount = amount, .Repeats = repeats, .Frequency = frequency}
+        Dim lease As New ScheduleModule.LedgerAccount With {.Entries = New List(Of ScheduleModule.EntryLine) From {
+            line(#4/30/2024#, 1000D, 2, ScheduleModule.Frequency.Monthly),
+            line(#1/31/2024#, 1000D, 3, ScheduleModule.Frequency.Monthly),
+            line(#6/1/2024#, 50D, 3, ScheduleModule.Frequency.Weekly),
+            line(#7/1/2024#, 0D, 9, ScheduleModule.Frequency.Daily)}}
+        ' Month ends stay month ends; zero lines give nothing; the result is in date order.
+        lease.Entries2 = lease.ExpandSchedule()
+        Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#, #5/31/2024#, #6/1/2024#, #6/8/2024#, #6/15/2024#},
+                     lease.Entries2.Select(Function(e) e.Date).ToArray())
+        ' The two monthly lines run on into one.
+        Dim folded = lease.BuildSummaries()
+        Assert.Equal(2, folded.Count)
+        Assert.Equal(line(#1/31/2024#, 1000D, 5, ScheduleModule.Frequency.Monthly), folded(0))
+        Assert.Equal(line(#6/1/2024#, 50D, 3, ScheduleModule.Frequency.Weekly), folded(1))
+        Assert.True(lease.HasSummaryChanges())
+        lease.Entries = folded
+        Assert.False(lease.HasSummaryChanges())
+    End Sub
+
+    <Fact>
     Public Sub DateRules()
         ' One month on, clamped to the target month, with -1 taking the start's own day and 0
         ' the month end.
