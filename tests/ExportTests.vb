@@ -57,9 +57,10 @@ Public Class ExportTests
     Public Sub Export_AtDetail_WritesEveryEntryOfEachLease()
         Using book = Export(My.MyProject.Forms.frmEditLease.rbtLeaseDetail)
             Assert.True(File.Exists(Path.Combine(_folder, "Portfolio.xlsx")))
-            ' Sheet1 stays because the sheet to delete is named by a hidden string; the lease
-            ' sheets are named by their number alone.
-            Assert.Equal({"Sheet1", "0", "1", "2"}, book.Worksheets.Select(Function(s) s.Name).ToArray())
+            ' The summary sheet comes first. Sheet1 stays because the sheet to delete is named by a
+            ' hidden string; the lease sheets are named by their number alone.
+            Assert.Equal({"StringTable 15256", "Sheet1", "0", "1", "2"}, book.Worksheets.Select(Function(s) s.Name).ToArray())
+            Assert.StartsWith("Fiscal year ended", Text(book.Worksheet(1), 2, 1))
             Dim sheet = book.Worksheet("1")
             Dim lease = TestSupport.Lease(0)
             For index As Integer = 0 To lease.Entries2.Count - 1
@@ -84,7 +85,6 @@ Public Class ExportTests
         Dim monthEnds = lease.Entries2.Select(Function(e) DateRangeHelper.GetEndOfMonth(e.Date)).Distinct().ToList()
         Assert.True(monthEnds.Count < lease.Entries2.Count)
         Using book = Export(My.MyProject.Forms.frmEditLease.rbtLeaseMonthly)
-            ' The summary lands on the last sheet, so the first lease's sheet is read.
             Dim sheet = book.Worksheet("1")
             Dim first = TestSupport.Lease(0)
             Dim firstMonths = first.Entries2.Select(Function(e) DateRangeHelper.GetEndOfMonth(e.Date)).Distinct().ToList()

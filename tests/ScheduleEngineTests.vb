@@ -128,4 +128,15 @@ Public Class ScheduleEngineTests
         Assert.Equal(2025, ScheduleModule.GetFiscalYear(#7/1/2024#, 6))
     End Sub
 
+    <Fact>
+    Public Sub DescribePeriod_CountsBothEndsInYearsMonthsAndDays()
+        Dim span = DateRangeHelper.DescribePeriod(#1/15/2024#, #4/20/2026#)
+        Assert.Equal({2, 3, 6}, {span.Years, span.Months, span.Days})
+        ' Twelve months roll into a year; a month-end start steps by month ends.
+        span = DateRangeHelper.DescribePeriod(#1/31/2024#, #1/30/2025#)
+        Assert.Equal({1, 0, 0}, {span.Years, span.Months, span.Days})
+        span = DateRangeHelper.DescribePeriod(#3/5/2024#, #3/7/2024#)
+        Assert.Equal({0, 0, 3}, {span.Years, span.Months, span.Days})
+    End Sub
+
 End Class
