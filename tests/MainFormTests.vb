@@ -1,15 +1,213 @@
 ''' <summary>
 ''' The main window's own handlers, run on My.Forms.MainForm behind its Load handler's expiry
-''' check: the view buttons, the Disclosures view on screen and File > Exit.
+''' check: opening, saving and closing portfolios, the portfolio's settings, the lease list, the
+''' view buttons, the Consolidated and Disclosures views on screen and File > Exit. The steps
+''' behind a message box or a file dialog are left out.
 ''' </summary>
 Public Class MainFormTests
+    Implements IDisposable
 
     Private ReadOnly _form As MainForm = My.MyProject.Forms.MainForm
+    Private ReadOnly _files As New List(Of String)
 
     Public Sub New()
         ' The end of CompleteLoad; the rest of it reads the test host's command line.
         _form.SuppressEvents = False
         NewPortfolio()
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        NewPortfolio()
+        _files.ForEach(Sub(f) File.Delete(f))
+    End Sub
+
+    Private Function NewFile() As String
+        _files.Add(Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".lpf"))
+        Return _files.Last()
+    End Function
+
+    ''' <summary>Saves the current portfolio under a name, as Save As does once its dialog is answered.</summary>
+    Private Function SaveCurrent(name As String) As String
+        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        page.Name = name
+        ' Save As lets go of a file already held before it saves under the new name.
+        If page.IsDirty Then page.FileHandle.Close()
+        page.IsDirty = False
+        Dim saved = NewFile()
+        Assert.True(ProjectFile.Save(page, saved))
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        Return saved
+    End Function
+
+    Private Function Current() As ScheduleModule.ExportBatch
+        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+    End Function
+
+    ''' <summary>Draws the consolidated schedule, as the Consolidated panel's Paint handler does once shown.</summary>
+    Private Sub PaintConsolidated()
+        Using picture As New Bitmap(2000, 2000), canvas = Graphics.FromImage(picture)
+            DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single
+            DateRangeHelper.Options.Canvas = canvas
+            DateRangeHelper.ExportSchedule(Current().Section)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub OpenedFiles_EachIsComputedAndTheLastIsShownWithItsLeasesListed()
+        AddWorkedLease()
+        Dim first = SaveCurrent("First")
+        AddLease(ScheduleModule.AccountCategory.Operating, #2/15/2024#, #5/14/2024#, 0.08D, #2/15/2024#, 3, 1000D)
+        Dim second = SaveCurrent("Second")
+        Dim saved = Current()
+        NewPortfolio()
+        ScheduleModule.Pages.Clear()
+
+        ' As the start opens the files named on its command line, and Open its chosen file.
+        For Each name In {first, second}
+            ProjectFile.Open(name)
+            _form.SelectLease(-1, False)
+        Next
+        RunMethod(_form, "RefreshLayout")
+
+        Assert.Equal(2, ScheduleModule.Pages.Count)
+        Assert.Equal(1, ScheduleModule.CurrentIndex)
+        Assert.Equal("Second", _form.txtPortfolioName.Text)
+        Assert.Contains(second, _form.Text)
+        Assert.Equal(2970.4D, Current().Accounts(0).Threshold)
+        ' One row per lease, its columns filled from the lease.
+        Assert.Equal(2, _form.grdLeases.Rows.Count)
+        For index As Integer = 0 To 1
+            Dim lease = saved.Accounts(index)
+            Dim cells = _form.grdLeases.Rows(index).Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value)).ToArray()
+            Assert.Equal({lease.Code, lease.Label, lease.Schedule.ToString(), lease.ClosingBalance.ToString(), CStr(lease.StartDate), CStr(lease.EndDate),
+                          DateRangeHelper.DescribePeriod(lease.StartDate, lease.EndDate).Description}, cells.Take(7).ToArray())
+        Next
+        For Each page In ScheduleModule.Pages
+            page.FileHandle.Dispose()
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub Save_WritesTheHeldFileAgain()
+        AddWorkedLease()
+        Dim saved = SaveCurrent("Before")
+        _form.txtPortfolioName.Text = "After"
+        Assert.True(Current().IsModified)
+        Raise(_form, "btnSavePortfolio_Click")
+        Assert.False(Current().IsModified)
+        Assert.Equal(saved, Current().FilePath)
+        Current().FileHandle.Dispose()
+        ProjectFile.Open(saved)
+        Assert.Equal("After", Current().Name)
+        Current().FileHandle.Dispose()
+    End Sub
+
+    <Fact>
+    Public Sub Close_AnUnmodifiedPortfolioClosesAndReleasesItsFile()
+        ScheduleModule.AddPage()
+        Dim saved = SaveCurrent("Held")
+        Raise(_form, "btnClosePortfolio_Click")
+        Assert.Equal(1, ScheduleModule.Pages.Count)
+        Assert.Equal(0, ScheduleModule.CurrentIndex)
+        ' Nothing holds the file any more, so it opens for sole use.
+        Using New FileStream(saved, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub PortfolioSettings_MarkItModifiedAndANewYearEndMovesTheYears()
+        AddWorkedLease()
+        RunMethod(_form, "RefreshLayout")
+        _form.txtPortfolioName.Text = "Leases"
+        Assert.Equal("Leases", Current().Name)
+        Assert.True(Current().IsModified)
+
+        ' A year ending in February: March starts a new fiscal year, so the amortisation to
+        ' date restarts there and the years run to 2025.
+        Assert.Equal(1959.2D, TestSupport.Lease(0).Entries2(2).Totals.InterestReserve)
+        Dim page = Current()
+        page.IsModified = False
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        _form.cmbFYEMonth.SelectedIndex = 1
+        Assert.Equal(2, Current().FiscalYearStartMonth)
+        Assert.True(Current().IsModified)
+        Assert.Equal(979.6D, TestSupport.Lease(0).Entries2(2).Totals.InterestReserve)
+        Assert.Equal({2024, 2025}, _form.cmbDisclosureYear.Items.Cast(Of Integer)().ToArray())
+
+        page = Current()
+        page.IsModified = False
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        _form.cmbDisclosureYear.SelectedIndex = 0
+        Assert.Equal(2024, Current().Year)
+        Assert.True(Current().IsModified)
+    End Sub
+
+    <Fact>
+    Public Sub LeaseList_TheSelectionSetsTheButtonsAndCopyAppendsEachSelectedLease()
+        AddWorkedLease()
+        AddLease(ScheduleModule.AccountCategory.Operating, #2/15/2024#, #5/14/2024#, 0.08D, #2/15/2024#, 3, 1000D)
+        RunMethod(_form, "RefreshLayout")
+        Dim buttons = Function() {_form.btnEdit.Enabled, _form.btnCopy.Enabled, _form.btnRemove.Enabled}
+        _form.grdLeases.ClearSelection()
+        Assert.Equal({False, False, False}, buttons())
+        _form.grdLeases.Rows(0).Selected = True
+        Assert.Equal({True, True, True}, buttons())
+        _form.grdLeases.Rows(1).Selected = True
+        Assert.Equal({False, True, True}, buttons())
+
+        Raise(_form, "btnCopy_Click")
+        Dim leases = Current().Accounts
+        Assert.Equal(4, leases.Count)
+        Assert.Equal(4, _form.grdLeases.Rows.Count)
+        ' Each copy has its source's terms and its own computed schedule.
+        For Each copy In leases.Skip(2)
+            Assert.Single(leases.Take(2), Function(source) ScheduleModule.AreEntriesEqual(source, copy))
+            Assert.NotEmpty(copy.Entries2)
+        Next
+        Assert.NotEqual(leases(2).Threshold, leases(3).Threshold)
+    End Sub
+
+    <Fact>
+    Public Sub ViewButtons_SwitchThePanelsAndTheConsolidatedScheduleFollowsItsLevel()
+        AddWorkedLease()
+        AddLease(ScheduleModule.AccountCategory.Operating, #2/15/2024#, #5/14/2024#, 0.08D, #2/15/2024#, 3, 1000D)
+        RunMethod(_form, "RefreshLayout")
+        Raise(_form, "NavButton_Click", sender:=_form.btnConsolidated)
+        Assert.True(MadeVisible(_form.pnlDisplayCombinedAmort))
+        Assert.False(MadeVisible(_form.pnlLeases))
+        Assert.Equal(Color.LightGray, _form.btnConsolidated.BackColor)
+        ' The portfolio is merged, one entry per date.
+        Dim dates = Current().Accounts.SelectMany(Function(a) a.Entries2).Select(Function(e) e.Date).Distinct().OrderBy(Function(d) d)
+        Assert.Equal(dates, Current().Section.Entries2.Select(Function(e) e.Date))
+
+        ' Detail, Monthly, Annually: each level is kept on the portfolio and draws fewer rows.
+        Dim heights As New List(Of Integer)
+        For Each level In {_form.rbtCombinedDetail, _form.rbtCombinedMonthly, _form.rbtCombinedAnnually}
+            level.Checked = True
+            PaintConsolidated()
+            heights.Add(_form.pbCombinedAmort.Height)
+        Next
+        Assert.Equal(ScheduleModule.AdjustmentRule.Yearly, Current().StartRule)
+        Assert.True(heights(0) > heights(1) AndAlso heights(1) > heights(2))
+        ' The hovered row is shaded from its top.
+        Raise(_form, "PbCombinedAmort_MouseMove", New MouseEventArgs(MouseButtons.None, 0, 5, CInt(DateRangeHelper.CellSize.Height * 3.5), 0))
+        Assert.Equal(DateRangeHelper.CellSize.Height * 3, DateRangeHelper.PageIndex)
+        Raise(_form, "PbCombinedAmort_MouseLeave")
+        Assert.Equal(-100, DateRangeHelper.PageIndex)
+
+        Raise(_form, "NavButton_Click", sender:=_form.btnDisclosures)
+        Assert.True(MadeVisible(_form.pnlDisplayDisclosures))
+        Assert.False(MadeVisible(_form.pnlDisplayCombinedAmort))
+        Raise(_form, "NavButton_Click", sender:=_form.btnListOfLeases)
+        Assert.True(MadeVisible(_form.pnlLeases))
+        Assert.False(MadeVisible(_form.pnlDisplayDisclosures))
+
+        ' With no portfolio open the views and view buttons are hidden and its controls disabled.
+        ScheduleModule.Pages.Clear()
+        RunMethod(_form, "RefreshLayout")
+        Assert.False(MadeVisible(_form.pnlLeases))
+        Assert.False(MadeVisible(_form.btnConsolidated))
+        Assert.False(_form.txtPortfolioName.Enabled Or _form.btnSavePortfolio.Enabled Or _form.menuItemFileClose.Enabled)
     End Sub
 
     ''' <summary>Paints the disclosures box onto a bitmap, as its Paint event does.</summary>

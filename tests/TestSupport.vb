@@ -50,17 +50,29 @@ Friend Module TestSupport
 End Module
 
 ''' <summary>
-''' Runs a form's own event handler, as a click or a load would.
+''' Runs a form's own event handler, as a click or a load would, and its other private methods.
 ''' </summary>
 Friend Module Handlers
 
-    Friend Sub Raise(target As Object, handler As String, Optional args As EventArgs = Nothing)
-        Dim method = target.GetType().GetMethod(handler, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public)
+    Friend Sub Raise(target As Object, handler As String, Optional args As EventArgs = Nothing, Optional sender As Object = Nothing)
+        RunMethod(target, handler, sender, If(args, EventArgs.Empty))
+    End Sub
+
+    Friend Function RunMethod(target As Object, name As String, ParamArray arguments() As Object) As Object
+        Dim method = target.GetType().GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public)
         Try
-            method.Invoke(target, {Nothing, If(args, EventArgs.Empty)})
+            Return method.Invoke(target, arguments)
         Catch ex As Reflection.TargetInvocationException
             Throw ex.InnerException
         End Try
-    End Sub
+    End Function
+
+    ''' <summary>
+    ''' Whether the code made a control visible. Control.Visible also asks that the window be
+    ''' shown, and showing it would run its Load handler's expiry check, so Mono's own flag is read.
+    ''' </summary>
+    Friend Function MadeVisible(control As Control) As Boolean
+        Return CBool(GetType(Control).GetField("is_visible", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(control))
+    End Function
 
 End Module

@@ -101,6 +101,10 @@ Partial Class frmEditLease
         Place(Me.Label6, Me.GroupBox1, "Asset class", 10, 55, 95)
         Place(Me.pnlAssetClass, Me.GroupBox1, "", 110, 52, 202)
         Place(Me.cmbAssetClass, Me.pnlAssetClass, "", 1, 1, 200)
+        ' The asset classes are the rows the disclosures match each lease's label against.
+        For Each id As Integer In {16670, 16679, 16698, 16743, 16762, 16779, 8842, 16118}
+            Me.cmbAssetClass.Items.Add(Accounting.StringTable.ReadString(id))
+        Next
         Place(Me.lblLeaseType, Me.GroupBox1, "Lease type", 10, 85, 95)
         Place(Me.pnlLeaseType, Me.GroupBox1, "", 110, 82, 122)
         Place(Me.cmbLeaseType, Me.pnlLeaseType, "", 1, 1, 120)
