@@ -45,12 +45,7 @@ Public Class EditLeaseTests
 
     ''' <summary>Paints the schedule box onto a bitmap, as its Paint event does.</summary>
     Private Function PaintSchedule() As Bitmap
-        Dim picture As New Bitmap(2000, 2000)
-        Using canvas = Graphics.FromImage(picture)
-            canvas.Clear(Color.White)
-            Raise(_dialog, "PaintAmortChart", New PaintEventArgs(canvas, New Rectangle(0, 0, 2000, 2000)))
-        End Using
-        Return picture
+        Return PaintToBitmap(_dialog, "PaintAmortChart", 2000)
     End Function
 
     Private Sub EditWorkedLease()

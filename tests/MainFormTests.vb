@@ -212,12 +212,7 @@ Public Class MainFormTests
 
     ''' <summary>Paints the disclosures box onto a bitmap, as its Paint event does.</summary>
     Private Function PaintDisclosures() As Bitmap
-        Dim picture As New Bitmap(1600, 1600)
-        Using canvas = Graphics.FromImage(picture)
-            canvas.Clear(Color.White)
-            Raise(_form, "OnHeaderPaint", New PaintEventArgs(canvas, New Rectangle(0, 0, 1600, 1600)))
-        End Using
-        Return picture
+        Return PaintToBitmap(_form, "OnHeaderPaint", 1600)
     End Function
 
     <Fact>

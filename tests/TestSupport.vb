@@ -58,6 +58,16 @@ Friend Module Handlers
         RunMethod(target, handler, sender, If(args, EventArgs.Empty))
     End Sub
 
+    ''' <summary>Runs a form's Paint handler onto a white square bitmap, as its Paint event would.</summary>
+    Friend Function PaintToBitmap(target As Object, handler As String, size As Integer) As Bitmap
+        Dim picture As New Bitmap(size, size)
+        Using canvas = Graphics.FromImage(picture)
+            canvas.Clear(Color.White)
+            Raise(target, handler, New PaintEventArgs(canvas, New Rectangle(0, 0, size, size)))
+        End Using
+        Return picture
+    End Function
+
     Friend Function RunMethod(target As Object, name As String, ParamArray arguments() As Object) As Object
         Dim method = target.GetType().GetMethod(name, Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public)
         Try
