@@ -41,7 +41,16 @@ Public Class ProjectFileTests
         ' The saved file stays held, and a second save reuses the handle.
         Assert.True(page.IsDirty)
         Assert.True(ProjectFile.Save(page, _file))
+        ' Saved under another name, the data goes there and the old file is let go.
+        Dim other = Path.ChangeExtension(_file, ".2.lpf")
+        Assert.True(ProjectFile.Save(page, other))
+        Assert.Equal(other, page.FilePath)
+        Assert.Equal(other, page.FileHandle.Name)
+        Using New FileStream(_file, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
+        End Using
         page.FileHandle.Dispose()
+        File.Delete(_file)
+        File.Move(other, _file)
 
         ProjectFile.Open(_file)
         Assert.Equal(1, ScheduleModule.CurrentIndex)
@@ -103,6 +112,16 @@ Public Class ProjectFileTests
         Assert.Equal(#4/30/2024#, lease.LastPosted)
         Assert.Equal(1010D, lease.Entries.Single().Amount)
         opened.FileHandle.Dispose()
+
+        ' A version this program does not know is refused, not read as an empty portfolio.
+        Using memory As New MemoryStream(), writer As New BinaryWriter(memory)
+            writer.Write(3.0F)
+            writer.Write("Later")
+            writer.Flush()
+            memory.Position = 0
+            GetType(ProjectFile).GetField("reader", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, New BinaryReader(memory))
+            Assert.Throws(Of InvalidDataException)(Function() ProjectFile.TransferState(Nothing))
+        End Using
     End Sub
 
     <Fact>

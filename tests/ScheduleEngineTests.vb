@@ -88,6 +88,9 @@ Public Class ScheduleEngineTests
         Dim allEntries = first.Entries2.Concat(second.Entries2)
         Assert.Equal(allEntries.Sum(Function(e) e.Totals.Discount), section.Entries2.Last().Totals.DiscountReserve)
         Assert.Equal(allEntries.Where(Function(e) e.Date <= #2/29/2024#).Sum(Function(e) e.Totals.Net), section.Entries2(1).Totals.NetReserve)
+        ' Merging again starts over.
+        page.MergeSections()
+        Assert.Equal(first.Threshold + second.Threshold, ScheduleModule.Pages(ScheduleModule.CurrentIndex).Section.Threshold)
     End Sub
 
     <Fact>

@@ -108,6 +108,7 @@ Partial Module DateRangeHelper
                 End Select
 
                 Options.Canvas.DrawString(text, fnt, Brushes.Black, rect, strfrmt)
+                strfrmt.Dispose()
 
             Case OutputMode.Double
 
@@ -257,8 +258,8 @@ Partial Module DateRangeHelper
             Case OutputMode.Single
                 If rightOnly Then
                     Dim p1, p2 As PointF
-                    p1.X = (CellSize.Width * (colFrom)) - 1
-                    p1.Y = (CellSize.Height * (rowFrom)) - 1
+                    p1.X = (CellSize.Width * (colTo)) - 1
+                    p1.Y = CellSize.Height * (rowFrom - 1)
                     p2.X = p1.X
                     p2.Y = (CellSize.Height * (rowTo))
                     Options.Canvas.DrawLine(Pens.Black, p1, p2)

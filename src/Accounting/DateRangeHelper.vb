@@ -60,6 +60,7 @@ Partial Module DateRangeHelper
             Else
                 CellSize = Options.Canvas.MeasureString(clAccount.Threshold.ToString(StringTable.ReadString(7423)) + StringTable.ReadString(7440), BaseFont, 10000, cStringFormat)
             End If
+            cStringFormat.Dispose()
         End If
 
         ' cNumFields1 is the next free row, and every write below uses it. On screen the start is

@@ -58,6 +58,7 @@ Module ProjectFile
 
                 'open file stream
                 Try
+                    If batch.IsDirty AndAlso filePath <> batch.FilePath Then batch.FileHandle.Close() : batch.IsDirty = False
                     If batch.IsDirty = False Then                 'file may already be open, do not open it again
                         ' FileShare.None keeps the file locked for as long as the batch holds this
                         ' handle. OpenOrCreate lets a save to a new path create the file.
@@ -322,6 +323,9 @@ Module ProjectFile
 
                     batch.StartRule = CType(reader.ReadInt32, ScheduleModule.AdjustmentRule)
                     batch.EndRule = CType(reader.ReadInt32, ScheduleModule.AdjustmentRule)
+
+                Case Else
+                    Throw New IO.InvalidDataException()
 
             End Select
 

@@ -57,7 +57,7 @@ Namespace Accounting
 
                         Dim priorDate As Date
 
-                        ' priorDate starts one period (a year or a month) before StartDate. When
+                        ' priorDate starts one period (a year or a month) after StartDate. When
                         ' that lands on the 1st, it moves back one more day to the end of the
                         ' preceding month.
                         If .Grouping = AccrualPeriod.Yearly Then
@@ -380,8 +380,8 @@ Namespace Accounting
                         Dim totalMonths As Single = firstMonthFraction + fullMonths + lastMonthFraction
                         ' monthlyBase spreads the base rent total, and monthlyMax the scheduled
                         ' amounts, evenly over the fractional month count.
-                        Dim monthlyBase As Decimal = Math.Round(System.Convert.ToSingle(baseRentTotal) / totalMonths, 2)
-                        Dim monthlyMax As Decimal = Math.Round(System.Convert.ToSingle(.MaxAmount) / totalMonths, 2)
+                        Dim monthlyBase As Decimal = Math.Round(baseRentTotal / CDec(totalMonths), 2)
+                        Dim monthlyMax As Decimal = Math.Round(.MaxAmount / CDec(totalMonths), 2)
                         Dim maxAllocated As Decimal = 0
                         Dim feeTotal As Decimal = 0
                         Dim baseRemaining As Decimal = baseRentTotal
@@ -403,7 +403,7 @@ Namespace Accounting
                                     'in termn
                                     If entry.Date.Month = termStart.Month And entry.Date.Year = termStart.Year Then
                                         'base month
-                                        Dim monthShare As Decimal = Math.Round(System.Convert.ToSingle(monthlyMax) * firstMonthFraction, 2)
+                                        Dim monthShare As Decimal = Math.Round(monthlyMax * CDec(firstMonthFraction), 2)
                                         ' The start month gets only its fraction of the monthly
                                         ' share. Finance accounts take the fee straight from
                                         ' monthlyBase. Other accounts take the share less the
@@ -411,7 +411,7 @@ Namespace Accounting
                                         maxAllocated = maxAllocated + monthShare
                                         maxRemaining = maxRemaining - monthShare
                                         If .Schedule = AccountCategory.Finance Then
-                                            entry.Fee = Math.Round(System.Convert.ToSingle(monthlyBase) * firstMonthFraction, 2)
+                                            entry.Fee = Math.Round(monthlyBase * CDec(firstMonthFraction), 2)
                                             feeTotal += entry.Fee
                                             baseRemaining -= entry.Fee
                                         Else

@@ -23,6 +23,7 @@ Partial Module ScheduleModule
             e.StartDate = Date.MaxValue
             e.EndDate = #12:00:00 AM#
             e.LastPosted = #12:00:00 AM#
+            e.Threshold = 0
             Dim netTotal As Decimal
             Dim taxTotal As Decimal
             Dim discountTotal As Decimal

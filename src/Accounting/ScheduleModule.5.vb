@@ -85,6 +85,7 @@ Partial Module ScheduleModule
                 Dim t5 As Integer
 
                 t5 = 0
+                t2 = t1(0)
 
                 For t4 As Integer = 0 To t1.Count - 1
 
