@@ -162,10 +162,23 @@ Public Class EditLeaseTests
         Raise(_dialog, "UpdateUsefulLifeEndDate")
         Assert.Equal(#1/30/2029#, Current().LastPosted)
         Assert.Equal({"5", "0", "0"}, {_dialog.txtUsefulLifeYears.Text, _dialog.txtUsefulLifeMonths.Text, _dialog.txtUsefulLifeDays.Text})
+        ' Under a year, the days count and the end is still the day before.
+        _dialog.txtUsefulLifeYears.Text = "0"
+        _dialog.txtUsefulLifeMonths.Text = "6"
+        _dialog.txtUsefulLifeDays.Text = "10"
+        Raise(_dialog, "UpdateUsefulLifeEndDate")
+        Assert.Equal(#8/9/2024#, Current().LastPosted)
 
         _dialog.chkEqualToLeaseTerm.Checked = True
         Assert.Equal(#4/30/2024#, Current().LastPosted)
         Assert.False(_dialog.txtUsefulLifeYears.Enabled)
+        ' The same dialog loaded with a lease of its own useful life clears the box.
+        Dim lease = Current()
+        lease.IsOpen = False
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = lease
+        _dialog.RefreshView(False)
+        Assert.False(_dialog.chkEqualToLeaseTerm.Checked)
+        Assert.True(_dialog.txtUsefulLifeYears.Enabled)
     End Sub
 
     <Fact>
@@ -193,6 +206,12 @@ Public Class EditLeaseTests
         Assert.False(Current().IsFrozen)
         Assert.Equal(#4/30/2024#, Current().Entries2.Last().Date)
         Assert.Equal("", _dialog.lblGainLossAmount.Text)
+
+        ' A term of one day holds no date strictly inside it: the date is moved once, not forever.
+        _dialog.dtpLeaseEndDate.Value = #2/1/2024#
+        _dialog.chkTerminateLease.Checked = True
+        _dialog.dtpTerminationDate.Value = #6/1/2024#
+        Assert.Equal(#1/31/2024#, Current().ReportDate)
     End Sub
 
     <Fact>

@@ -158,6 +158,7 @@ Public Class MainFormTests
         Raise(_form, "btnCopy_Click")
         Dim leases = Current().Accounts
         Assert.Equal(4, leases.Count)
+        Assert.True(Current().IsModified)
         Assert.Equal(4, _form.grdLeases.Rows.Count)
         ' Each copy has its source's terms and its own computed schedule.
         For Each copy In leases.Skip(2)

@@ -350,22 +350,25 @@ Partial Public Class MainForm
                 If ProjectFile.Save(leasePortfolio, frmFileSave.FileName) Then
                     leasePortfolio.IsModified = False
                     ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = leasePortfolio
+                Else
+                    DlgResult = DialogResult.Cancel
                 End If
                 RefreshLayout()
                 My.Settings.LastFileOpenFolder = leasePortfolio.FolderPath
 
             End If
-            ' A Cancel from the dialog reaches ClosePortfolio, which then keeps the portfolio
-            ' open. IsModified stays set when ProjectFile.Save returns False.
+            ' A Cancel from the dialog, or a failed save, reaches ClosePortfolio, which then keeps
+            ' the portfolio open. IsModified stays set when ProjectFile.Save returns False.
             Return DlgResult
 
         Else
-            If ProjectFile.Save(leasePortfolio, leasePortfolio.FilePath) Then
+            Dim saved As Boolean = ProjectFile.Save(leasePortfolio, leasePortfolio.FilePath)
+            If saved Then
                 leasePortfolio.IsModified = False
                 ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = leasePortfolio
             End If
             RefreshLayout()
-            Return DialogResult.OK
+            Return If(saved, DialogResult.OK, DialogResult.Cancel)
         End If
 
     End Function

@@ -181,6 +181,7 @@ Partial Public Class MainForm
             Using G As Graphics = Graphics.FromImage(_shadeBitmapAlt)
                 Dim brsh As SolidBrush = New SolidBrush(Color.FromArgb(50, Color.Black))
                 G.FillRectangle(brsh, New Rectangle(Point.Empty, _shadeBitmapAlt.Size))
+                brsh.Dispose()
             End Using
 
             pbShade.Size = Me.Bounds.Size
@@ -331,6 +332,7 @@ Partial Public Class MainForm
                     End If
                 Next
             Next
+            ScheduleModule.MarkCurrentModified()
             RefreshLayout()
         End If
     End Sub
@@ -344,6 +346,7 @@ Partial Public Class MainForm
             ' Each copy is appended, so its index is the last one.
             SelectLease(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts.Count - 1, False)
         Next
+        ScheduleModule.MarkCurrentModified()
         RefreshLayout()
     End Sub
 

@@ -64,10 +64,12 @@ Partial Public Class frmEditLease
 
         ' These widths are taken in Segoe UI 9, so the title labels must use that font for the
         ' layout to line up.
-        Me._measuredWidthOne = CInt(grfx.MeasureString(strTotalPaymentsTitle, New Font("Segoe UI", 9)).Width)
-        Me._measuredWidthTwo = CInt(grfx.MeasureString(strTotalDiscountedValueTitle, New Font("Segoe UI", 9)).Width)
+        Dim measureFont As New Font("Segoe UI", 9)
+        Me._measuredWidthOne = CInt(grfx.MeasureString(strTotalPaymentsTitle, measureFont).Width)
+        Me._measuredWidthTwo = CInt(grfx.MeasureString(strTotalDiscountedValueTitle, measureFont).Width)
 
 
+        measureFont.Dispose()
         grfx.Dispose()
 
 

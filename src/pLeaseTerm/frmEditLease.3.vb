@@ -53,6 +53,7 @@ Partial Public Class frmEditLease
             txtUsefulLifeMonths.Enabled = False
             txtUsefulLifeDays.Enabled = False
         Else
+            chkEqualToLeaseTerm.Checked = False
             lblUsefulLifeThruDate.Enabled = True
             lblUsefulLifeYears.Enabled = True
             lblUsefulLifeMonths.Enabled = True

@@ -237,7 +237,7 @@ Partial Class frmEditLease
         Dim endDate As DateTime = dtpLeaseBeginDate.Value
         endDate = endDate.AddYears(CInt(txtUsefulLifeYears.Text))
         endDate = endDate.AddMonths(CInt(txtUsefulLifeMonths.Text))
-        If Not (CDbl(txtUsefulLifeYears.Text) = 0) Then
+        If Not (CDbl(txtUsefulLifeYears.Text) = 0 AndAlso CDbl(txtUsefulLifeMonths.Text) = 0 AndAlso CDbl(txtUsefulLifeDays.Text) = 0) Then
             endDate = endDate.AddDays(CDbl(txtUsefulLifeDays.Text) - 1)
         End If
         dtpUsefulLifeEndDate.Value = endDate

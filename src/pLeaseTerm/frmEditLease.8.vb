@@ -17,17 +17,19 @@ Partial Public Class frmEditLease
     Private Sub ValidateTerminationDate(sender As Object, e As EventArgs) Handles dtpTerminationDate.ValueChanged
         If _isUpdating = True Then Exit Sub
 
+        ' Setting Value raises ValueChanged again, which returns at once while _isUpdating is set,
+        ' so a term too short to hold a date strictly inside it keeps the one moved date.
+        _isUpdating = True
         If dtpTerminationDate.Value <= dtpLeaseBeginDate.Value Then
             Beep()
             ToolTip_TerminationDate.Show("Termination Date cannot be before the start of the Lease.", dtpTerminationDate, 2000)
-            ' Setting Value raises ValueChanged again. The moved date passes both checks on that
-            ' call.
             dtpTerminationDate.Value = dtpLeaseBeginDate.Value.AddDays(1)
         ElseIf dtpTerminationDate.Value >= dtpLeaseEndDate.Value Then
             Beep()
             ToolTip_TerminationDate.Show("If a Sales-Type or Direct Financing lease termniates before the expiration date, it is treated as a new lease.  A Termination Date to match the original Lease Expiration Date is suggested.", dtpTerminationDate, 2000)
             dtpTerminationDate.Value = dtpLeaseEndDate.Value.AddDays(-1)
         End If
+        _isUpdating = False
 
         ' The entry is changed and then stored back. If LedgerAccount is a structure, the local is
         ' a copy and the change would be lost without the store.
@@ -115,7 +117,7 @@ Partial Public Class frmEditLease
 #Region " Tooltips "
 
     Private Sub LeaseAmortMouseMove(sender As Object, e As MouseEventArgs) Handles pbLeaseAmort.MouseMove
-        Dim eloc As Point
+        Static eloc As Point
         If e.Location = eloc Then Exit Sub
         eloc = e.Location
         ' Snaps the pointer to the top of its row. With a height of 20 and Y = 47, Int(2.35) = 2,
@@ -165,7 +167,7 @@ Partial Public Class frmEditLease
     End Sub
 
     Private Sub HideGasbToolTip(sender As Object, e As EventArgs) Handles pnlLeaseType.MouseLeave
-        ToolTip_GASB.Hide(cmbLeaseType)
+        ToolTip_GASB.Hide(pnlLeaseType)
     End Sub
 
     Private Sub ShowAmortToolTipOnce(sender As Object, e As EventArgs) Handles pbLeaseAmort.MouseEnter

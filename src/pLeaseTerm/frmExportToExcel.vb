@@ -63,10 +63,13 @@ Public Class frmExportToExcel
         ' The changed batch is stored back into Pages so the current page holds the chosen year
         ' before export.
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
-        batch.ExportWorkbook()
-        Me.Cursor = Cursors.Default
+        Try
+            batch.ExportWorkbook()
+        Finally
+            Me.Cursor = Cursors.Default
 
-        My.Forms.frmExportStatus.Close()
+            My.Forms.frmExportStatus.Close()
+        End Try
 
     End Sub
 
