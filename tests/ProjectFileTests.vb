@@ -116,7 +116,6 @@ Public Class ProjectFileTests
         ' A version this program does not know is refused, not read as an empty portfolio.
         Using memory As New MemoryStream(), writer As New BinaryWriter(memory)
             writer.Write(3.0F)
-            writer.Write("Later")
             writer.Flush()
             memory.Position = 0
             GetType(ProjectFile).GetField("reader", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).SetValue(Nothing, New BinaryReader(memory))
