@@ -11,28 +11,28 @@ Partial Module ScheduleModule
         ''' </summary>
         Friend Function TotalByCategory() As AmountTotals
 
-            Dim t1 As AmountTotals
+            Dim totals As AmountTotals
 
-            For Each t2 As LedgerAccount In Accounts
+            For Each account As LedgerAccount In Accounts
 
-                Select Case t2.Schedule
+                Select Case account.Schedule
 
                     Case AccountCategory.Finance
 
-                        t1.Low +=
-                            t2.Threshold
+                        totals.Low +=
+                            account.Threshold
 
                     Case AccountCategory.Operating
 
 
-                        t1.High +=
-                            t2.Threshold
+                        totals.High +=
+                            account.Threshold
 
                 End Select
 
             Next
 
-            Return t1
+            Return totals
 
         End Function
 
@@ -45,56 +45,56 @@ Partial Module ScheduleModule
             ByVal month As Integer _
             ) As List(Of LedgerLine)
 
-            Dim t1 As New List(Of LedgerLine)
+            Dim rows As New List(Of LedgerLine)
             ' LedgerLine is assigned through without New, so it is a value type: each Add stores a
-            ' copy, and reusing t2 for the next description leaves the rows already added
+            ' copy, and reusing row for the next description leaves the rows already added
             ' unchanged.
-            Dim t2 As LedgerLine
+            Dim row As LedgerLine
 
-            t2.Description = StringTable.ReadString(16670)
-            t1.Add(t2)
+            row.Description = StringTable.ReadString(16670)
+            rows.Add(row)
 
-            t2.Description = StringTable.ReadString(16679)
-            t1.Add(t2)
+            row.Description = StringTable.ReadString(16679)
+            rows.Add(row)
 
-            t2.Description = StringTable.ReadString(16698)
-            t1.Add(t2)
+            row.Description = StringTable.ReadString(16698)
+            rows.Add(row)
 
-            t2.Description = StringTable.ReadString(16743)
-            t1.Add(t2)
+            row.Description = StringTable.ReadString(16743)
+            rows.Add(row)
 
-            t2.Description = StringTable.ReadString(16762)
-            t1.Add(t2)
+            row.Description = StringTable.ReadString(16762)
+            rows.Add(row)
 
-            t2.Description = StringTable.ReadString(16779)
-            t1.Add(t2)
+            row.Description = StringTable.ReadString(16779)
+            rows.Add(row)
 
-            t2.Description = StringTable.ReadString(8842)
-            t1.Add(t2)
+            row.Description = StringTable.ReadString(8842)
+            rows.Add(row)
 
-            t2.Description = StringTable.ReadString(16118)
-            t1.Add(t2)
+            row.Description = StringTable.ReadString(16118)
+            rows.Add(row)
 
-            t2.Description = StringTable.ReadString(10414)
-            t1.Add(t2)
+            row.Description = StringTable.ReadString(10414)
+            rows.Add(row)
 
 
-            For Each t3 As LedgerAccount _
+            For Each account As LedgerAccount _
                 In Accounts
 
-                Dim t5 As Integer
+                Dim rowIndex As Integer
 
-                t5 = 0
-                t2 = t1(0)
+                rowIndex = 0
+                row = rows(0)
 
-                For t4 As Integer = 0 To t1.Count - 1
+                For index As Integer = 0 To rows.Count - 1
 
                     ' Matching is by exact text, and the first equal row wins.
-                    If t1(t4).Description = t3.Label Then
+                    If rows(index).Description = account.Label Then
 
-                        t2 = t1(t4)
+                        row = rows(index)
 
-                        t5 = t4
+                        rowIndex = index
 
                         Exit For
 
@@ -102,52 +102,52 @@ Partial Module ScheduleModule
 
                 Next
 
-                Dim t8 As DailyEntry
+                Dim firstEntry As DailyEntry
 
-                t8 = t3.Entries2(0)
+                firstEntry = account.Entries2(0)
 
                 ' Only accounts whose first entry is on or before the last day of the month
                 ' contribute.
-                If t8.Date <= _
+                If firstEntry.Date <= _
                     New Date(year, _
                     month, _
                     Date.DaysInMonth(year, _
                     month)) Then
 
-                    Dim t9 As Boolean
+                    Dim found As Boolean
 
 
-                    Select Case t3.Schedule
+                    Select Case account.Schedule
 
                         Case AccountCategory.Finance
 
-                            t9 = False
+                            found = False
 
                             ' Uses the first IsSequenceBreak entry dated in the requested month,
                             ' then stops.
-                            For t10 As Integer = 0 To t3.Entries2.Count - 1
+                            For entryIndex As Integer = 0 To account.Entries2.Count - 1
 
-                                If t3.IsSequenceBreak(t10) Then
+                                If account.IsSequenceBreak(entryIndex) Then
 
-                                    Dim t11 As DailyEntry
+                                    Dim entry As DailyEntry
 
-                                    t11 = t3.Entries2(t10)
+                                    entry = account.Entries2(entryIndex)
 
-                                    If t11.Date.Year = _
+                                    If entry.Date.Year = _
                                         year And _
-                                        t11.Date.Month = _
+                                        entry.Date.Month = _
                                         month Then
 
 
-                                        t2.Debit +=
-                                            t11.Totals.NetReserve
+                                        row.Debit +=
+                                            entry.Totals.NetReserve
 
 
-                                        t2.Balance +=
-                                            t11.Totals.TaxReserve
+                                        row.Balance +=
+                                            entry.Totals.TaxReserve
 
 
-                                        t9 = True
+                                        found = True
 
                                         Exit For
 
@@ -160,43 +160,43 @@ Partial Module ScheduleModule
 
                             ' With no such entry in the month, the totals of the account's last
                             ' entry are used instead.
-                            If t9 = False Then
+                            If found = False Then
 
-                                t2.Debit +=
-                                    t3.Entries2.Last.Totals.NetReserve
+                                row.Debit +=
+                                    account.Entries2.Last.Totals.NetReserve
 
 
-                                t2.Balance +=
-                                    t3.Entries2.Last.Totals.TaxReserve
+                                row.Balance +=
+                                    account.Entries2.Last.Totals.TaxReserve
 
                             End If
 
                         Case AccountCategory.Operating
 
-                            t9 = False
+                            found = False
 
-                            For t10 As Integer = 0 To t3.Entries2.Count - 1
+                            For entryIndex As Integer = 0 To account.Entries2.Count - 1
 
-                                If t3.IsSequenceBreak(t10) Then
+                                If account.IsSequenceBreak(entryIndex) Then
 
-                                    Dim t11 As DailyEntry
+                                    Dim entry As DailyEntry
 
-                                    t11 = t3.Entries2(t10)
+                                    entry = account.Entries2(entryIndex)
 
-                                    If t11.Date.Year = _
+                                    If entry.Date.Year = _
                                         year And _
-                                        t11.Date.Month = _
+                                        entry.Date.Month = _
                                         month Then
 
-                                        t2.Credit +=
-                                            t11.Totals.NetReserve
+                                        row.Credit +=
+                                            entry.Totals.NetReserve
 
 
-                                        t2.Tax +=
-                                            t11.Totals.TaxReserve
+                                        row.Tax +=
+                                            entry.Totals.TaxReserve
 
 
-                                        t9 = True
+                                        found = True
 
                                         Exit For
 
@@ -207,14 +207,14 @@ Partial Module ScheduleModule
 
                             Next
 
-                            If t9 = False Then
+                            If found = False Then
 
-                                t2.Credit +=
-                                    t3.Entries2.Last.Totals.NetReserve
+                                row.Credit +=
+                                    account.Entries2.Last.Totals.NetReserve
 
 
-                                t2.Tax +=
-                                    t3.Entries2.Last.Totals.TaxReserve
+                                row.Tax +=
+                                    account.Entries2.Last.Totals.TaxReserve
 
                             End If
 
@@ -222,40 +222,40 @@ Partial Module ScheduleModule
 
                 End If
 
-                ' t2 is a copy of the matched row, so the accumulated amounts only reach the list
+                ' row is a copy of the matched row, so the accumulated amounts only reach the list
                 ' through this write-back.
-                t1(t5) = t2
+                rows(rowIndex) = row
 
             Next
 
-            Dim t14 As LedgerLine
+            Dim totalRow As LedgerLine
 
-            t14 = t1(t1.Count - 1)
+            totalRow = rows(rows.Count - 1)
 
             ' The last row is the grand total and is left out of its own sum. Every other row's
             ' Credit, Debit, Tax and Balance is added onto it.
-            For t4 As Integer = 0 To t1.Count - 2
+            For index As Integer = 0 To rows.Count - 2
 
 
-                t14.Credit +=
-                    t1(t4).Credit
+                totalRow.Credit +=
+                    rows(index).Credit
 
-                t14.Debit +=
-                    t1(t4).Debit
+                totalRow.Debit +=
+                    rows(index).Debit
 
-                t14.Tax +=
-                    t1(t4).Tax
+                totalRow.Tax +=
+                    rows(index).Tax
 
-                t14.Balance +=
-                    t1(t4).Balance
+                totalRow.Balance +=
+                    rows(index).Balance
 
 
             Next
 
-            ' Write the total back, because t14 is a copy of the list element.
-            t1(t1.Count - 1) = t14
+            ' Write the total back, because totalRow is a copy of the list element.
+            rows(rows.Count - 1) = totalRow
 
-            Return t1
+            Return rows
 
         End Function
 
@@ -270,18 +270,18 @@ Partial Module ScheduleModule
             ByVal includeLater As Boolean _
             ) As MonthlySummary
 
-            Dim t1 As MonthlySummary
+            Dim summary As MonthlySummary
 
-            For Each t2 As LedgerAccount _
+            For Each account As LedgerAccount _
                 In Accounts
 
-                Dim t4 As Boolean
+                Dim included As Boolean
 
-                t4 = False
+                included = False
 
                 ' Accounts starting after the month's end are included only when includeLater is
                 ' True.
-                If t2.StartDate > _
+                If account.StartDate > _
                     New Date(year, _
                     month, _
                     Date.DaysInMonth(year, _
@@ -289,58 +289,58 @@ Partial Module ScheduleModule
 
                     If includeLater = True Then
 
-                        t4 = True
+                        included = True
 
                     End If
 
                 Else
 
-                    t4 = True
+                    included = True
 
                 End If
 
-                If t4 = True Then
+                If included = True Then
 
-                    Dim t5 As Decimal,
-                        t6 As Decimal
+                    Dim balance As Decimal,
+                        balanceNextYear As Decimal
 
-                    t5 = Nothing
+                    balance = Nothing
 
-                    t6 = Nothing
+                    balanceNextYear = Nothing
 
-                    Dim t7 As Integer
+                    Dim nextYearStart As Integer
 
-                    t7 = 0
+                    nextYearStart = 0
 
-                    For t8 As Integer = 0 To t2.Entries2.Count - 1
+                    For index As Integer = 0 To account.Entries2.Count - 1
 
-                        If t2.IsSequenceBreak(t8) Then
+                        If account.IsSequenceBreak(index) Then
 
-                            Dim t9 As DailyEntry
+                            Dim entry As DailyEntry
 
-                            t9 = t2.Entries2(t8)
+                            entry = account.Entries2(index)
 
-                            If t9.Date.Year = _
+                            If entry.Date.Year = _
                                 year And _
-                                t9.Date.Month = _
+                                entry.Date.Month = _
                                 month Then
 
-                                Select Case t2.Schedule
+                                Select Case account.Schedule
 
                                     Case AccountCategory.Finance
 
-                                        t5 = t9.Totals.DiscountReserve
+                                        balance = entry.Totals.DiscountReserve
 
                                     Case AccountCategory.Operating
 
-                                        t5 = t9.Totals.DiscountReserve
+                                        balance = entry.Totals.DiscountReserve
 
 
                                 End Select
 
                                 ' The next-year scan starts just after the entry found for this
-                                ' month. If there is none, it starts at 0 and t5 stays zero.
-                                t7 = t8 + 1
+                                ' month. If there is none, it starts at 0 and balance stays zero.
+                                nextYearStart = index + 1
 
 
                                 Exit For
@@ -352,45 +352,45 @@ Partial Module ScheduleModule
 
                     Next
 
-                    Dim t10 As Decimal
+                    Dim creditsNextYear As Decimal
 
-                    t10 = Nothing
+                    creditsNextYear = Nothing
 
-                    For t8 As Integer = t7 To t2.Entries2.Count - 1
+                    For index As Integer = nextYearStart To account.Entries2.Count - 1
 
-                        Dim t11 As DailyEntry
+                        Dim entry As DailyEntry
 
-                        t11 = t2.Entries2(t8)
+                        entry = account.Entries2(index)
 
-                        ' t10 is added to before the break check, so the entry that ends the scan
+                        ' creditsNextYear is added to before the break check, so the entry that ends the scan
                         ' also counts when it is negative and in fiscal year year + 1.
-                        If GetFiscalYear(t11.Date, _
+                        If GetFiscalYear(entry.Date, _
                             FiscalYearStartMonth) = year + 1 Then
 
-                            If t11.Amount < 0 Then
+                            If entry.Amount < 0 Then
 
-                                t10 += t11.Amount
+                                creditsNextYear += entry.Amount
 
                             End If
 
                         End If
 
-                        If t2.IsSequenceBreak(t8) Then
+                        If account.IsSequenceBreak(index) Then
 
-                            If t11.Date.Year = _
+                            If entry.Date.Year = _
                                 year + 1 And _
-                                t11.Date.Month = _
+                                entry.Date.Month = _
                                 month Then
 
-                                Select Case t2.Schedule
+                                Select Case account.Schedule
 
                                     Case AccountCategory.Finance
 
-                                        t6 = t11.Totals.DiscountReserve
+                                        balanceNextYear = entry.Totals.DiscountReserve
 
                                     Case AccountCategory.Operating
 
-                                        t6 = t11.Totals.DiscountReserve
+                                        balanceNextYear = entry.Totals.DiscountReserve
 
                                 End Select
 
@@ -403,37 +403,37 @@ Partial Module ScheduleModule
                     Next
 
                     ' Negative amounts in the next fiscal year are added back onto the balance.
-                    ' For example, with outstanding 800 and amounts of -100 and -50, t6 becomes
+                    ' For example, with outstanding 800 and amounts of -100 and -50, balanceNextYear becomes
                     ' 950.
-                    t6 = t6 - t10
+                    balanceNextYear = balanceNextYear - creditsNextYear
 
-                    Select Case t2.Schedule
+                    Select Case account.Schedule
 
                         Case AccountCategory.Finance
 
-                            ' Opening holds the change in balance over the year, t5 - t6, with
+                            ' Opening holds the change in balance over the year, balance - balanceNextYear, with
                             ' Closing the adjusted later balance.
-                            t1.Minimum += t5
+                            summary.Minimum += balance
 
 
-                            t1.Opening +=
-                                t5 - t6
+                            summary.Opening +=
+                                balance - balanceNextYear
 
 
-                            t1.Closing +=
-                                t6
+                            summary.Closing +=
+                                balanceNextYear
 
                         Case AccountCategory.Operating
 
-                            t1.Total += t5
+                            summary.Total += balance
 
 
-                            t1.Maximum +=
-                                t5 - t6
+                            summary.Maximum +=
+                                balance - balanceNextYear
 
 
-                            t1.Average +=
-                                t6
+                            summary.Average +=
+                                balanceNextYear
 
                     End Select
 
@@ -441,7 +441,7 @@ Partial Module ScheduleModule
 
             Next
 
-            Return t1
+            Return summary
 
         End Function
 
@@ -455,76 +455,76 @@ Partial Module ScheduleModule
             ByVal month As Integer _
             ) As PeriodTotals2
 
-            Dim t1 As PeriodTotals2
+            Dim totals As PeriodTotals2
 
 
-            Dim t2 As Integer,
-                t3 As Integer
+            Dim startMonth As Integer,
+                startYear As Integer
 
-            t2 = month
-            t3 = year
+            startMonth = month
+            startYear = year
 
             ' The body runs before the test, so the loop always steps back at least one month. It
             ' ends only if Pages(CurrentIndex).FiscalYearStartMonth is between 1 and 12.
             Do
 
-                t2 -= 1
+                startMonth -= 1
 
-                If t2 < 1 Then
+                If startMonth < 1 Then
 
-                    t2 = 12
-                    t3 -= 1
+                    startMonth = 12
+                    startYear -= 1
 
                 End If
 
-            Loop Until t2 = Pages(CurrentIndex).FiscalYearStartMonth
+            Loop Until startMonth = Pages(CurrentIndex).FiscalYearStartMonth
 
 
-            Dim t4 As Integer,
-                t5 As Integer
+            Dim startKey As Integer,
+                endKey As Integer
 
             ' Months are encoded as yyyymm so they compare as integers. For example, April 2023
             ' becomes 2023 * 100 + 4 = 202304.
-            t4 = t3 * 100 + t2
+            startKey = startYear * 100 + startMonth
 
-            t5 = year * 100 +
+            endKey = year * 100 +
                 month
 
-            For Each t6 As LedgerAccount In Accounts
+            For Each account As LedgerAccount In Accounts
 
-                For Each t7 As DailyEntry In t6.Entries2
+                For Each entry As DailyEntry In account.Entries2
 
-                    Dim t8 As Integer
+                    Dim entryKey As Integer
 
-                    t8 = t7.Date.Year * 100 +
-                        t7.Date.Month
+                    entryKey = entry.Date.Year * 100 +
+                        entry.Date.Month
 
-                    ' The lower bound is exclusive. For month 3 of 2024 with start month 4, t4 is
+                    ' The lower bound is exclusive. For month 3 of 2024 with start month 4, startKey is
                     ' 202304, so entries from May 2023 through March 2024 are summed.
-                    If t8 > t4 And t8 <= t5 Then
+                    If entryKey > startKey And entryKey <= endKey Then
 
-                        Select Case t6.Schedule
+                        Select Case account.Schedule
 
                             Case AccountCategory.Finance
 
-                                t1.Second +=
-                                    t7.Totals.Penalty
+                                totals.Second +=
+                                    entry.Totals.Penalty
 
 
-                                t1.First +=
-                                    t7.Totals.Interest
+                                totals.First +=
+                                    entry.Totals.Interest
 
                             Case AccountCategory.Operating
 
-                                t1.Third +=
-                                    t7.Totals.Refund
+                                totals.Third +=
+                                    entry.Totals.Refund
 
                         End Select
 
                         ' Fourth is overwritten rather than summed. It ends as Remaining of the
                         ' last in-range entry of the last account.
-                        t1.Fourth =
-                            t7.Totals.OutstandingReserve
+                        totals.Fourth =
+                            entry.Totals.OutstandingReserve
 
                     End If
 
@@ -532,7 +532,7 @@ Partial Module ScheduleModule
 
             Next
 
-            Return t1
+            Return totals
 
         End Function
 
@@ -545,84 +545,84 @@ Partial Module ScheduleModule
             ByVal month As Integer _
             ) As FloatRectangle
 
-            Dim t1 As FloatRectangle
+            Dim averages As FloatRectangle
 
-            t1 = Nothing
+            averages = Nothing
 
-            Dim t2 As Single,
-                t3 As Single,
-                t4 As Single
-
-
-            Dim t5 As Single,
-                t6 As Single,
-                t7 As Single
+            Dim financeWeight As Single,
+                operatingRateSum As Single,
+                financeTermSum As Single
 
 
-            For Each t9 As LedgerAccount In Accounts
+            Dim operatingWeight As Single,
+                financeRateSum As Single,
+                operatingTermSum As Single
 
-                For t8 As Integer = 0 To t9.Entries2.Count - 1
 
-                    If t9.IsSequenceBreak(t8) Then
+            For Each account As LedgerAccount In Accounts
 
-                        Dim t10 As DailyEntry
+                For index As Integer = 0 To account.Entries2.Count - 1
 
-                        t10 = t9.Entries2(t8)
+                    If account.IsSequenceBreak(index) Then
 
-                        Select Case t9.Schedule
+                        Dim entry As DailyEntry
+
+                        entry = account.Entries2(index)
+
+                        Select Case account.Schedule
 
                             Case AccountCategory.Finance
 
-                                If t10.Date.Year = _
+                                If entry.Date.Year = _
                                     year And _
-                                    t10.Date.Month = _
+                                    entry.Date.Month = _
                                     month Then
 
-                                    Dim t12 As Decimal,
-                                        t13 As Integer,
-                                        t14 As Integer
+                                    Dim weight As Decimal,
+                                        fromYear As Integer,
+                                        fromMonth As Integer
 
                                     ' An entry dated before the account starts is weighted by the
                                     ' negated Threshold. Its remaining term is counted from the
                                     ' month before StartDate.
-                                    If t10.Date < _
-                                        t9.StartDate Then
+                                    If entry.Date < _
+                                        account.StartDate Then
 
-                                        t12 = -t9.Threshold
+                                        weight = -account.Threshold
 
-                                        t13 = t9.StartDate.AddDays(-1).Year
-                                        t14 = t9.StartDate.AddDays(-1).Month
+                                        fromYear = account.StartDate.AddDays(-1).Year
+                                        fromMonth = account.StartDate.AddDays(-1).Month
 
 
                                     Else
 
-                                        t12 =
-                                            t10.Totals.DiscountReserve
+                                        weight =
+                                            entry.Totals.DiscountReserve
 
-                                        t13 = year
-                                        t14 = month
+                                        fromYear = year
+                                        fromMonth = month
 
                                     End If
 
 
-                                    t2 += t12
+                                    financeWeight += weight
 
 
-                                    Dim t17 As Single
+                                    Dim remainingMonths As Single
 
                                     ' The remaining term is in whole months. For example, EndDate
                                     ' December 2026 seen from March 2024 gives (2026 - 2024) * 12
                                     ' + 12 - 3 = 33.
-                                    t17 =
-                                        (t9.EndDate.Year - t13) *
-                                        12 + t9.EndDate.Month -
-                                        t14
+                                    remainingMonths =
+                                        (account.EndDate.Year - fromYear) *
+                                        12 + account.EndDate.Month -
+                                        fromMonth
 
 
-                                    t4 += t12 * t17
+                                    financeTermSum += weight * remainingMonths
 
 
-                                    t6 += t12 * t9.ClosingBalance
+                                    financeRateSum += weight * account.ClosingBalance
 
 
                                     ' Only the first qualifying entry in the month counts per
@@ -633,47 +633,47 @@ Partial Module ScheduleModule
 
                             Case AccountCategory.Operating
 
-                                If t10.Date.Year = _
+                                If entry.Date.Year = _
                                     year And _
-                                    t10.Date.Month = _
+                                    entry.Date.Month = _
                                     month Then
 
-                                    Dim t12 As Decimal,
-                                        t13 As Integer,
-                                        t14 As Integer
+                                    Dim weight As Decimal,
+                                        fromYear As Integer,
+                                        fromMonth As Integer
 
-                                    If t10.Date < _
-                                        t9.StartDate Then
+                                    If entry.Date < _
+                                        account.StartDate Then
 
-                                        t12 = -t9.Threshold
+                                        weight = -account.Threshold
 
-                                        t13 = t9.StartDate.AddDays(-1).Year
-                                        t14 = t9.StartDate.AddDays(-1).Month
+                                        fromYear = account.StartDate.AddDays(-1).Year
+                                        fromMonth = account.StartDate.AddDays(-1).Month
 
                                     Else
 
-                                        t12 =
-                                            t10.Totals.DiscountReserve
+                                        weight =
+                                            entry.Totals.DiscountReserve
 
-                                        t13 = year
-                                        t14 = month
+                                        fromYear = year
+                                        fromMonth = month
 
                                     End If
 
-                                    t5 += t12
+                                    operatingWeight += weight
 
-                                    Dim t17 As Single
+                                    Dim remainingMonths As Single
 
-                                    t17 =
-                                        (t9.EndDate.Year - t13) * _
-                                        12 + t9.EndDate.Month - _
-                                        t14
-
-
-                                    t7 += t12 * t17
+                                    remainingMonths =
+                                        (account.EndDate.Year - fromYear) * _
+                                        12 + account.EndDate.Month - _
+                                        fromMonth
 
 
-                                    t3 += t12 * t9.ClosingBalance
+                                    operatingTermSum += weight * remainingMonths
+
+
+                                    operatingRateSum += weight * account.ClosingBalance
 
 
                                     Exit For
@@ -690,25 +690,25 @@ Partial Module ScheduleModule
 
 
             ' Each average is set only when its weight sum is non-zero. Otherwise the fields stay
-            ' zero from t1 = Nothing.
-            If Not t2 = 0 Then
+            ' zero from averages = Nothing.
+            If Not financeWeight = 0 Then
 
-                t1.X = t4 / t2
+                averages.X = financeTermSum / financeWeight
 
-                t1.Width = t6 / t2
-
-            End If
-
-            If Not t5 = 0 Then
-
-                t1.Y = t7 / t5
-
-                t1.Height = t3 / t5
+                averages.Width = financeRateSum / financeWeight
 
             End If
 
+            If Not operatingWeight = 0 Then
 
-            Return t1
+                averages.Y = operatingTermSum / operatingWeight
+
+                averages.Height = operatingRateSum / operatingWeight
+
+            End If
+
+
+            Return averages
 
         End Function
 
