@@ -26,7 +26,7 @@ Public Class DisclosureTests
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
         page.ProcessSchedules(-1)
         Dim saved = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
-        DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Double
+        DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Spreadsheet
         DateRangeHelper.Options.Workbook = New SpreadsheetLight.SLDocument()
         My.MyProject.Forms.MainForm.PopulateDisclosures()
         DateRangeHelper.Options.Workbook.SaveAs(saved)

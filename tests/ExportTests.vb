@@ -114,13 +114,13 @@ Public Class SpreadsheetRuleTests
     <Fact>
     Public Sub StylesMergesAndBordersReachTheSavedFile()
         Dim saved = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
-        DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Double
+        DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Spreadsheet
         DateRangeHelper.Options.Workbook = New SpreadsheetLight.SLDocument()
         ' A bold amount, then underlined: the underline keeps the font and format.
-        DateRangeHelper.DrawCellText(2, 2, 3, 3, "1234.5", DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Secondary, DateRangeHelper.CellDataType.Pending)
+        DateRangeHelper.DrawCellText(2, 2, 3, 3, "1234.5", DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Shaded, DateRangeHelper.CellDataType.Text)
         DateRangeHelper.UnderlineRange(2, 2, 3, True)
         ' A centred caption across columns 4 to 6 is merged.
-        DateRangeHelper.DrawCellText(4, 6, 1, 1, "Caption", DateRangeHelper.CellAlignment.Third, DateRangeHelper.CellBorder.Long, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DateRangeHelper.DrawCellText(4, 6, 1, 1, "Caption", DateRangeHelper.CellAlignment.CenterAcross, DateRangeHelper.CellBorder.Large, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
         ' A box around columns 1 to 3, rows 5 to 7.
         DateRangeHelper.DrawCellBorders(1, 3, 5, 7, False)
         DateRangeHelper.Options.Workbook.SaveAs(saved)

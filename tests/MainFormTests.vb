@@ -46,7 +46,7 @@ Public Class MainFormTests
     ''' <summary>Draws the consolidated schedule, as the Consolidated panel's Paint handler does once shown.</summary>
     Private Sub PaintConsolidated()
         Using picture As New Bitmap(2000, 2000), canvas = Graphics.FromImage(picture)
-            DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single
+            DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen
             DateRangeHelper.Options.Canvas = canvas
             DateRangeHelper.ExportSchedule(Current().Section)
         End Using

@@ -22,40 +22,40 @@ Partial Module DateRangeHelper
     ''' </summary>
     Friend Sub DrawCellText(colFrom As Integer, colTo As Integer, rowFrom As Integer, rowTo As Integer,
                             text As String, alignment As CellAlignment,
-                            border As CellBorder, fill As CellFill,
+                            textSize As CellBorder, bold As CellFill,
                             shaded As Choice, dataType As CellDataType)
 
-        ' Only Short and Long set a size, so border must be one of them; any other value leaves
+        ' Only Normal and Large set a size, so textSize must be one of them; any other value leaves
         ' fsize at zero, which the Font constructor rejects.
         Dim fsize As Single
-        Select Case border
-            Case CellBorder.Short
+        Select Case textSize
+            Case CellBorder.Normal
                 fsize = BaseFont.Size
-            Case CellBorder.Long
+            Case CellBorder.Large
                 fsize = BaseFont.Size * 1.3
         End Select
 
         Dim fnt As Font
-        ' Any nonzero fill makes the text bold, in both output modes.
-        If fill Then
+        ' Any nonzero value makes the text bold, in both output modes.
+        If bold Then
             fnt = New Font(BaseFont.FontFamily, fsize, FontStyle.Bold)
         Else
             fnt = New Font(BaseFont.FontFamily, fsize)
         End If
 
         Select Case Options.Mode
-            Case OutputMode.Single
+            Case OutputMode.Screen
 
                 Dim sFormat As StringAlignment
-                ' First and Third both centre the text.
+                ' Center and CenterAcross both centre the text.
                 Select Case alignment
                     Case CellAlignment.None
                         sFormat = StringAlignment.Near
-                    Case CellAlignment.First
+                    Case CellAlignment.Center
                         sFormat = StringAlignment.Center
-                    Case CellAlignment.Second
+                    Case CellAlignment.Right
                         sFormat = StringAlignment.Far
-                    Case CellAlignment.Third
+                    Case CellAlignment.CenterAcross
                         sFormat = StringAlignment.Center
                 End Select
                 Dim rect As RectangleF
@@ -86,41 +86,41 @@ Partial Module DateRangeHelper
                 End If
 
                 Select Case dataType
-                    Case CellDataType.Pending
-                    Case CellDataType.Active
+                    Case CellDataType.Text
+                    Case CellDataType.Date
                         ' The text must parse as a date, and on the numeric branches as a decimal;
                         ' otherwise the conversion throws.
-                        Dim d1 As Date = CDate(text)
-                        text = d1.ToShortDateString & Accounting.StringTable.ReadString(5315)
+                        Dim value As Date = CDate(text)
+                        text = value.ToShortDateString & Accounting.StringTable.ReadString(5315)
                     Case CellDataType.Scheduled
                     Case CellDataType.Paused
-                        Dim d1 As Decimal = CDec(text)
-                        text = d1.ToString(Accounting.StringTable.ReadString(8998))
-                    Case CellDataType.Completed
-                        Dim d1 As Decimal = CDec(text)
-                        text = d1.ToString(Accounting.StringTable.ReadString(9011))
-                    Case CellDataType.Cancelled
-                        Dim d1 As Decimal = CDec(text)
-                        text = d1.ToString(Accounting.StringTable.ReadString(9030))
+                        Dim value As Decimal = CDec(text)
+                        text = value.ToString(Accounting.StringTable.ReadString(8998))
+                    Case CellDataType.Rate
+                        Dim value As Decimal = CDec(text)
+                        text = value.ToString(Accounting.StringTable.ReadString(9011))
+                    Case CellDataType.Amount
+                        Dim value As Decimal = CDec(text)
+                        text = value.ToString(Accounting.StringTable.ReadString(9030))
                     Case CellDataType.Failed
-                        Dim d1 As Decimal = CDec(text)
-                        text = d1.ToString(Accounting.StringTable.ReadString(6909))
+                        Dim value As Decimal = CDec(text)
+                        text = value.ToString(Accounting.StringTable.ReadString(6909))
                 End Select
 
                 Options.Canvas.DrawString(text, fnt, Brushes.Black, rect, strfrmt)
                 strfrmt.Dispose()
 
-            Case OutputMode.Double
+            Case OutputMode.Spreadsheet
 
                 Dim sf_halign As SLHorizontalTextAlignmentValues
                 Select Case alignment
                     Case CellAlignment.None
                         sf_halign = SLHorizontalTextAlignmentValues.General
-                    Case CellAlignment.First
+                    Case CellAlignment.Center
                         sf_halign = SLHorizontalTextAlignmentValues.Center
-                    Case CellAlignment.Second
+                    Case CellAlignment.Right
                         sf_halign = SLHorizontalTextAlignmentValues.Right
-                    Case CellAlignment.Third
+                    Case CellAlignment.CenterAcross
                         sf_halign = SLHorizontalTextAlignmentValues.Center
                 End Select
 
@@ -128,43 +128,39 @@ Partial Module DateRangeHelper
 
                 Select Case dataType
 
-                    Case CellDataType.Pending
+                    Case CellDataType.Text
                         sf_textFormat = DefaultFormatCode
-                    Case CellDataType.Active
+                    Case CellDataType.Date
                         sf_textFormat = Accounting.StringTable.ReadString(8981)
                     Case CellDataType.Scheduled
                     Case CellDataType.Paused
-                        Dim s8998 As String = Accounting.StringTable.ReadString(8998)
-                        sf_textFormat = s8998
-                    Case CellDataType.Completed
+                        sf_textFormat = Accounting.StringTable.ReadString(8998)
+                    Case CellDataType.Rate
                         sf_textFormat = Accounting.StringTable.ReadString(9011)
-                    Case CellDataType.Cancelled
+                    Case CellDataType.Amount
                         sf_textFormat = DefaultFormatCode
                     Case CellDataType.Failed
                         sf_textFormat = ""
-                        text = text
                 End Select
 
-                Dim ok As Boolean
                 ' A cell is written as a number only when a format code is set, so Scheduled and
                 ' Failed cells always land as text. IsNumeric follows the current culture.
                 If IsNumeric(text) AndAlso sf_textFormat <> "" Then
-                    ok = Options.Workbook.SetCellValueNumeric(rowFrom, colFrom,
-                                                                                       text)
+                    Options.Workbook.SetCellValueNumeric(rowFrom, colFrom, text)
                 Else
-                    ok = Options.Workbook.SetCellValue(rowFrom, colFrom, text)
+                    Options.Workbook.SetCellValue(rowFrom, colFrom, text)
                 End If
 
                 ' Every cell of the range gets the full style, not just the top-left one, so
                 ' shading and font stay even across a merged block.
                 For i As Integer = rowFrom To rowTo
                     For j As Integer = colFrom To colTo
-                        Dim dlgt As SLStyle = Options.Workbook.CreateStyle()
-                        With dlgt
+                        Dim cellStyle As SLStyle = Options.Workbook.CreateStyle()
+                        With cellStyle
                             Dim oFont As SLFont = Options.Workbook.CreateFont()
                             With oFont
                                 .SetFont(BaseFont.Name, fnt.Size)
-                                .Bold = CBool(fill)
+                                .Bold = CBool(bold)
                             End With
                             .Font = oFont
 
@@ -175,7 +171,7 @@ Partial Module DateRangeHelper
                                 .Fill.SetPatternForegroundColor(Color.LightGray)
                             End If
 
-                            Dim styled As Boolean = Options.Workbook.SetCellStyle(i, j, dlgt)
+                            Options.Workbook.SetCellStyle(i, j, cellStyle)
                         End With
                     Next
                 Next
@@ -183,13 +179,13 @@ Partial Module DateRangeHelper
                 ' Only ranges wider than one column with centred text are merged. Taller
                 ' single-column ranges stay unmerged.
                 If colFrom <> colTo And sf_halign = SLHorizontalTextAlignmentValues.Center Then
-                    Dim merged = Options.Workbook.MergeWorksheetCells(rowFrom, colFrom, rowTo, colTo)
-                    Dim stl1 As SLStyle = Options.Workbook.CreateStyle()
-                    With stl1
+                    Options.Workbook.MergeWorksheetCells(rowFrom, colFrom, rowTo, colTo)
+                    Dim mergedStyle As SLStyle = Options.Workbook.CreateStyle()
+                    With mergedStyle
                         .SetVerticalAlignment(DocumentFormat.OpenXml.Spreadsheet.VerticalAlignmentValues.Center)
                         .SetHorizontalAlignment(DocumentFormat.OpenXml.Spreadsheet.HorizontalAlignmentValues.CenterContinuous)
                     End With
-                    Dim mergedStyled = Options.Workbook.SetCellStyle(rowFrom, colFrom, stl1)
+                    Options.Workbook.SetCellStyle(rowFrom, colFrom, mergedStyle)
                 End If
 
         End Select
@@ -203,7 +199,7 @@ Partial Module DateRangeHelper
     Friend Sub UnderlineRange(colFrom As Integer, colTo As Integer, row As Integer, doubleLine As Boolean)
 
         Select Case Options.Mode
-            Case OutputMode.Single
+            Case OutputMode.Screen
                 ' With a cell height of 100: roff = 30, rh = 11, th = 7.5.
                 Dim roff As Single = CellSize.Height * 0.3
                 Dim rh As Single = CellSize.Height * 0.11
@@ -229,7 +225,7 @@ Partial Module DateRangeHelper
                     Options.Canvas.DrawLine(Pens.Black, p1, p2)
                 End If
 
-            Case OutputMode.Double
+            Case OutputMode.Spreadsheet
                 ' Each cell's existing style is read back and changed, so the font, fill and
                 ' format that DrawCellText set are kept.
                 For j As Integer = colFrom To colTo
@@ -255,7 +251,7 @@ Partial Module DateRangeHelper
 
         Select Case Options.Mode
 
-            Case OutputMode.Single
+            Case OutputMode.Screen
                 If rightOnly Then
                     Dim p1, p2 As PointF
                     p1.X = (CellSize.Width * (colTo)) - 1
@@ -265,18 +261,18 @@ Partial Module DateRangeHelper
                     Options.Canvas.DrawLine(Pens.Black, p1, p2)
 
                 Else
-                    Dim r1 As Rectangle
+                    Dim box As Rectangle
                     ' The box uses the same 20-unit inset as the shading, so it frames the shaded
                     ' area.
-                    r1.X = ((colFrom - 1) * CellSize.Width) + 20
-                    r1.Y = (rowFrom - 1) * (CellSize.Height)
-                    r1.Height = (rowTo - rowFrom + 1) * (CellSize.Height)
-                    r1.Width = ((colTo - colFrom + 1) * CellSize.Width) - 40
-                    Options.Canvas.DrawRectangle(Pens.Black, r1)
+                    box.X = ((colFrom - 1) * CellSize.Width) + 20
+                    box.Y = (rowFrom - 1) * (CellSize.Height)
+                    box.Height = (rowTo - rowFrom + 1) * (CellSize.Height)
+                    box.Width = ((colTo - colFrom + 1) * CellSize.Width) - 40
+                    Options.Canvas.DrawRectangle(Pens.Black, box)
 
                 End If
 
-            Case OutputMode.Double
+            Case OutputMode.Spreadsheet
                 ' Each style carries a single thin side, and each one is applied only along its
                 ' own edge of the range.
                 Dim styleBorderRight As SLStyle = Options.Workbook.CreateStyle()
@@ -295,10 +291,10 @@ Partial Module DateRangeHelper
                         Options.Workbook.SetCellStyle(i, colFrom, styleBorderLeft)
                     Next
                     For j As Integer = colFrom To colTo
-                        Dim styled As Boolean = Options.Workbook.SetCellStyle(rowFrom, j, styleBorderTop)
+                        Options.Workbook.SetCellStyle(rowFrom, j, styleBorderTop)
                     Next
                     For j As Integer = colFrom To colTo
-                        Dim styled As Boolean = Options.Workbook.SetCellStyle(rowTo, j, styleBorderBottom)
+                        Options.Workbook.SetCellStyle(rowTo, j, styleBorderBottom)
                     Next
                 End If
 

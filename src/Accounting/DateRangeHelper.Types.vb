@@ -86,24 +86,24 @@ Partial Module DateRangeHelper
 
     Enum CellAlignment
         None = 0
-        First = 1
-        Second = 2
-        Third = 3
+        Center = 1
+        Right = 2
+        CenterAcross = 3
     End Enum
 
     Enum CellDataType
-        Pending = 0
-        Active = 1
+        Text = 0
+        [Date] = 1
         Scheduled = 2
         Paused = 3
-        Completed = 4
-        Cancelled = 5
+        Rate = 4
+        Amount = 5
         Failed = 6
     End Enum
 
     Enum CellBorder
-        [Short] = 11
-        [Long] = 14
+        Normal = 11
+        Large = 14
     End Enum
 
     Friend Structure PeriodResult
@@ -137,13 +137,13 @@ Partial Module DateRangeHelper
     End Enum
 
     Enum OutputMode
-        [Single] = 0
-        [Double] = 1
+        Screen = 0
+        Spreadsheet = 1
     End Enum
 
     Enum Choice
-        Primary = 0
-        Secondary = 1
+        Plain = 0
+        Shaded = 1
     End Enum
 
 End Module

@@ -2,34 +2,34 @@ Namespace Accounting
 Partial Module DateRangeHelper
 
     ''' <summary>
-    ''' Writes one account's schedule, either drawn on Options.Canvas (Single) or as spreadsheet
-    ''' cells with a progress bar (Double). Rows are written top to bottom. Columns: 1 is the date
+    ''' Writes one account's schedule, either drawn on Options.Canvas (Screen) or as spreadsheet
+    ''' cells with a progress bar (Spreadsheet). Rows are written top to bottom. Columns: 1 is the date
     ''' or label, 2 to 9 the eight amounts, 10 to 16 the seven balances, 17 to 20 the notes.
     ''' </summary>
     Friend Sub ExportSchedule(ByRef clAccount As ScheduleModule.LedgerAccount)
         Dim adjustRule As ScheduleModule.AdjustmentRule
-        Dim cDateCalc As Boolean = False
+        Dim cIsConsolidated As Boolean = False
         ' Accounts whose code equals the 7341 string take the start rule and the combined report
         ' view. All other accounts take the end rule and the lease view.
         If clAccount.Code = StringTable.ReadString(7341) Then
-            cDateCalc = True
+            cIsConsolidated = True
 
             ' In spreadsheet mode the rule comes from the settings dialog, so that dialog must
             ' hold the rule before export. Otherwise the rule comes from the current page.
             ' ScheduleModule.CurrentIndex must point at a valid page in every mode, since the loop
             ' reads the fiscal start month from it.
-            If Options.Mode = DateRangeHelper.OutputMode.[Double] Then
+            If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then
                 adjustRule = My.Forms.frmExportToExcel._selectedConsolidatedLevel
             Else
-                Dim clRow = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-                adjustRule = clRow.StartRule
+                Dim clPage = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                adjustRule = clPage.StartRule
             End If
         Else
-            If Options.Mode = DateRangeHelper.OutputMode.[Double] Then
+            If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then
                 adjustRule = My.Forms.frmExportToExcel._selectedLeaseLevel
             Else
-                Dim clRow = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-                adjustRule = clRow.EndRule
+                Dim clPage = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                adjustRule = clPage.EndRule
             End If
         End If
 
@@ -44,14 +44,14 @@ Partial Module DateRangeHelper
         Dim cTotalSum1, cTotalSum2, cTotalSum3, cTotalSum4, cTotalSum5, cTotalSum6, cTotalSum7, cTotalSum8 As Decimal
         Dim cTotalBal1, cTotalBal2, cTotalBal3, cTotalBal4, cTotalBal5, cTotalBal6, cTotalBal7 As Decimal
         Dim cResetPeriod As Boolean = False
-        Dim cNumFields1 As Integer
+        Dim cRow As Integer
         Dim cFirstRow As Integer
         Dim cYearStartRow As Integer
         ' Sizes later in this method are multiples of CellSize. Below 100000 in absolute value,
         ' the measured text is a fixed sample string. Larger thresholds measure the formatted
         ' signed threshold itself, so the cells widen to fit it. MeasureTrailingSpaces counts
         ' trailing blanks in the width. The 10000 layout width stops the text from wrapping.
-        If Options.Mode = DateRangeHelper.OutputMode.[Single] Then
+        If Options.Mode = DateRangeHelper.OutputMode.Screen Then
             Dim cStringFormat As New StringFormat
             cStringFormat.FormatFlags = StringFormatFlags.MeasureTrailingSpaces
             Dim cThreshold As Decimal = Math.Abs(clAccount.Threshold)
@@ -63,52 +63,52 @@ Partial Module DateRangeHelper
             cStringFormat.Dispose()
         End If
 
-        ' cNumFields1 is the next free row, and every write below uses it. On screen the start is
+        ' cRow is the next free row, and every write below uses it. On screen the start is
         ' 1 + 5, so data begins at row 6. For the spreadsheet, both account-block branches advance
-        ' the row twice before the +6. The non-cDateCalc branch writes its third row in place
+        ' the row twice before the +6. The non-cIsConsolidated branch writes its third row in place
         ' without advancing. Data therefore starts at row 9 either way.
-        cNumFields1 = 1
+        cRow = 1
         Select Case Options.Mode
-            Case DateRangeHelper.OutputMode.[Single]
-                cNumFields1 += 5
-            Case DateRangeHelper.OutputMode.[Double]
-                If cDateCalc Then
-                    DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(7447), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(3, 3, cNumFields1, cNumFields1, StringTable.ReadString(7470), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(7533), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clAccount.StartDate), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
-                    cNumFields1 += 1
-                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(7574), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clAccount.EndDate), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
-                    cNumFields1 += 1
+            Case DateRangeHelper.OutputMode.Screen
+                cRow += 5
+            Case DateRangeHelper.OutputMode.Spreadsheet
+                If cIsConsolidated Then
+                    DrawCellText(2, 2, cRow, cRow, StringTable.ReadString(7447), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(3, 3, cRow, cRow, StringTable.ReadString(7470), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(6, 6, cRow, cRow, StringTable.ReadString(7533), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(7, 7, cRow, cRow, CStr(clAccount.StartDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
+                    cRow += 1
+                    DrawCellText(6, 6, cRow, cRow, StringTable.ReadString(7574), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(7, 7, cRow, cRow, CStr(clAccount.EndDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
+                    cRow += 1
                 Else
-                    DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(7447), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(3, 3, cNumFields1, cNumFields1, StringTable.ReadString(7607) + clAccount.Code, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(7616), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clAccount.StartDate), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
-                    cNumFields1 += 1
-                    DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(7651), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(3, 3, cNumFields1, cNumFields1, StringTable.ReadString(7607) + clAccount.Schedule.ToString(), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(7674), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clAccount.EndDate), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
-                    cNumFields1 += 1
-                    DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(7705), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(clAccount.ClosingBalance), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Completed)
-                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(7734), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clAccount.Threshold), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(2, 2, cRow, cRow, StringTable.ReadString(7447), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(3, 3, cRow, cRow, StringTable.ReadString(7607) + clAccount.Code, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(6, 6, cRow, cRow, StringTable.ReadString(7616), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(7, 7, cRow, cRow, CStr(clAccount.StartDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
+                    cRow += 1
+                    DrawCellText(2, 2, cRow, cRow, StringTable.ReadString(7651), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(3, 3, cRow, cRow, StringTable.ReadString(7607) + clAccount.Schedule.ToString(), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(6, 6, cRow, cRow, StringTable.ReadString(7674), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(7, 7, cRow, cRow, CStr(clAccount.EndDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
+                    cRow += 1
+                    DrawCellText(2, 2, cRow, cRow, StringTable.ReadString(7705), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(3, 3, cRow, cRow, CStr(clAccount.ClosingBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Rate)
+                    DrawCellText(6, 6, cRow, cRow, StringTable.ReadString(7734), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(7, 7, cRow, cRow, CStr(clAccount.Threshold), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                 End If
-                cNumFields1 += 6
+                cRow += 6
         End Select
 
-        cFirstRow = cNumFields1
-        cYearStartRow = cNumFields1
+        cFirstRow = cRow
+        cYearStartRow = cRow
         ' Maximum is the last index the loop reaches. A ProgressBar rejects a negative Maximum, so
         ' spreadsheet export needs at least one entry.
-        If Options.Mode = DateRangeHelper.OutputMode.[Double] Then My.Forms.frmExportStatus.pgbExportStatus.Maximum = clAccount.Entries2.Count - 1
+        If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then My.Forms.frmExportStatus.pgbExportStatus.Maximum = clAccount.Entries2.Count - 1
 
         ' This is an index loop because the monthly rule looks one entry ahead.
-        For cFieldCount As Integer = 0 To clAccount.Entries2.Count - 1
-            Dim clPayment = clAccount.Entries2(cFieldCount)
+        For cEntryIndex As Integer = 0 To clAccount.Entries2.Count - 1
+            Dim clPayment = clAccount.Entries2(cEntryIndex)
             cPeriodSum1 = cPeriodSum1 + clPayment.Totals.Gross
             cPeriodSum2 = cPeriodSum2 + clPayment.Totals.Net
             cPeriodSum3 = cPeriodSum3 + clPayment.Totals.Tax
@@ -174,30 +174,30 @@ Partial Module DateRangeHelper
             ' The None rule writes one row per entry, with the notes in merged columns 17 to 20.
             ' CStr formats dates and decimals in the current culture.
             If adjustRule = ScheduleModule.AdjustmentRule.None Then
-                DrawCellText(1, 1, cNumFields1, cNumFields1, CStr(clPayment.Date), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
-                DrawCellText(2, 2, cNumFields1, cNumFields1, CStr(clPayment.Totals.Gross), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(clPayment.Totals.Net), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(4, 4, cNumFields1, cNumFields1, CStr(clPayment.Totals.Tax), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(5, 5, cNumFields1, cNumFields1, CStr(clPayment.Totals.Discount), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(6, 6, cNumFields1, cNumFields1, CStr(clPayment.Totals.Interest), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(clPayment.Totals.Penalty), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(8, 8, cNumFields1, cNumFields1, CStr(clPayment.Totals.Refund), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(9, 9, cNumFields1, cNumFields1, CStr(clPayment.Totals.Outstanding), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(10, 10, cNumFields1, cNumFields1, CStr(clPayment.Totals.NetReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(11, 11, cNumFields1, cNumFields1, CStr(clPayment.Totals.TaxReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(12, 12, cNumFields1, cNumFields1, CStr(clPayment.Totals.DiscountReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(13, 13, cNumFields1, cNumFields1, CStr(clPayment.Totals.InterestReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(14, 14, cNumFields1, cNumFields1, CStr(clPayment.Totals.PenaltyReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(15, 15, cNumFields1, cNumFields1, CStr(clPayment.Totals.RefundReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(16, 16, cNumFields1, cNumFields1, CStr(clPayment.Totals.OutstandingReserve), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(1, 1, cRow, cRow, CStr(clPayment.Date), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
+                DrawCellText(2, 2, cRow, cRow, CStr(clPayment.Totals.Gross), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(3, 3, cRow, cRow, CStr(clPayment.Totals.Net), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(4, 4, cRow, cRow, CStr(clPayment.Totals.Tax), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(5, 5, cRow, cRow, CStr(clPayment.Totals.Discount), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(6, 6, cRow, cRow, CStr(clPayment.Totals.Interest), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(7, 7, cRow, cRow, CStr(clPayment.Totals.Penalty), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(8, 8, cRow, cRow, CStr(clPayment.Totals.Refund), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(9, 9, cRow, cRow, CStr(clPayment.Totals.Outstanding), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(10, 10, cRow, cRow, CStr(clPayment.Totals.NetReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(11, 11, cRow, cRow, CStr(clPayment.Totals.TaxReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(12, 12, cRow, cRow, CStr(clPayment.Totals.DiscountReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(13, 13, cRow, cRow, CStr(clPayment.Totals.InterestReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(14, 14, cRow, cRow, CStr(clPayment.Totals.PenaltyReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(15, 15, cRow, cRow, CStr(clPayment.Totals.RefundReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(16, 16, cRow, cRow, CStr(clPayment.Totals.OutstandingReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                 ' With no flags set, only the 8043 prefix is written.
-                DrawCellText(17, 20, cNumFields1, cNumFields1, StringTable.ReadString(8043) + cNotes, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                DrawCellText(17, 20, cRow, cRow, StringTable.ReadString(8043) + cNotes, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
 
-                cNumFields1 += 1
+                cRow += 1
 
             Else
                 If adjustRule = ScheduleModule.AdjustmentRule.Monthly Then
-                    Dim cTranCharge = GetEndOfMonth(clPayment.Date)
+                    Dim cMonthEnd = GetEndOfMonth(clPayment.Date)
 
                     ' The empty Then branch is the "month continues" case. While the next entry
                     ' has the same month-end, nothing is written and the period sums keep growing.
@@ -205,28 +205,28 @@ Partial Module DateRangeHelper
                     ' differs. AndAlso stops the look-ahead from indexing past the end on the last
                     ' entry. Only adjacent entries merge, so Entries2 must be in date order to
                     ' give one row per month.
-                    If cFieldCount <> clAccount.Entries2.Count - 1 AndAlso cTranCharge = GetEndOfMonth(clAccount.Entries2(cFieldCount + 1).Date) Then
+                    If cEntryIndex <> clAccount.Entries2.Count - 1 AndAlso cMonthEnd = GetEndOfMonth(clAccount.Entries2(cEntryIndex + 1).Date) Then
                     Else
-                        DrawCellText(1, 1, cNumFields1, cNumFields1, CStr(cTranCharge), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Active)
-                        DrawCellText(2, 2, cNumFields1, cNumFields1, CStr(cPeriodSum1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(cPeriodSum2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(4, 4, cNumFields1, cNumFields1, CStr(cPeriodSum3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(5, 5, cNumFields1, cNumFields1, CStr(cPeriodSum4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(6, 6, cNumFields1, cNumFields1, CStr(cPeriodSum5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(cPeriodSum6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(8, 8, cNumFields1, cNumFields1, CStr(cPeriodSum7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(9, 9, cNumFields1, cNumFields1, CStr(cPeriodSum8), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(10, 10, cNumFields1, cNumFields1, CStr(cPeriodBal1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(11, 11, cNumFields1, cNumFields1, CStr(cPeriodBal2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(12, 12, cNumFields1, cNumFields1, CStr(cPeriodBal3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(13, 13, cNumFields1, cNumFields1, CStr(cPeriodBal4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(14, 14, cNumFields1, cNumFields1, CStr(cPeriodBal5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(15, 15, cNumFields1, cNumFields1, CStr(cPeriodBal6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                        DrawCellText(16, 16, cNumFields1, cNumFields1, CStr(cPeriodBal7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                        DrawCellText(1, 1, cRow, cRow, CStr(cMonthEnd), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
+                        DrawCellText(2, 2, cRow, cRow, CStr(cPeriodSum1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(3, 3, cRow, cRow, CStr(cPeriodSum2), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(4, 4, cRow, cRow, CStr(cPeriodSum3), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(5, 5, cRow, cRow, CStr(cPeriodSum4), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(6, 6, cRow, cRow, CStr(cPeriodSum5), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(7, 7, cRow, cRow, CStr(cPeriodSum6), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(8, 8, cRow, cRow, CStr(cPeriodSum7), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(9, 9, cRow, cRow, CStr(cPeriodSum8), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(10, 10, cRow, cRow, CStr(cPeriodBal1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(11, 11, cRow, cRow, CStr(cPeriodBal2), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(12, 12, cRow, cRow, CStr(cPeriodBal3), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(13, 13, cRow, cRow, CStr(cPeriodBal4), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(14, 14, cRow, cRow, CStr(cPeriodBal5), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(15, 15, cRow, cRow, CStr(cPeriodBal6), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(16, 16, cRow, cRow, CStr(cPeriodBal7), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                         ' The reset is deferred through cResetPeriod. The sums are cleared only
                         ' after this row has been written, and before the next entry adds to them.
                         cResetPeriod = True
-                        cNumFields1 += 1
+                        cRow += 1
                     End If
                 End If
 
@@ -243,52 +243,52 @@ Partial Module DateRangeHelper
                 cResetPeriod = False
             End If
 
-            Dim cLastTranEntry As Boolean = False
-            If cFieldCount = clAccount.Entries2.Count - 1 Then
-                cLastTranEntry = True
+            Dim cEndsYear As Boolean = False
+            If cEntryIndex = clAccount.Entries2.Count - 1 Then
+                cEndsYear = True
             Else
                 ' A year also closes at a sequence break, but only when the breaking entry falls
                 ' in the fiscal start month. A break in any other month does not end the year. The
                 ' last entry always closes it.
-                If clAccount.IsSequenceBreak(cFieldCount) And clPayment.Date.Month = ScheduleModule.Pages(ScheduleModule.CurrentIndex).FiscalYearStartMonth Then cLastTranEntry = True
+                If clAccount.IsSequenceBreak(cEntryIndex) And clPayment.Date.Month = ScheduleModule.Pages(ScheduleModule.CurrentIndex).FiscalYearStartMonth Then cEndsYear = True
             End If
-            If cLastTranEntry Then
-                ' cNumFields1 already points at the next free row, so cNumFields1 - 1 is the last
+            If cEndsYear Then
+                ' cRow already points at the next free row, so cRow - 1 is the last
                 ' detail row. It is underlined before the year row goes beneath it. The Yearly
                 ' rule has no detail rows and skips this.
                 If adjustRule = ScheduleModule.AdjustmentRule.None Or adjustRule = ScheduleModule.AdjustmentRule.Monthly Then
-                    For cClearField As Integer = 2 To 16
-                        UnderlineRange(cClearField, cClearField, cNumFields1 - 1, False)
+                    For cColumn As Integer = 2 To 16
+                        UnderlineRange(cColumn, cColumn, cRow - 1, False)
                     Next
                 End If
                 Dim cYear As Integer = clPayment.Date.Year
-                Dim clPeriod = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                Dim clPage = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
                 ' The label is the entry's calendar year, plus one when its month is later than
                 ' the fiscal start month. Example with start month 7: an entry in month 9 of year
                 ' Y gets Y+1. Month 7 of Y stays Y, because the test is strictly less. Month 3 of
                 ' Y also stays Y.
-                If clPeriod.FiscalYearStartMonth < clPayment.Date.Month Then cYear += 1
+                If clPage.FiscalYearStartMonth < clPayment.Date.Month Then cYear += 1
                 ' Literal year values are written on screen, and in both modes for the Yearly
                 ' rule. The Yearly rule writes no detail rows, so there is no range a formula
                 ' could cover. Only this branch clears the year sums. The year balances need no
                 ' clearing because the next entry overwrites them.
-                If Options.Mode = DateRangeHelper.OutputMode.[Single] Or adjustRule = ScheduleModule.AdjustmentRule.Yearly Then
-                    DrawCellText(1, 1, cNumFields1, cNumFields1, StringTable.ReadString(8054) + CStr(cYear) + StringTable.ReadString(5315), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(2, 2, cNumFields1, cNumFields1, CStr(cYearSum1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(cYearSum2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(4, 4, cNumFields1, cNumFields1, CStr(cYearSum3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(5, 5, cNumFields1, cNumFields1, CStr(cYearSum4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(6, 6, cNumFields1, cNumFields1, CStr(cYearSum5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(cYearSum6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(8, 8, cNumFields1, cNumFields1, CStr(cYearSum7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(9, 9, cNumFields1, cNumFields1, CStr(cYearSum8), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(10, 10, cNumFields1, cNumFields1, CStr(cYearBal1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(11, 11, cNumFields1, cNumFields1, CStr(cYearBal2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(12, 12, cNumFields1, cNumFields1, CStr(cYearBal3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(13, 13, cNumFields1, cNumFields1, CStr(cYearBal4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(14, 14, cNumFields1, cNumFields1, CStr(cYearBal5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(15, 15, cNumFields1, cNumFields1, CStr(cYearBal6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(16, 16, cNumFields1, cNumFields1, CStr(cYearBal7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                If Options.Mode = DateRangeHelper.OutputMode.Screen Or adjustRule = ScheduleModule.AdjustmentRule.Yearly Then
+                    DrawCellText(1, 1, cRow, cRow, StringTable.ReadString(8054) + CStr(cYear) + StringTable.ReadString(5315), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(2, 2, cRow, cRow, CStr(cYearSum1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(3, 3, cRow, cRow, CStr(cYearSum2), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(4, 4, cRow, cRow, CStr(cYearSum3), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(5, 5, cRow, cRow, CStr(cYearSum4), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(6, 6, cRow, cRow, CStr(cYearSum5), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(7, 7, cRow, cRow, CStr(cYearSum6), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(8, 8, cRow, cRow, CStr(cYearSum7), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(9, 9, cRow, cRow, CStr(cYearSum8), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(10, 10, cRow, cRow, CStr(cYearBal1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(11, 11, cRow, cRow, CStr(cYearBal2), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(12, 12, cRow, cRow, CStr(cYearBal3), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(13, 13, cRow, cRow, CStr(cYearBal4), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(14, 14, cRow, cRow, CStr(cYearBal5), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(15, 15, cRow, cRow, CStr(cYearBal6), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(16, 16, cRow, cRow, CStr(cYearBal7), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                     cYearSum1 = 0
                     cYearSum2 = 0
                     cYearSum3 = 0
@@ -299,49 +299,49 @@ Partial Module DateRangeHelper
                     cYearSum8 = 0
                 Else
                     ' Spreadsheet path for None and Monthly. The amount cells (2 to 9) become
-                    ' formulas over this year's detail rows, cYearStartRow to cNumFields1 - 1. The
+                    ' formulas over this year's detail rows, cYearStartRow to cRow - 1. The
                     ' balance cells (10 to 16) reference only the last of those rows. Example:
                     ' details on rows 9 to 20 and this year row on 21 give the range 9 to 20.
                     ' cYearStartRow is moved past this row further down, so the next year's range
                     ' does not include it.
-                    DrawCellText(1, 1, cNumFields1, cNumFields1, StringTable.ReadString(8054) + CStr(cYear), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                    DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(8069) + CStr(cYearStartRow) + StringTable.ReadString(8096) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(3, 3, cNumFields1, cNumFields1, StringTable.ReadString(8104) + CStr(cYearStartRow) + StringTable.ReadString(8131) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(4, 4, cNumFields1, cNumFields1, StringTable.ReadString(8136) + CStr(cYearStartRow) + StringTable.ReadString(8163) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(5, 5, cNumFields1, cNumFields1, StringTable.ReadString(8168) + CStr(cYearStartRow) + StringTable.ReadString(8195) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(8200) + CStr(cYearStartRow) + StringTable.ReadString(8227) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(7, 7, cNumFields1, cNumFields1, StringTable.ReadString(8232) + CStr(cYearStartRow) + StringTable.ReadString(8259) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(8, 8, cNumFields1, cNumFields1, StringTable.ReadString(8264) + CStr(cYearStartRow) + StringTable.ReadString(8291) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(9, 9, cNumFields1, cNumFields1, StringTable.ReadString(8296) + CStr(cYearStartRow) + StringTable.ReadString(8323) + CStr(cNumFields1 - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(10, 10, cNumFields1, cNumFields1, StringTable.ReadString(8328) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(11, 11, cNumFields1, cNumFields1, StringTable.ReadString(8333) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(12, 12, cNumFields1, cNumFields1, StringTable.ReadString(8338) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(13, 13, cNumFields1, cNumFields1, StringTable.ReadString(8343) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(14, 14, cNumFields1, cNumFields1, StringTable.ReadString(8348) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(15, 15, cNumFields1, cNumFields1, StringTable.ReadString(8353) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                    DrawCellText(16, 16, cNumFields1, cNumFields1, StringTable.ReadString(8358) + CStr(cNumFields1 - 1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                    DrawCellText(1, 1, cRow, cRow, StringTable.ReadString(8054) + CStr(cYear), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(2, 2, cRow, cRow, StringTable.ReadString(8069) + CStr(cYearStartRow) + StringTable.ReadString(8096) + CStr(cRow - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(3, 3, cRow, cRow, StringTable.ReadString(8104) + CStr(cYearStartRow) + StringTable.ReadString(8131) + CStr(cRow - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(4, 4, cRow, cRow, StringTable.ReadString(8136) + CStr(cYearStartRow) + StringTable.ReadString(8163) + CStr(cRow - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(5, 5, cRow, cRow, StringTable.ReadString(8168) + CStr(cYearStartRow) + StringTable.ReadString(8195) + CStr(cRow - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(6, 6, cRow, cRow, StringTable.ReadString(8200) + CStr(cYearStartRow) + StringTable.ReadString(8227) + CStr(cRow - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(7, 7, cRow, cRow, StringTable.ReadString(8232) + CStr(cYearStartRow) + StringTable.ReadString(8259) + CStr(cRow - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(8, 8, cRow, cRow, StringTable.ReadString(8264) + CStr(cYearStartRow) + StringTable.ReadString(8291) + CStr(cRow - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(9, 9, cRow, cRow, StringTable.ReadString(8296) + CStr(cYearStartRow) + StringTable.ReadString(8323) + CStr(cRow - 1) + StringTable.ReadString(8101), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(10, 10, cRow, cRow, StringTable.ReadString(8328) + CStr(cRow - 1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(11, 11, cRow, cRow, StringTable.ReadString(8333) + CStr(cRow - 1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(12, 12, cRow, cRow, StringTable.ReadString(8338) + CStr(cRow - 1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(13, 13, cRow, cRow, StringTable.ReadString(8343) + CStr(cRow - 1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(14, 14, cRow, cRow, StringTable.ReadString(8348) + CStr(cRow - 1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(15, 15, cRow, cRow, StringTable.ReadString(8353) + CStr(cRow - 1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(16, 16, cRow, cRow, StringTable.ReadString(8358) + CStr(cRow - 1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                 End If
                 ' After a year row that follows detail rows, the year row is underlined and one
                 ' blank row is skipped (+2). The next year's formula range starts below that blank
                 ' row. Under the Yearly rule, year rows follow each other with no gap.
                 If adjustRule = ScheduleModule.AdjustmentRule.None Or adjustRule = ScheduleModule.AdjustmentRule.Monthly Then
-                    For cClearField As Integer = 2 To 16
-                        UnderlineRange(cClearField, cClearField, cNumFields1, False)
+                    For cColumn As Integer = 2 To 16
+                        UnderlineRange(cColumn, cColumn, cRow, False)
                     Next
-                    cNumFields1 += 2
-                    cYearStartRow = cNumFields1
+                    cRow += 2
+                    cYearStartRow = cRow
                 Else
-                    cNumFields1 += 1
+                    cRow += 1
                 End If
             End If
-            If Options.Mode = DateRangeHelper.OutputMode.[Double] Then
+            If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then
                 ' The bar is set to the index, stepped back one, then set to the index again. A
                 ' ProgressBar repaints a lowered value at once, while a raised value may animate
                 ' under visual styles. The back step therefore keeps the bar from trailing the
                 ' export. The back step is skipped for the first two entries.
-                My.Forms.frmExportStatus.pgbExportStatus.Value = cFieldCount
-                If cFieldCount > 1 Then My.Forms.frmExportStatus.pgbExportStatus.Value = cFieldCount - 1
-                My.Forms.frmExportStatus.pgbExportStatus.Value = cFieldCount
+                My.Forms.frmExportStatus.pgbExportStatus.Value = cEntryIndex
+                If cEntryIndex > 1 Then My.Forms.frmExportStatus.pgbExportStatus.Value = cEntryIndex - 1
+                My.Forms.frmExportStatus.pgbExportStatus.Value = cEntryIndex
                 My.Forms.frmExportStatus.pgbExportStatus.Refresh()
             End If
         Next
@@ -349,58 +349,58 @@ Partial Module DateRangeHelper
         ' Under the Yearly rule the underline is drawn only once, under the last year row. One
         ' blank row is then left before the totals.
         If adjustRule = ScheduleModule.AdjustmentRule.Yearly Then
-            For cClearField As Integer = 2 To 16
-                UnderlineRange(cClearField, cClearField, cNumFields1 - 1, False)
+            For cColumn As Integer = 2 To 16
+                UnderlineRange(cColumn, cColumn, cRow - 1, False)
             Next
-            cNumFields1 += 1
+            cRow += 1
         End If
         ' Grand totals cover only the amount columns 2 to 9, and the balance columns get none. On
         ' screen they are literal sums; the spreadsheet gets formulas.
         Select Case Options.Mode
-            Case DateRangeHelper.OutputMode.[Single]
-                DrawCellText(1, 1, cNumFields1, cNumFields1, StringTable.ReadString(8363), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                DrawCellText(2, 2, cNumFields1, cNumFields1, CStr(cTotalSum1), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(3, 3, cNumFields1, cNumFields1, CStr(cTotalSum2), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(4, 4, cNumFields1, cNumFields1, CStr(cTotalSum3), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(5, 5, cNumFields1, cNumFields1, CStr(cTotalSum4), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(6, 6, cNumFields1, cNumFields1, CStr(cTotalSum5), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(7, 7, cNumFields1, cNumFields1, CStr(cTotalSum6), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(8, 8, cNumFields1, cNumFields1, CStr(cTotalSum7), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(9, 9, cNumFields1, cNumFields1, CStr(cTotalSum8), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+            Case DateRangeHelper.OutputMode.Screen
+                DrawCellText(1, 1, cRow, cRow, StringTable.ReadString(8363), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                DrawCellText(2, 2, cRow, cRow, CStr(cTotalSum1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(3, 3, cRow, cRow, CStr(cTotalSum2), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(4, 4, cRow, cRow, CStr(cTotalSum3), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(5, 5, cRow, cRow, CStr(cTotalSum4), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(6, 6, cRow, cRow, CStr(cTotalSum5), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(7, 7, cRow, cRow, CStr(cTotalSum6), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(8, 8, cRow, cRow, CStr(cTotalSum7), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(9, 9, cRow, cRow, CStr(cTotalSum8), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
 
-            Case DateRangeHelper.OutputMode.[Double]
-                DrawCellText(1, 1, cNumFields1, cNumFields1, StringTable.ReadString(8378), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-                ' The grand total ranges run from cFirstRow to cNumFields1 - 2. This skips the one
+            Case DateRangeHelper.OutputMode.Spreadsheet
+                DrawCellText(1, 1, cRow, cRow, StringTable.ReadString(8378), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                ' The grand total ranges run from cFirstRow to cRow - 2. This skips the one
                 ' blank row above the totals and ends on the last year row. Example: last year row
                 ' 30, blank row 31, totals on 32 gives cFirstRow to 30. The None/Monthly path (+2
                 ' after the year row) and the Yearly path (+1 at the year row, +1 after the loop)
                 ' both leave exactly that one blank row.
-                DrawCellText(2, 2, cNumFields1, cNumFields1, StringTable.ReadString(8391) + CStr(cFirstRow) + StringTable.ReadString(8096) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(3, 3, cNumFields1, cNumFields1, StringTable.ReadString(8439) + CStr(cFirstRow) + StringTable.ReadString(8131) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(4, 4, cNumFields1, cNumFields1, StringTable.ReadString(8478) + CStr(cFirstRow) + StringTable.ReadString(8163) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(5, 5, cNumFields1, cNumFields1, StringTable.ReadString(8517) + CStr(cFirstRow) + StringTable.ReadString(8195) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(6, 6, cNumFields1, cNumFields1, StringTable.ReadString(8556) + CStr(cFirstRow) + StringTable.ReadString(8227) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(7, 7, cNumFields1, cNumFields1, StringTable.ReadString(8595) + CStr(cFirstRow) + StringTable.ReadString(8259) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(8, 8, cNumFields1, cNumFields1, StringTable.ReadString(8634) + CStr(cFirstRow) + StringTable.ReadString(8291) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
-                DrawCellText(9, 9, cNumFields1, cNumFields1, StringTable.ReadString(8673) + CStr(cFirstRow) + StringTable.ReadString(8323) + CStr(cNumFields1 - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                DrawCellText(2, 2, cRow, cRow, StringTable.ReadString(8391) + CStr(cFirstRow) + StringTable.ReadString(8096) + CStr(cRow - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(3, 3, cRow, cRow, StringTable.ReadString(8439) + CStr(cFirstRow) + StringTable.ReadString(8131) + CStr(cRow - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(4, 4, cRow, cRow, StringTable.ReadString(8478) + CStr(cFirstRow) + StringTable.ReadString(8163) + CStr(cRow - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(5, 5, cRow, cRow, StringTable.ReadString(8517) + CStr(cFirstRow) + StringTable.ReadString(8195) + CStr(cRow - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(6, 6, cRow, cRow, StringTable.ReadString(8556) + CStr(cFirstRow) + StringTable.ReadString(8227) + CStr(cRow - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(7, 7, cRow, cRow, StringTable.ReadString(8595) + CStr(cFirstRow) + StringTable.ReadString(8259) + CStr(cRow - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(8, 8, cRow, cRow, StringTable.ReadString(8634) + CStr(cFirstRow) + StringTable.ReadString(8291) + CStr(cRow - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(9, 9, cRow, cRow, StringTable.ReadString(8673) + CStr(cFirstRow) + StringTable.ReadString(8323) + CStr(cRow - 2) + StringTable.ReadString(8430), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
 
         End Select
 
-        ' After this, cNumFields1 is one past the total row. The borders and the picture box
+        ' After this, cRow is one past the total row. The borders and the picture box
         ' height below depend on that final value.
-        For cRowCount As Integer = 2 To 9
-            UnderlineRange(cRowCount, cRowCount, cNumFields1, True)
+        For cColumn As Integer = 2 To 9
+            UnderlineRange(cColumn, cColumn, cRow, True)
         Next
-        cNumFields1 += 1
+        cRow += 1
 
         ' Both calls start at the fixed row 5 in either mode and end at the final row.
-        DrawCellBorders(1, 1, 5, cNumFields1, True)
-        DrawCellBorders(9, 9, 5, cNumFields1, True)
+        DrawCellBorders(1, 1, 5, cRow, True)
+        DrawCellBorders(9, 9, 5, cRow, True)
 
         ' The band is 20 cells wide. It starts 8% of a row above PageIndex and is 1.2 rows tall,
         ' so it overhangs by 0.08 of a row above and 0.12 below. An alpha of 35 out of 255 lets
         ' the text under it show.
-        If Options.Mode = DateRangeHelper.OutputMode.[Single] Then
+        If Options.Mode = DateRangeHelper.OutputMode.Screen Then
             Dim clRect As New Rectangle
             clRect.Y = CInt(PageIndex - CellSize.Height * 0.08)
             clRect.Height = CInt(CellSize.Height * 1.2)
@@ -414,8 +414,8 @@ Partial Module DateRangeHelper
             End Using
         End If
 
-        If Options.Mode = DateRangeHelper.OutputMode.[Single] Then
-            If cDateCalc Then
+        If Options.Mode = DateRangeHelper.OutputMode.Screen Then
+            If cIsConsolidated Then
                 ' The origin moves down by minus the picture box's Top plus 10, and everything
                 ' drawn after this call uses the moved origin: the white block and the whole
                 ' header. When the surrounding panel scrolls, the box's Top goes negative, so the
@@ -435,69 +435,69 @@ Partial Module DateRangeHelper
         End If
 
         ' This is the header's top row: 5 for the spreadsheet, 2 on screen.
-        Dim cFixWidthSize As Integer = 0
+        Dim cHeaderRow As Integer = 0
         Select Case Options.Mode
-            Case DateRangeHelper.OutputMode.[Double]
-                cFixWidthSize = 5
-            Case DateRangeHelper.OutputMode.[Single]
-                cFixWidthSize = 2
+            Case DateRangeHelper.OutputMode.Spreadsheet
+                cHeaderRow = 5
+            Case DateRangeHelper.OutputMode.Screen
+                cHeaderRow = 2
         End Select
 
-        ' The header is drawn last, starting at row cFixWidthSize: row 5 in the spreadsheet and
+        ' The header is drawn last, starting at row cHeaderRow: row 5 in the spreadsheet and
         ' row 2 on screen. This leaves one blank row above the first data row in both modes. Its
         ' first row carries the group captions over columns 2 to 9 and 10 to 16. The next two rows
         ' carry the column captions, and column 1 has a caption only on the third.
-        DrawCellText(2, 9, cFixWidthSize, cFixWidthSize, StringTable.ReadString(8712), DateRangeHelper.CellAlignment.Third, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        UnderlineRange(2, 9, cFixWidthSize, False)
-        DrawCellText(10, 16, cFixWidthSize, cFixWidthSize, StringTable.ReadString(8787), DateRangeHelper.CellAlignment.Third, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        UnderlineRange(10, 16, cFixWidthSize, False)
-        DrawCellText(1, 1, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8820), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(2, 2, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8829), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(2, 2, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8842), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(3, 3, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8853), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(3, 3, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8860), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(4, 4, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8871), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(4, 4, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(5, 5, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(5, 5, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8908), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(6, 6, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(6, 6, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(7, 7, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8942), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(7, 7, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(8, 8, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(8, 8, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(9, 9, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8959), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(9, 9, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8972), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(2, 9, cHeaderRow, cHeaderRow, StringTable.ReadString(8712), DateRangeHelper.CellAlignment.CenterAcross, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        UnderlineRange(2, 9, cHeaderRow, False)
+        DrawCellText(10, 16, cHeaderRow, cHeaderRow, StringTable.ReadString(8787), DateRangeHelper.CellAlignment.CenterAcross, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        UnderlineRange(10, 16, cHeaderRow, False)
+        DrawCellText(1, 1, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8820), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(2, 2, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8829), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(2, 2, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8842), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(3, 3, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8853), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(3, 3, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8860), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(4, 4, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8871), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(4, 4, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(5, 5, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(5, 5, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8908), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(6, 6, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(6, 6, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(7, 7, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8942), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(7, 7, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(8, 8, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(8, 8, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(9, 9, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8959), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(9, 9, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8972), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
         ' Balance columns 10 to 16 reuse the captions of amount columns 3 to 9, with column n
         ' taking those of column n - 7. Column 2 has captions of its own.
-        DrawCellText(10, 10, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8853), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(10, 10, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8860), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(11, 11, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8871), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(11, 11, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(12, 12, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(12, 12, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8908), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(13, 13, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(13, 13, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(14, 14, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8942), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(14, 14, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(15, 15, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(15, 15, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(16, 16, cFixWidthSize + 1, cFixWidthSize + 1, StringTable.ReadString(8959), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
-        DrawCellText(16, 16, cFixWidthSize + 2, cFixWidthSize + 2, StringTable.ReadString(8972), DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+        DrawCellText(10, 10, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8853), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(10, 10, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8860), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(11, 11, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8871), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(11, 11, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(12, 12, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(12, 12, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8908), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(13, 13, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8884), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(13, 13, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(14, 14, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8942), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(14, 14, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(15, 15, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8897), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(15, 15, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8927), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(16, 16, cHeaderRow + 1, cHeaderRow + 1, StringTable.ReadString(8959), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+        DrawCellText(16, 16, cHeaderRow + 2, cHeaderRow + 2, StringTable.ReadString(8972), DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
 
         ' Draws one underline under the header's last row, across columns 1 to 16.
-        For cLightLine As Integer = 1 To 16
-            UnderlineRange(cLightLine, cLightLine, cFixWidthSize + 2, False)
+        For cColumn As Integer = 1 To 16
+            UnderlineRange(cColumn, cColumn, cHeaderRow + 2, False)
         Next
 
-        ' The picture box is 20 cells wide, matching columns 1 to 20, and cNumFields1 + 1 rows
-        ' tall. It must therefore be sized after the last row is counted. Example: cNumFields1 40
+        ' The picture box is 20 cells wide, matching columns 1 to 20, and cRow + 1 rows
+        ' tall. It must therefore be sized after the last row is counted. Example: cRow 40
         ' and a 15-pixel row give 615 pixels.
-        If Options.Mode = DateRangeHelper.OutputMode.[Single] Then
-            If cDateCalc Then
+        If Options.Mode = DateRangeHelper.OutputMode.Screen Then
+            If cIsConsolidated Then
                 Dim clCombineSize As New Size
                 clCombineSize.Width = CInt(CellSize.Width * 20)
-                clCombineSize.Height = CInt(CellSize.Height * (cNumFields1 + 1))
+                clCombineSize.Height = CInt(CellSize.Height * (cRow + 1))
                 If My.Forms.MainForm.pbCombinedAmort.Size <> clCombineSize Then My.Forms.MainForm.pbCombinedAmort.Size = clCombineSize
                 ' A box that fits with 12 pixels on each side is centred. Example: a 1000-wide
                 ' panel and an 800-wide box give Left 100. A wider box has its Left capped at 12
@@ -511,7 +511,7 @@ Partial Module DateRangeHelper
                 ' The lease view follows the same sizing and centring rules as the combined view.
                 Dim clLeaseSize As New Size
                 clLeaseSize.Width = CInt(CellSize.Width * 20)
-                clLeaseSize.Height = CInt(CellSize.Height * (cNumFields1 + 1))
+                clLeaseSize.Height = CInt(CellSize.Height * (cRow + 1))
                 If My.Forms.frmEditLease.pbLeaseAmort.Size <> clLeaseSize Then My.Forms.frmEditLease.pbLeaseAmort.Size = clLeaseSize
                 If My.Forms.frmEditLease.pbLeaseAmort.Width + 24 > My.Forms.frmEditLease.pnlLeaseAmortNew.ClientSize.Width Then
                     If My.Forms.frmEditLease.pbLeaseAmort.Left > 12 Then My.Forms.frmEditLease.pbLeaseAmort.Left = 12

@@ -267,7 +267,7 @@ Partial Module ScheduleModule
             scd.FormatCode = DateRangeHelper.DefaultFormatCode
             DateRangeHelper.Options.Workbook.SetColumnStyle(1, 16, scd)
 
-            DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Double
+            DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Spreadsheet
             DateRangeHelper.Options.Workbook = DateRangeHelper.Options.Workbook
 
             DateRangeHelper.ExportSchedule(account)
@@ -306,7 +306,7 @@ Partial Module ScheduleModule
 
             DateRangeHelper.Options.Workbook.SetColumnWidth(1, 8, 14.5)
 
-            DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Double
+            DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Spreadsheet
             My.Forms.MainForm.PopulateDisclosures()
 
             Dim ppp As SLPageSettings = DateRangeHelper.Options.Workbook.GetPageSettings

@@ -17,27 +17,27 @@ Partial Public Class MainForm
         Dim month As Integer = page.FiscalYearStartMonth
         Dim row As Integer = 1
 
-        If DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single Then
+        If DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen Then
             DateRangeHelper.CellSize = DateRangeHelper.Options.Canvas.MeasureString("(000,000,000.00)  ", DateRangeHelper.BaseFont)
             DateRangeHelper.CellSize.Height *= 1.3F
         End If
 
         Dim title = Sub(text As String, size As DateRangeHelper.CellBorder)
-                        DateRangeHelper.DrawCellText(1, 8, row, row, text, DateRangeHelper.CellAlignment.First, size, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                        DateRangeHelper.DrawCellText(1, 8, row, row, text, DateRangeHelper.CellAlignment.Center, size, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
                     End Sub
         Dim label = Sub(text As String, fill As DateRangeHelper.CellFill)
-                        DateRangeHelper.DrawCellText(1, 2, row, row, text, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Short, fill, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                        DateRangeHelper.DrawCellText(1, 2, row, row, text, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, fill, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
                     End Sub
         Dim heading = Sub(column As Integer, text As String)
-                          DateRangeHelper.DrawCellText(column, column, row, row, text, DateRangeHelper.CellAlignment.First, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Pending)
+                          DateRangeHelper.DrawCellText(column, column, row, row, text, DateRangeHelper.CellAlignment.Center, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Header, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
                       End Sub
         Dim amount = Sub(column As Integer, value As Decimal)
-                         DateRangeHelper.DrawCellText(column, column, row, row, CStr(value), DateRangeHelper.CellAlignment.Second, DateRangeHelper.CellBorder.Short, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Primary, DateRangeHelper.CellDataType.Cancelled)
+                         DateRangeHelper.DrawCellText(column, column, row, row, CStr(value), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                      End Sub
 
-        title("Lease disclosures", DateRangeHelper.CellBorder.Long)
+        title("Lease disclosures", DateRangeHelper.CellBorder.Large)
         row += 1
-        title("Fiscal year ended " & DateRangeHelper.GetEndOfMonth(New Date(year, month, 1)).ToShortDateString(), DateRangeHelper.CellBorder.Short)
+        title("Fiscal year ended " & DateRangeHelper.GetEndOfMonth(New Date(year, month, 1)).ToShortDateString(), DateRangeHelper.CellBorder.Normal)
         row += 2
 
         ' Lease cost for the fiscal year.
@@ -140,7 +140,7 @@ Partial Public Class MainForm
 
         ' The picture box is 8 cells wide and row + 1 rows tall, centred in its panel like the
         ' schedule boxes.
-        If DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single Then
+        If DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen Then
             Dim boxSize As New Size(CInt(DateRangeHelper.CellSize.Width * 8), CInt(DateRangeHelper.CellSize.Height * (row + 1)))
             If pbDisclosures.Size <> boxSize Then pbDisclosures.Size = boxSize
             If pbDisclosures.Width + 24 > pnlDisclosures.ClientSize.Width Then

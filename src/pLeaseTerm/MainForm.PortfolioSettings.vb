@@ -189,7 +189,7 @@ Partial Public Class MainForm
 
             ' The shared settings must get this event's Graphics each time, because e.Graphics is
             ' only valid during this Paint call.
-            DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single
+            DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen
             DateRangeHelper.Options.Canvas = e.Graphics
 
             DateRangeHelper.Options.Canvas.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
@@ -212,7 +212,7 @@ Partial Public Class MainForm
         Dim g As System.Drawing.Graphics = e.Graphics
         ' Same setup as the amortization graph, but disclosures are drawn on every paint without
         ' the count checks.
-        DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single
+        DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen
         DateRangeHelper.Options.Canvas = e.Graphics
 
         DateRangeHelper.Options.Canvas.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit

@@ -51,7 +51,7 @@ Partial Class frmEditLease
     Private Sub PaintAmortChart(sender As Object, e As PaintEventArgs) Handles pbLeaseAmort.Paint
         ' These options are shared, so they are set again on every paint. The Graphics object is
         ' only valid for the duration of this Paint event.
-        DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Single
+        DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen
         DateRangeHelper.Options.Canvas = e.Graphics
         DateRangeHelper.Options.Canvas.TextRenderingHint = System.Drawing.Text.TextRenderingHint.ClearTypeGridFit
         ' With no pages or no accounts there is nothing to draw, and the picture stays blank.
