@@ -66,10 +66,10 @@ Public Class ExportTests
             For index As Integer = 0 To lease.Entries2.Count - 1
                 Dim entry = lease.Entries2(index)
                 Assert.Equal(CStr(entry.Date), Text(sheet, 9 + index, 1))
-                Assert.Equal(entry.Totals.Gross, sheet.Cell(9 + index, 2).GetValue(Of Decimal)())
-                Assert.Equal(entry.Totals.Interest, sheet.Cell(9 + index, 6).GetValue(Of Decimal)())
-                Assert.Equal(entry.Totals.NetReserve, sheet.Cell(9 + index, 10).GetValue(Of Decimal)())
-                Assert.Equal(entry.Totals.DiscountReserve, sheet.Cell(9 + index, 12).GetValue(Of Decimal)())
+                Assert.Equal(entry.Totals.Cash, sheet.Cell(9 + index, 2).GetValue(Of Decimal)())
+                Assert.Equal(entry.Totals.AmortizationExpense, sheet.Cell(9 + index, 6).GetValue(Of Decimal)())
+                Assert.Equal(entry.Totals.RightOfUseAssetBalance, sheet.Cell(9 + index, 10).GetValue(Of Decimal)())
+                Assert.Equal(entry.Totals.LeaseLiabilityBalance, sheet.Cell(9 + index, 12).GetValue(Of Decimal)())
             Next
             ' The year row follows the detail rows.
             Assert.Equal("2024", Text(sheet, 9 + lease.Entries2.Count, 1))
@@ -98,7 +98,7 @@ Public Class ExportTests
             Assert.True(File.Exists(Path.Combine(_folder, "Portfolio(1).xlsx")))
             Dim sheet = book.Worksheet("1")
             Assert.Equal("2024", Text(sheet, 9, 1))
-            Assert.Equal(TestSupport.Lease(0).Entries2.Sum(Function(e) e.Totals.Gross), sheet.Cell(9, 2).GetValue(Of Decimal)())
+            Assert.Equal(TestSupport.Lease(0).Entries2.Sum(Function(e) e.Totals.Cash), sheet.Cell(9, 2).GetValue(Of Decimal)())
             Assert.Equal("", Text(sheet, 10, 1))
         End Using
     End Sub

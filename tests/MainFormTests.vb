@@ -124,14 +124,14 @@ Public Class MainFormTests
 
         ' A year ending in February: March starts a new fiscal year, so the amortisation to
         ' date restarts there and the years run to 2025.
-        Assert.Equal(1959.2D, TestSupport.Lease(0).Entries2(2).Totals.InterestReserve)
+        Assert.Equal(1959.2D, TestSupport.Lease(0).Entries2(2).Totals.AmortizationExpenseYearToDate)
         Dim page = Current()
         page.IsModified = False
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
         _form.cmbFYEMonth.SelectedIndex = 1
         Assert.Equal(2, Current().FiscalYearStartMonth)
         Assert.True(Current().IsModified)
-        Assert.Equal(979.6D, TestSupport.Lease(0).Entries2(2).Totals.InterestReserve)
+        Assert.Equal(979.6D, TestSupport.Lease(0).Entries2(2).Totals.AmortizationExpenseYearToDate)
         Assert.Equal({2024, 2025}, _form.cmbDisclosureYear.Items.Cast(Of Integer)().ToArray())
 
         page = Current()

@@ -21,28 +21,28 @@ Public Class ScheduleEngineTests
         Assert.Equal({0D, 29.7D, 19.9D, 10D}, lease.Entries2.Select(Function(e) e.Debit).ToArray())
 
         Dim opening = lease.Entries2(0).Totals
-        Assert.Equal(2970.4D, opening.NetReserve)           ' right-of-use asset
-        Assert.Equal(-2970.4D, opening.DiscountReserve)     ' lease liability
+        Assert.Equal(2970.4D, opening.RightOfUseAssetBalance)           ' right-of-use asset
+        Assert.Equal(-2970.4D, opening.LeaseLiabilityBalance)     ' lease liability
 
         ' February: payment 1010 = interest 29.70 + principal 980.30; amortisation is the monthly
         ' share of 2970.40 over 1/31 + 2 + 1 months, 979.60.
         Dim february = lease.Entries2(1).Totals
-        Assert.Equal(-1010D, february.Gross)
-        Assert.Equal(980.3D, february.Discount)
-        Assert.Equal(29.7D, february.Penalty)
-        Assert.Equal(979.6D, february.Interest)
-        Assert.Equal(-979.6D, february.TaxReserve)
-        Assert.Equal(-1990.1D, february.DiscountReserve)
-        Assert.Equal(24 + 128, february.Count)
+        Assert.Equal(-1010D, february.Cash)
+        Assert.Equal(980.3D, february.LeaseLiability)
+        Assert.Equal(29.7D, february.InterestExpense)
+        Assert.Equal(979.6D, february.AmortizationExpense)
+        Assert.Equal(-979.6D, february.AccumulatedAmortizationBalance)
+        Assert.Equal(-1990.1D, february.LeaseLiabilityBalance)
+        Assert.Equal(24 + 128, february.NoteFlags)
 
         ' April closes the lease: the liability is paid off, and the 31.60 the start month's share
         ' left on the asset is written off.
         Dim april = lease.Entries2(3).Totals
-        Assert.Equal(0D, april.DiscountReserve)
-        Assert.Equal(0D, april.NetReserve)
-        Assert.Equal(31.6D, april.Outstanding)
-        Assert.Equal(31.6D, april.OutstandingReserve)
-        Assert.Equal(59.6D, april.PenaltyReserve)
+        Assert.Equal(0D, april.LeaseLiabilityBalance)
+        Assert.Equal(0D, april.RightOfUseAssetBalance)
+        Assert.Equal(31.6D, april.TerminationLoss)
+        Assert.Equal(31.6D, april.TerminationLossYearToDate)
+        Assert.Equal(59.6D, april.InterestExpenseYearToDate)
     End Sub
 
     <Fact>
@@ -62,11 +62,11 @@ Public Class ScheduleEngineTests
         Dim marker = lease.Entries2.Last().Totals
         ' 16 of the 32 days from 29 Feb to 31 Mar: interest 19.90 / 2 = 9.95, amortisation
         ' 979.60 / 2 = 489.80.
-        Assert.Equal(9.95D, marker.Penalty)
-        Assert.Equal(489.8D, marker.Interest)
+        Assert.Equal(9.95D, marker.InterestExpense)
+        Assert.Equal(489.8D, marker.AmortizationExpense)
         ' Loss = consideration 500 + asset (2970.40 - 1469.40) - liability (1990.10 + 9.95) = 0.95.
         Assert.Equal(0.95D, lease.MinAmount)
-        Assert.Equal(0.95D, marker.OutstandingReserve)
+        Assert.Equal(0.95D, marker.TerminationLossYearToDate)
     End Sub
 
     <Fact>
@@ -83,11 +83,11 @@ Public Class ScheduleEngineTests
         ' One entry per date, in order.
         Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#, #5/31/2024#}, section.Entries2.Select(Function(e) e.Date).ToArray())
         ' March carries both leases' payments.
-        Assert.Equal(-2020D, section.Entries2(2).Totals.Gross)
+        Assert.Equal(-2020D, section.Entries2(2).Totals.Cash)
         ' The balances run over the whole schedule.
         Dim allEntries = first.Entries2.Concat(second.Entries2)
-        Assert.Equal(allEntries.Sum(Function(e) e.Totals.Discount), section.Entries2.Last().Totals.DiscountReserve)
-        Assert.Equal(allEntries.Where(Function(e) e.Date <= #2/29/2024#).Sum(Function(e) e.Totals.Net), section.Entries2(1).Totals.NetReserve)
+        Assert.Equal(allEntries.Sum(Function(e) e.Totals.LeaseLiability), section.Entries2.Last().Totals.LeaseLiabilityBalance)
+        Assert.Equal(allEntries.Where(Function(e) e.Date <= #2/29/2024#).Sum(Function(e) e.Totals.RightOfUseAsset), section.Entries2(1).Totals.RightOfUseAssetBalance)
         ' Merging again starts over.
         page.MergeSections()
         Assert.Equal(first.Threshold + second.Threshold, ScheduleModule.Pages(ScheduleModule.CurrentIndex).Section.Threshold)

@@ -34,15 +34,15 @@ Partial Module DateRangeHelper
         End If
 
         ' Three tiers of running figures. Period figures are cleared after each monthly row, Year
-        ' figures after each literal year row, and Total figures never. The Sum values add every
-        ' entry's amounts. The Bal values are overwritten, so a summary row shows the latest
-        ' entry's balances rather than an addition.
-        Dim cPeriodSum1, cPeriodSum2, cPeriodSum3, cPeriodSum4, cPeriodSum5, cPeriodSum6, cPeriodSum7, cPeriodSum8 As Decimal
-        Dim cPeriodBal1, cPeriodBal2, cPeriodBal3, cPeriodBal4, cPeriodBal5, cPeriodBal6, cPeriodBal7 As Decimal
-        Dim cYearSum1, cYearSum2, cYearSum3, cYearSum4, cYearSum5, cYearSum6, cYearSum7, cYearSum8 As Decimal
-        Dim cYearBal1, cYearBal2, cYearBal3, cYearBal4, cYearBal5, cYearBal6, cYearBal7 As Decimal
-        Dim cTotalSum1, cTotalSum2, cTotalSum3, cTotalSum4, cTotalSum5, cTotalSum6, cTotalSum7, cTotalSum8 As Decimal
-        Dim cTotalBal1, cTotalBal2, cTotalBal3, cTotalBal4, cTotalBal5, cTotalBal6, cTotalBal7 As Decimal
+        ' figures after each literal year row, and Total figures never. The first eight of each
+        ' tier add every entry's amounts. The balance and year-to-date values are overwritten, so a
+        ' summary row shows the latest entry's figures rather than an addition.
+        Dim cPeriodCash, cPeriodRightOfUseAsset, cPeriodAccumulatedAmortization, cPeriodLeaseLiability, cPeriodAmortizationExpense, cPeriodInterestExpense, cPeriodOperatingLeaseCost, cPeriodTerminationLoss As Decimal
+        Dim cPeriodRightOfUseAssetBalance, cPeriodAccumulatedAmortizationBalance, cPeriodLeaseLiabilityBalance, cPeriodAmortizationExpenseYearToDate, cPeriodInterestExpenseYearToDate, cPeriodOperatingLeaseCostYearToDate, cPeriodTerminationLossYearToDate As Decimal
+        Dim cYearCash, cYearRightOfUseAsset, cYearAccumulatedAmortization, cYearLeaseLiability, cYearAmortizationExpense, cYearInterestExpense, cYearOperatingLeaseCost, cYearTerminationLoss As Decimal
+        Dim cYearRightOfUseAssetBalance, cYearAccumulatedAmortizationBalance, cYearLeaseLiabilityBalance, cYearAmortizationExpenseYearToDate, cYearInterestExpenseYearToDate, cYearOperatingLeaseCostYearToDate, cYearTerminationLossYearToDate As Decimal
+        Dim cTotalCash, cTotalRightOfUseAsset, cTotalAccumulatedAmortization, cTotalLeaseLiability, cTotalAmortizationExpense, cTotalInterestExpense, cTotalOperatingLeaseCost, cTotalTerminationLoss As Decimal
+        Dim cTotalRightOfUseAssetBalance, cTotalAccumulatedAmortizationBalance, cTotalLeaseLiabilityBalance, cTotalAmortizationExpenseYearToDate, cTotalInterestExpenseYearToDate, cTotalOperatingLeaseCostYearToDate, cTotalTerminationLossYearToDate As Decimal
         Dim cResetPeriod As Boolean = False
         Dim cRow As Integer
         Dim cFirstRow As Integer
@@ -109,62 +109,62 @@ Partial Module DateRangeHelper
         ' This is an index loop because the monthly rule looks one entry ahead.
         For cEntryIndex As Integer = 0 To clAccount.Entries2.Count - 1
             Dim clPayment = clAccount.Entries2(cEntryIndex)
-            cPeriodSum1 = cPeriodSum1 + clPayment.Totals.Gross
-            cPeriodSum2 = cPeriodSum2 + clPayment.Totals.Net
-            cPeriodSum3 = cPeriodSum3 + clPayment.Totals.Tax
-            cPeriodSum4 = cPeriodSum4 + clPayment.Totals.Discount
-            cPeriodSum5 = cPeriodSum5 + clPayment.Totals.Interest
-            cPeriodSum6 = cPeriodSum6 + clPayment.Totals.Penalty
-            cPeriodSum7 = cPeriodSum7 + clPayment.Totals.Refund
-            cPeriodSum8 = cPeriodSum8 + clPayment.Totals.Outstanding
-            cPeriodBal1 = clPayment.Totals.NetReserve
-            cPeriodBal2 = clPayment.Totals.TaxReserve
-            cPeriodBal3 = clPayment.Totals.DiscountReserve
-            cPeriodBal4 = clPayment.Totals.InterestReserve
-            cPeriodBal5 = clPayment.Totals.PenaltyReserve
-            cPeriodBal6 = clPayment.Totals.RefundReserve
-            cPeriodBal7 = clPayment.Totals.OutstandingReserve
-            cYearSum1 = cYearSum1 + clPayment.Totals.Gross
-            cYearSum2 = cYearSum2 + clPayment.Totals.Net
-            cYearSum3 = cYearSum3 + clPayment.Totals.Tax
-            cYearSum4 = cYearSum4 + clPayment.Totals.Discount
-            cYearSum5 = cYearSum5 + clPayment.Totals.Interest
-            cYearSum6 = cYearSum6 + clPayment.Totals.Penalty
-            cYearSum7 = cYearSum7 + clPayment.Totals.Refund
-            cYearSum8 = cYearSum8 + clPayment.Totals.Outstanding
-            cYearBal1 = clPayment.Totals.NetReserve
-            cYearBal2 = clPayment.Totals.TaxReserve
-            cYearBal3 = clPayment.Totals.DiscountReserve
-            cYearBal4 = clPayment.Totals.InterestReserve
-            cYearBal5 = clPayment.Totals.PenaltyReserve
-            cYearBal6 = clPayment.Totals.RefundReserve
-            cYearBal7 = clPayment.Totals.OutstandingReserve
-            cTotalSum1 = cTotalSum1 + clPayment.Totals.Gross
-            cTotalSum2 = cTotalSum2 + clPayment.Totals.Net
-            cTotalSum3 = cTotalSum3 + clPayment.Totals.Tax
-            cTotalSum4 = cTotalSum4 + clPayment.Totals.Discount
-            cTotalSum5 = cTotalSum5 + clPayment.Totals.Interest
-            cTotalSum6 = cTotalSum6 + clPayment.Totals.Penalty
-            cTotalSum7 = cTotalSum7 + clPayment.Totals.Refund
-            cTotalSum8 = cTotalSum8 + clPayment.Totals.Outstanding
-            cTotalBal1 = clPayment.Totals.NetReserve
-            cTotalBal2 = clPayment.Totals.TaxReserve
-            cTotalBal3 = clPayment.Totals.DiscountReserve
-            cTotalBal4 = clPayment.Totals.InterestReserve
-            cTotalBal5 = clPayment.Totals.PenaltyReserve
-            cTotalBal6 = clPayment.Totals.RefundReserve
-            cTotalBal7 = clPayment.Totals.OutstandingReserve
+            cPeriodCash = cPeriodCash + clPayment.Totals.Cash
+            cPeriodRightOfUseAsset = cPeriodRightOfUseAsset + clPayment.Totals.RightOfUseAsset
+            cPeriodAccumulatedAmortization = cPeriodAccumulatedAmortization + clPayment.Totals.AccumulatedAmortization
+            cPeriodLeaseLiability = cPeriodLeaseLiability + clPayment.Totals.LeaseLiability
+            cPeriodAmortizationExpense = cPeriodAmortizationExpense + clPayment.Totals.AmortizationExpense
+            cPeriodInterestExpense = cPeriodInterestExpense + clPayment.Totals.InterestExpense
+            cPeriodOperatingLeaseCost = cPeriodOperatingLeaseCost + clPayment.Totals.OperatingLeaseCost
+            cPeriodTerminationLoss = cPeriodTerminationLoss + clPayment.Totals.TerminationLoss
+            cPeriodRightOfUseAssetBalance = clPayment.Totals.RightOfUseAssetBalance
+            cPeriodAccumulatedAmortizationBalance = clPayment.Totals.AccumulatedAmortizationBalance
+            cPeriodLeaseLiabilityBalance = clPayment.Totals.LeaseLiabilityBalance
+            cPeriodAmortizationExpenseYearToDate = clPayment.Totals.AmortizationExpenseYearToDate
+            cPeriodInterestExpenseYearToDate = clPayment.Totals.InterestExpenseYearToDate
+            cPeriodOperatingLeaseCostYearToDate = clPayment.Totals.OperatingLeaseCostYearToDate
+            cPeriodTerminationLossYearToDate = clPayment.Totals.TerminationLossYearToDate
+            cYearCash = cYearCash + clPayment.Totals.Cash
+            cYearRightOfUseAsset = cYearRightOfUseAsset + clPayment.Totals.RightOfUseAsset
+            cYearAccumulatedAmortization = cYearAccumulatedAmortization + clPayment.Totals.AccumulatedAmortization
+            cYearLeaseLiability = cYearLeaseLiability + clPayment.Totals.LeaseLiability
+            cYearAmortizationExpense = cYearAmortizationExpense + clPayment.Totals.AmortizationExpense
+            cYearInterestExpense = cYearInterestExpense + clPayment.Totals.InterestExpense
+            cYearOperatingLeaseCost = cYearOperatingLeaseCost + clPayment.Totals.OperatingLeaseCost
+            cYearTerminationLoss = cYearTerminationLoss + clPayment.Totals.TerminationLoss
+            cYearRightOfUseAssetBalance = clPayment.Totals.RightOfUseAssetBalance
+            cYearAccumulatedAmortizationBalance = clPayment.Totals.AccumulatedAmortizationBalance
+            cYearLeaseLiabilityBalance = clPayment.Totals.LeaseLiabilityBalance
+            cYearAmortizationExpenseYearToDate = clPayment.Totals.AmortizationExpenseYearToDate
+            cYearInterestExpenseYearToDate = clPayment.Totals.InterestExpenseYearToDate
+            cYearOperatingLeaseCostYearToDate = clPayment.Totals.OperatingLeaseCostYearToDate
+            cYearTerminationLossYearToDate = clPayment.Totals.TerminationLossYearToDate
+            cTotalCash = cTotalCash + clPayment.Totals.Cash
+            cTotalRightOfUseAsset = cTotalRightOfUseAsset + clPayment.Totals.RightOfUseAsset
+            cTotalAccumulatedAmortization = cTotalAccumulatedAmortization + clPayment.Totals.AccumulatedAmortization
+            cTotalLeaseLiability = cTotalLeaseLiability + clPayment.Totals.LeaseLiability
+            cTotalAmortizationExpense = cTotalAmortizationExpense + clPayment.Totals.AmortizationExpense
+            cTotalInterestExpense = cTotalInterestExpense + clPayment.Totals.InterestExpense
+            cTotalOperatingLeaseCost = cTotalOperatingLeaseCost + clPayment.Totals.OperatingLeaseCost
+            cTotalTerminationLoss = cTotalTerminationLoss + clPayment.Totals.TerminationLoss
+            cTotalRightOfUseAssetBalance = clPayment.Totals.RightOfUseAssetBalance
+            cTotalAccumulatedAmortizationBalance = clPayment.Totals.AccumulatedAmortizationBalance
+            cTotalLeaseLiabilityBalance = clPayment.Totals.LeaseLiabilityBalance
+            cTotalAmortizationExpenseYearToDate = clPayment.Totals.AmortizationExpenseYearToDate
+            cTotalInterestExpenseYearToDate = clPayment.Totals.InterestExpenseYearToDate
+            cTotalOperatingLeaseCostYearToDate = clPayment.Totals.OperatingLeaseCostYearToDate
+            cTotalTerminationLossYearToDate = clPayment.Totals.TerminationLossYearToDate
             Dim cNotes As String = ""
             ' Bits are tested in the order 1, 2, 4, 128, 16, 32, 8, 256, and the notes appear in
             ' that order. Bit 64 and bits above 256 add no text.
-            If (clPayment.Totals.Count And 1) <> 0 Then cNotes += StringTable.ReadString(7769)
-            If (clPayment.Totals.Count And 2) <> 0 Then cNotes += StringTable.ReadString(7796)
-            If (clPayment.Totals.Count And 4) <> 0 Then cNotes += StringTable.ReadString(7837)
-            If (clPayment.Totals.Count And 128) <> 0 Then cNotes += StringTable.ReadString(7878)
-            If (clPayment.Totals.Count And 16) <> 0 Then cNotes += StringTable.ReadString(7899)
-            If (clPayment.Totals.Count And 32) <> 0 Then cNotes += StringTable.ReadString(7934)
-            If (clPayment.Totals.Count And 8) <> 0 Then cNotes += StringTable.ReadString(7973)
-            If (clPayment.Totals.Count And 256) <> 0 Then cNotes += StringTable.ReadString(8004)
+            If (clPayment.Totals.NoteFlags And 1) <> 0 Then cNotes += StringTable.ReadString(7769)
+            If (clPayment.Totals.NoteFlags And 2) <> 0 Then cNotes += StringTable.ReadString(7796)
+            If (clPayment.Totals.NoteFlags And 4) <> 0 Then cNotes += StringTable.ReadString(7837)
+            If (clPayment.Totals.NoteFlags And 128) <> 0 Then cNotes += StringTable.ReadString(7878)
+            If (clPayment.Totals.NoteFlags And 16) <> 0 Then cNotes += StringTable.ReadString(7899)
+            If (clPayment.Totals.NoteFlags And 32) <> 0 Then cNotes += StringTable.ReadString(7934)
+            If (clPayment.Totals.NoteFlags And 8) <> 0 Then cNotes += StringTable.ReadString(7973)
+            If (clPayment.Totals.NoteFlags And 256) <> 0 Then cNotes += StringTable.ReadString(8004)
             ' Each note string is expected to end in a two-character separator, and the last two
             ' characters are cut off. Example: flags 5 sets bits 1 and 4, so the 7769 and 7837
             ' strings are joined in that order and the final two characters dropped. With no flags
@@ -175,21 +175,21 @@ Partial Module DateRangeHelper
             ' CStr formats dates and decimals in the current culture.
             If adjustRule = ScheduleModule.AdjustmentRule.None Then
                 DrawCellText(1, 1, cRow, cRow, CStr(clPayment.Date), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
-                DrawCellText(2, 2, cRow, cRow, CStr(clPayment.Totals.Gross), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(3, 3, cRow, cRow, CStr(clPayment.Totals.Net), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(4, 4, cRow, cRow, CStr(clPayment.Totals.Tax), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(5, 5, cRow, cRow, CStr(clPayment.Totals.Discount), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(6, 6, cRow, cRow, CStr(clPayment.Totals.Interest), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(7, 7, cRow, cRow, CStr(clPayment.Totals.Penalty), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(8, 8, cRow, cRow, CStr(clPayment.Totals.Refund), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(9, 9, cRow, cRow, CStr(clPayment.Totals.Outstanding), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(10, 10, cRow, cRow, CStr(clPayment.Totals.NetReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(11, 11, cRow, cRow, CStr(clPayment.Totals.TaxReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(12, 12, cRow, cRow, CStr(clPayment.Totals.DiscountReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(13, 13, cRow, cRow, CStr(clPayment.Totals.InterestReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(14, 14, cRow, cRow, CStr(clPayment.Totals.PenaltyReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(15, 15, cRow, cRow, CStr(clPayment.Totals.RefundReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(16, 16, cRow, cRow, CStr(clPayment.Totals.OutstandingReserve), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(2, 2, cRow, cRow, CStr(clPayment.Totals.Cash), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(3, 3, cRow, cRow, CStr(clPayment.Totals.RightOfUseAsset), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(4, 4, cRow, cRow, CStr(clPayment.Totals.AccumulatedAmortization), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(5, 5, cRow, cRow, CStr(clPayment.Totals.LeaseLiability), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(6, 6, cRow, cRow, CStr(clPayment.Totals.AmortizationExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(7, 7, cRow, cRow, CStr(clPayment.Totals.InterestExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(8, 8, cRow, cRow, CStr(clPayment.Totals.OperatingLeaseCost), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(9, 9, cRow, cRow, CStr(clPayment.Totals.TerminationLoss), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(10, 10, cRow, cRow, CStr(clPayment.Totals.RightOfUseAssetBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(11, 11, cRow, cRow, CStr(clPayment.Totals.AccumulatedAmortizationBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(12, 12, cRow, cRow, CStr(clPayment.Totals.LeaseLiabilityBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(13, 13, cRow, cRow, CStr(clPayment.Totals.AmortizationExpenseYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(14, 14, cRow, cRow, CStr(clPayment.Totals.InterestExpenseYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(15, 15, cRow, cRow, CStr(clPayment.Totals.OperatingLeaseCostYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(16, 16, cRow, cRow, CStr(clPayment.Totals.TerminationLossYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                 ' With no flags set, only the 8043 prefix is written.
                 DrawCellText(17, 20, cRow, cRow, StringTable.ReadString(8043) + cNotes, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
 
@@ -208,21 +208,21 @@ Partial Module DateRangeHelper
                     If cEntryIndex <> clAccount.Entries2.Count - 1 AndAlso cMonthEnd = GetEndOfMonth(clAccount.Entries2(cEntryIndex + 1).Date) Then
                     Else
                         DrawCellText(1, 1, cRow, cRow, CStr(cMonthEnd), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
-                        DrawCellText(2, 2, cRow, cRow, CStr(cPeriodSum1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(3, 3, cRow, cRow, CStr(cPeriodSum2), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(4, 4, cRow, cRow, CStr(cPeriodSum3), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(5, 5, cRow, cRow, CStr(cPeriodSum4), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(6, 6, cRow, cRow, CStr(cPeriodSum5), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(7, 7, cRow, cRow, CStr(cPeriodSum6), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(8, 8, cRow, cRow, CStr(cPeriodSum7), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(9, 9, cRow, cRow, CStr(cPeriodSum8), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(10, 10, cRow, cRow, CStr(cPeriodBal1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(11, 11, cRow, cRow, CStr(cPeriodBal2), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(12, 12, cRow, cRow, CStr(cPeriodBal3), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(13, 13, cRow, cRow, CStr(cPeriodBal4), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(14, 14, cRow, cRow, CStr(cPeriodBal5), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(15, 15, cRow, cRow, CStr(cPeriodBal6), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                        DrawCellText(16, 16, cRow, cRow, CStr(cPeriodBal7), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(2, 2, cRow, cRow, CStr(cPeriodCash), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(3, 3, cRow, cRow, CStr(cPeriodRightOfUseAsset), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(4, 4, cRow, cRow, CStr(cPeriodAccumulatedAmortization), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(5, 5, cRow, cRow, CStr(cPeriodLeaseLiability), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(6, 6, cRow, cRow, CStr(cPeriodAmortizationExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(7, 7, cRow, cRow, CStr(cPeriodInterestExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(8, 8, cRow, cRow, CStr(cPeriodOperatingLeaseCost), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(9, 9, cRow, cRow, CStr(cPeriodTerminationLoss), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(10, 10, cRow, cRow, CStr(cPeriodRightOfUseAssetBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(11, 11, cRow, cRow, CStr(cPeriodAccumulatedAmortizationBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(12, 12, cRow, cRow, CStr(cPeriodLeaseLiabilityBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(13, 13, cRow, cRow, CStr(cPeriodAmortizationExpenseYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(14, 14, cRow, cRow, CStr(cPeriodInterestExpenseYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(15, 15, cRow, cRow, CStr(cPeriodOperatingLeaseCostYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                        DrawCellText(16, 16, cRow, cRow, CStr(cPeriodTerminationLossYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                         ' The reset is deferred through cResetPeriod. The sums are cleared only
                         ' after this row has been written, and before the next entry adds to them.
                         cResetPeriod = True
@@ -232,14 +232,14 @@ Partial Module DateRangeHelper
 
             End If
             If cResetPeriod Then
-                cPeriodSum1 = 0
-                cPeriodSum2 = 0
-                cPeriodSum3 = 0
-                cPeriodSum4 = 0
-                cPeriodSum5 = 0
-                cPeriodSum6 = 0
-                cPeriodSum7 = 0
-                cPeriodSum8 = 0
+                cPeriodCash = 0
+                cPeriodRightOfUseAsset = 0
+                cPeriodAccumulatedAmortization = 0
+                cPeriodLeaseLiability = 0
+                cPeriodAmortizationExpense = 0
+                cPeriodInterestExpense = 0
+                cPeriodOperatingLeaseCost = 0
+                cPeriodTerminationLoss = 0
                 cResetPeriod = False
             End If
 
@@ -274,29 +274,29 @@ Partial Module DateRangeHelper
                 ' clearing because the next entry overwrites them.
                 If Options.Mode = DateRangeHelper.OutputMode.Screen Or adjustRule = ScheduleModule.AdjustmentRule.Yearly Then
                     DrawCellText(1, 1, cRow, cRow, StringTable.ReadString(8054) + CStr(cYear) + StringTable.ReadString(5315), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
-                    DrawCellText(2, 2, cRow, cRow, CStr(cYearSum1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(3, 3, cRow, cRow, CStr(cYearSum2), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(4, 4, cRow, cRow, CStr(cYearSum3), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(5, 5, cRow, cRow, CStr(cYearSum4), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(6, 6, cRow, cRow, CStr(cYearSum5), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(7, 7, cRow, cRow, CStr(cYearSum6), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(8, 8, cRow, cRow, CStr(cYearSum7), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(9, 9, cRow, cRow, CStr(cYearSum8), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(10, 10, cRow, cRow, CStr(cYearBal1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(11, 11, cRow, cRow, CStr(cYearBal2), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(12, 12, cRow, cRow, CStr(cYearBal3), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(13, 13, cRow, cRow, CStr(cYearBal4), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(14, 14, cRow, cRow, CStr(cYearBal5), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(15, 15, cRow, cRow, CStr(cYearBal6), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    DrawCellText(16, 16, cRow, cRow, CStr(cYearBal7), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                    cYearSum1 = 0
-                    cYearSum2 = 0
-                    cYearSum3 = 0
-                    cYearSum4 = 0
-                    cYearSum5 = 0
-                    cYearSum6 = 0
-                    cYearSum7 = 0
-                    cYearSum8 = 0
+                    DrawCellText(2, 2, cRow, cRow, CStr(cYearCash), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(3, 3, cRow, cRow, CStr(cYearRightOfUseAsset), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(4, 4, cRow, cRow, CStr(cYearAccumulatedAmortization), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(5, 5, cRow, cRow, CStr(cYearLeaseLiability), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(6, 6, cRow, cRow, CStr(cYearAmortizationExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(7, 7, cRow, cRow, CStr(cYearInterestExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(8, 8, cRow, cRow, CStr(cYearOperatingLeaseCost), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(9, 9, cRow, cRow, CStr(cYearTerminationLoss), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(10, 10, cRow, cRow, CStr(cYearRightOfUseAssetBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(11, 11, cRow, cRow, CStr(cYearAccumulatedAmortizationBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(12, 12, cRow, cRow, CStr(cYearLeaseLiabilityBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(13, 13, cRow, cRow, CStr(cYearAmortizationExpenseYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(14, 14, cRow, cRow, CStr(cYearInterestExpenseYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(15, 15, cRow, cRow, CStr(cYearOperatingLeaseCostYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(16, 16, cRow, cRow, CStr(cYearTerminationLossYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    cYearCash = 0
+                    cYearRightOfUseAsset = 0
+                    cYearAccumulatedAmortization = 0
+                    cYearLeaseLiability = 0
+                    cYearAmortizationExpense = 0
+                    cYearInterestExpense = 0
+                    cYearOperatingLeaseCost = 0
+                    cYearTerminationLoss = 0
                 Else
                     ' Spreadsheet path for None and Monthly. The amount cells (2 to 9) become
                     ' formulas over this year's detail rows, cYearStartRow to cRow - 1. The
@@ -359,14 +359,14 @@ Partial Module DateRangeHelper
         Select Case Options.Mode
             Case DateRangeHelper.OutputMode.Screen
                 DrawCellText(1, 1, cRow, cRow, StringTable.ReadString(8363), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
-                DrawCellText(2, 2, cRow, cRow, CStr(cTotalSum1), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(3, 3, cRow, cRow, CStr(cTotalSum2), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(4, 4, cRow, cRow, CStr(cTotalSum3), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(5, 5, cRow, cRow, CStr(cTotalSum4), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(6, 6, cRow, cRow, CStr(cTotalSum5), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(7, 7, cRow, cRow, CStr(cTotalSum6), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(8, 8, cRow, cRow, CStr(cTotalSum7), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(9, 9, cRow, cRow, CStr(cTotalSum8), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(2, 2, cRow, cRow, CStr(cTotalCash), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(3, 3, cRow, cRow, CStr(cTotalRightOfUseAsset), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(4, 4, cRow, cRow, CStr(cTotalAccumulatedAmortization), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(5, 5, cRow, cRow, CStr(cTotalLeaseLiability), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(6, 6, cRow, cRow, CStr(cTotalAmortizationExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(7, 7, cRow, cRow, CStr(cTotalInterestExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(8, 8, cRow, cRow, CStr(cTotalOperatingLeaseCost), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(9, 9, cRow, cRow, CStr(cTotalTerminationLoss), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
 
             Case DateRangeHelper.OutputMode.Spreadsheet
                 DrawCellText(1, 1, cRow, cRow, StringTable.ReadString(8378), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)

@@ -140,11 +140,11 @@ Partial Module ScheduleModule
 
 
                                         row.Debit +=
-                                            entry.Totals.NetReserve
+                                            entry.Totals.RightOfUseAssetBalance
 
 
                                         row.Balance +=
-                                            entry.Totals.TaxReserve
+                                            entry.Totals.AccumulatedAmortizationBalance
 
 
                                         found = True
@@ -163,11 +163,11 @@ Partial Module ScheduleModule
                             If found = False Then
 
                                 row.Debit +=
-                                    account.Entries2.Last.Totals.NetReserve
+                                    account.Entries2.Last.Totals.RightOfUseAssetBalance
 
 
                                 row.Balance +=
-                                    account.Entries2.Last.Totals.TaxReserve
+                                    account.Entries2.Last.Totals.AccumulatedAmortizationBalance
 
                             End If
 
@@ -189,11 +189,11 @@ Partial Module ScheduleModule
                                         month Then
 
                                         row.Credit +=
-                                            entry.Totals.NetReserve
+                                            entry.Totals.RightOfUseAssetBalance
 
 
                                         row.Tax +=
-                                            entry.Totals.TaxReserve
+                                            entry.Totals.AccumulatedAmortizationBalance
 
 
                                         found = True
@@ -210,11 +210,11 @@ Partial Module ScheduleModule
                             If found = False Then
 
                                 row.Credit +=
-                                    account.Entries2.Last.Totals.NetReserve
+                                    account.Entries2.Last.Totals.RightOfUseAssetBalance
 
 
                                 row.Tax +=
-                                    account.Entries2.Last.Totals.TaxReserve
+                                    account.Entries2.Last.Totals.AccumulatedAmortizationBalance
 
                             End If
 
@@ -329,11 +329,11 @@ Partial Module ScheduleModule
 
                                     Case AccountCategory.Finance
 
-                                        balance = entry.Totals.DiscountReserve
+                                        balance = entry.Totals.LeaseLiabilityBalance
 
                                     Case AccountCategory.Operating
 
-                                        balance = entry.Totals.DiscountReserve
+                                        balance = entry.Totals.LeaseLiabilityBalance
 
 
                                 End Select
@@ -386,11 +386,11 @@ Partial Module ScheduleModule
 
                                     Case AccountCategory.Finance
 
-                                        balanceNextYear = entry.Totals.DiscountReserve
+                                        balanceNextYear = entry.Totals.LeaseLiabilityBalance
 
                                     Case AccountCategory.Operating
 
-                                        balanceNextYear = entry.Totals.DiscountReserve
+                                        balanceNextYear = entry.Totals.LeaseLiabilityBalance
 
                                 End Select
 
@@ -508,23 +508,23 @@ Partial Module ScheduleModule
                             Case AccountCategory.Finance
 
                                 totals.Second +=
-                                    entry.Totals.Penalty
+                                    entry.Totals.InterestExpense
 
 
                                 totals.First +=
-                                    entry.Totals.Interest
+                                    entry.Totals.AmortizationExpense
 
                             Case AccountCategory.Operating
 
                                 totals.Third +=
-                                    entry.Totals.Refund
+                                    entry.Totals.OperatingLeaseCost
 
                         End Select
 
                         ' Fourth is overwritten rather than summed. It ends as Remaining of the
                         ' last in-range entry of the last account.
                         totals.Fourth =
-                            entry.Totals.OutstandingReserve
+                            entry.Totals.TerminationLossYearToDate
 
                     End If
 
@@ -597,7 +597,7 @@ Partial Module ScheduleModule
                                     Else
 
                                         weight =
-                                            entry.Totals.DiscountReserve
+                                            entry.Totals.LeaseLiabilityBalance
 
                                         fromYear = year
                                         fromMonth = month
@@ -653,7 +653,7 @@ Partial Module ScheduleModule
                                     Else
 
                                         weight =
-                                            entry.Totals.DiscountReserve
+                                            entry.Totals.LeaseLiabilityBalance
 
                                         fromYear = year
                                         fromMonth = month

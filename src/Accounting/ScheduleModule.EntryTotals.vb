@@ -34,115 +34,119 @@ Partial Module ScheduleModule
     End Structure
 
     Public Structure PeriodTotals
-        Friend Count As Integer
-        Friend Gross As Decimal
-        Friend Net As Decimal
-        Friend Tax As Decimal
-        Friend Discount As Decimal
-        Friend Interest As Decimal
-        Friend Penalty As Decimal
-        Friend Refund As Decimal
-        Friend Outstanding As Decimal
-        Friend NetReserve As Decimal
-        Friend TaxReserve As Decimal
-        Friend DiscountReserve As Decimal
-        Friend InterestReserve As Decimal
-        Friend PenaltyReserve As Decimal
-        Friend RefundReserve As Decimal
-        Friend OutstandingReserve As Decimal
+        Friend NoteFlags As Integer
+        Friend Cash As Decimal
+        Friend RightOfUseAsset As Decimal
+        Friend AccumulatedAmortization As Decimal
+        Friend LeaseLiability As Decimal
+        Friend AmortizationExpense As Decimal
+        Friend InterestExpense As Decimal
+        Friend OperatingLeaseCost As Decimal
+        Friend TerminationLoss As Decimal
+        Friend RightOfUseAssetBalance As Decimal
+        Friend AccumulatedAmortizationBalance As Decimal
+        Friend LeaseLiabilityBalance As Decimal
+        Friend AmortizationExpenseYearToDate As Decimal
+        Friend InterestExpenseYearToDate As Decimal
+        Friend OperatingLeaseCostYearToDate As Decimal
+        Friend TerminationLossYearToDate As Decimal
 
         ''' <summary>
-        ''' Nets out what AddBatch put into the net, tax and discount reserves since the previous
-        ''' call. Those totals drop by their reserves, and the reserves return to zero.
+        ''' Derecognises the lease: nets out the right-of-use asset, accumulated amortisation and
+        ''' lease liability balances that AddBatch built up. Those amounts drop by their balances,
+        ''' and the balances return to zero.
         ''' </summary>
         Friend Sub AddAmount(ByVal amount As Decimal)
 
-            Count += 256
+            NoteFlags += 256
 
-            Gross += amount
+            Cash += amount
 
-            Net += -NetReserve
-            Tax += -TaxReserve
-            Discount += -DiscountReserve
-            Interest += 0
-            Penalty += 0
-            Refund += 0
+            RightOfUseAsset += -RightOfUseAssetBalance
+            AccumulatedAmortization += -AccumulatedAmortizationBalance
+            LeaseLiability += -LeaseLiabilityBalance
+            AmortizationExpense += 0
+            InterestExpense += 0
+            OperatingLeaseCost += 0
 
-            ' This must run before the reserves are zeroed below. Example: amount 100 with net,
-            ' tax and discount reserves of 60, 10 and 5 gives a change of -25.
-            Dim outstandingChange As Decimal = -(amount - NetReserve -
-                                                 TaxReserve - DiscountReserve)
-            Outstanding += outstandingChange
+            ' This must run before the balances are zeroed below. Example: amount 100 with asset,
+            ' amortisation and liability balances of 60, 10 and 5 gives a change of -25.
+            Dim lossChange As Decimal = -(amount - RightOfUseAssetBalance -
+                                                 AccumulatedAmortizationBalance - LeaseLiabilityBalance)
+            TerminationLoss += lossChange
 
 
-            NetReserve += -NetReserve
-            TaxReserve += -TaxReserve
-            DiscountReserve += -DiscountReserve
-            ' Interest, penalty and refund reserves survive this call. Only ClearReserves zeroes
-            ' them.
-            InterestReserve += 0
-            PenaltyReserve += 0
-            RefundReserve += 0
+            RightOfUseAssetBalance += -RightOfUseAssetBalance
+            AccumulatedAmortizationBalance += -AccumulatedAmortizationBalance
+            LeaseLiabilityBalance += -LeaseLiabilityBalance
+            ' The amortisation, interest and lease cost year-to-date figures survive this call. Only
+            ' ClearYearToDate zeroes them.
+            AmortizationExpenseYearToDate += 0
+            InterestExpenseYearToDate += 0
+            OperatingLeaseCostYearToDate += 0
 
-            OutstandingReserve += outstandingChange
+            TerminationLossYearToDate += lossChange
         End Sub
 
 
-        Friend Sub AddBatch(ByVal batchCount As Integer,
-                                  ByVal grossAmount As Decimal,
-                                 ByVal netAmount As Decimal,
-                                 ByVal taxAmount As Decimal,
-                                 ByVal discountAmount As Decimal,
-                                 ByVal interestAmount As Decimal,
-                                 ByVal penaltyAmount As Decimal,
-                                 ByVal refundAmount As Decimal)
+        Friend Sub AddBatch(ByVal noteFlag As Integer,
+                                  ByVal cashAmount As Decimal,
+                                 ByVal assetAmount As Decimal,
+                                 ByVal amortizationAmount As Decimal,
+                                 ByVal liabilityAmount As Decimal,
+                                 ByVal amortizationExpenseAmount As Decimal,
+                                 ByVal interestExpenseAmount As Decimal,
+                                 ByVal leaseCostAmount As Decimal)
 
 
-            ' Each amount goes into both its total and its reserve, so the next AddAmount can
-            ' subtract it back out of Net, Tax and Discount.
-            Count += batchCount
-            Gross += grossAmount
-            Net += netAmount
-            Tax += taxAmount
-            Discount += discountAmount
-            Interest += interestAmount
-            Penalty += penaltyAmount
-            Refund += refundAmount
+            ' Each amount goes into both its total and its balance or year-to-date figure, so the
+            ' next AddAmount can subtract it back out of RightOfUseAsset, AccumulatedAmortization
+            ' and LeaseLiability.
+            NoteFlags += noteFlag
+            Cash += cashAmount
+            RightOfUseAsset += assetAmount
+            AccumulatedAmortization += amortizationAmount
+            LeaseLiability += liabilityAmount
+            AmortizationExpense += amortizationExpenseAmount
+            InterestExpense += interestExpenseAmount
+            OperatingLeaseCost += leaseCostAmount
 
-            NetReserve += netAmount
-            TaxReserve += taxAmount
-            DiscountReserve += discountAmount
-            InterestReserve += interestAmount
-            PenaltyReserve += penaltyAmount
-            RefundReserve += refundAmount
+            RightOfUseAssetBalance += assetAmount
+            AccumulatedAmortizationBalance += amortizationAmount
+            LeaseLiabilityBalance += liabilityAmount
+            AmortizationExpenseYearToDate += amortizationExpenseAmount
+            InterestExpenseYearToDate += interestExpenseAmount
+            OperatingLeaseCostYearToDate += leaseCostAmount
 
         End Sub
 
         ''' <summary>
-        ''' Net, tax and discount reserves are left alone here. AddAmount is what zeroes those.
+        ''' The asset, amortisation and liability balances are left alone here. AddAmount is what
+        ''' zeroes those.
         ''' </summary>
-        Friend Sub ClearReserves()
-            InterestReserve = 0
-            PenaltyReserve = 0
-            RefundReserve = 0
-            OutstandingReserve = 0
+        Friend Sub ClearYearToDate()
+            AmortizationExpenseYearToDate = 0
+            InterestExpenseYearToDate = 0
+            OperatingLeaseCostYearToDate = 0
+            TerminationLossYearToDate = 0
 
         End Sub
 
         ''' <summary>
-        ''' Reserves are kept, so an AddAmount after Reset still subtracts them.
+        ''' Balances and year-to-date figures are kept, so an AddAmount after Reset still subtracts
+        ''' the balances.
         ''' </summary>
         Friend Sub Reset()
 
-            Count = 0
-            Gross = 0
-            Net = 0
-            Tax = 0
-            Discount = 0
-            Interest = 0
-            Penalty = 0
-            Refund = 0
-            Outstanding = 0
+            NoteFlags = 0
+            Cash = 0
+            RightOfUseAsset = 0
+            AccumulatedAmortization = 0
+            LeaseLiability = 0
+            AmortizationExpense = 0
+            InterestExpense = 0
+            OperatingLeaseCost = 0
+            TerminationLoss = 0
 
         End Sub
 

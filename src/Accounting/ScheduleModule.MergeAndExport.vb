@@ -11,68 +11,68 @@ Partial Module ScheduleModule
 
         Sub MergeSections()
 
-            ' ExportBatch is a structure, so bi is a copy; the merged section reaches Pages only
+            ' ExportBatch is a structure, so page is a copy; the merged section reaches Pages only
             ' through the write-back at the end of this method.
-            Dim bi As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-            Dim e As ScheduleModule.LedgerAccount = bi.Section
+            Dim page As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+            Dim combined As ScheduleModule.LedgerAccount = page.Section
 
             ' Resets the combined section. StartDate starts at Date.MaxValue and the later dates
             ' at midnight of the earliest Date, so the first account always replaces them.
-            e.Code = StringTable.ReadString(7341)
-            e.Entries2.Clear()
-            e.StartDate = Date.MaxValue
-            e.EndDate = #12:00:00 AM#
-            e.LastPosted = #12:00:00 AM#
-            e.Threshold = 0
-            Dim netTotal As Decimal
-            Dim taxTotal As Decimal
-            Dim discountTotal As Decimal
-            Dim interestYtd As Decimal
-            Dim penaltyYtd As Decimal
-            Dim refundYtd As Decimal
-            Dim otherYtd As Decimal
+            combined.Code = StringTable.ReadString(7341)
+            combined.Entries2.Clear()
+            combined.StartDate = Date.MaxValue
+            combined.EndDate = #12:00:00 AM#
+            combined.LastPosted = #12:00:00 AM#
+            combined.Threshold = 0
+            Dim assetBalance As Decimal
+            Dim amortizationBalance As Decimal
+            Dim liabilityBalance As Decimal
+            Dim amortizationExpenseYtd As Decimal
+            Dim interestExpenseYtd As Decimal
+            Dim leaseCostYtd As Decimal
+            Dim terminationLossYtd As Decimal
 
-            ' Each account's entries are merged into e.Entries2, which stays sorted by date with
+            ' Each account's entries are merged into combined.Entries2, which stays sorted by date with
             ' one entry per date. For example, if it holds Jan 1 and Jan 3, an entry dated Jan 2
             ' is inserted at index 1 and an entry dated Jan 3 adds into the existing row.
             For index As Integer = 0 To Accounts.Count - 1
                 With Accounts(index)
-                    e.Threshold += .Threshold
+                    combined.Threshold += .Threshold
 
-                    If .StartDate < e.StartDate Then
-                        e.StartDate = .StartDate
+                    If .StartDate < combined.StartDate Then
+                        combined.StartDate = .StartDate
                     End If
-                    If .EndDate > e.EndDate Then
-                        e.EndDate = .EndDate
+                    If .EndDate > combined.EndDate Then
+                        combined.EndDate = .EndDate
                     End If
-                    If .LastPosted > e.LastPosted Then
-                        e.LastPosted = .LastPosted
+                    If .LastPosted > combined.LastPosted Then
+                        combined.LastPosted = .LastPosted
                     End If
 
-                    For Each m As ScheduleModule.DailyEntry In .Entries2
-                        Dim dt As Date = m.Date
+                    For Each entry As ScheduleModule.DailyEntry In .Entries2
+                        Dim entryDate As Date = entry.Date
                         Dim found As Boolean = False
                         Dim position As Integer
-                        For i As Integer = 0 To e.Entries2.Count - 1
+                        For i As Integer = 0 To combined.Entries2.Count - 1
 
                             ' This is the first later date, so the new date goes just before it to
                             ' keep the order.
-                            If dt < e.Entries2(i).Date Then
-                                'when dt is less than, insert a new one
+                            If entryDate < combined.Entries2(i).Date Then
+                                'when entryDate is less than, insert a new one
 
                                 position = i
 
                                 found = True
 
-                                Dim d As ScheduleModule.DailyEntry
-                                d = New ScheduleModule.DailyEntry
-                                d.Date = dt
+                                Dim newEntry As ScheduleModule.DailyEntry
+                                newEntry = New ScheduleModule.DailyEntry
+                                newEntry.Date = entryDate
 
-                                e.Entries2.Insert(i, d)
+                                combined.Entries2.Insert(i, newEntry)
 
                                 Exit For
 
-                            ElseIf dt = e.Entries2(i).Date Then
+                            ElseIf entryDate = combined.Entries2(i).Date Then
                                 position = i
                                 found = True
 
@@ -85,92 +85,92 @@ Partial Module ScheduleModule
                         ' appended.
                         If found = False Then
 
-                            position = e.Entries2.Count
+                            position = combined.Entries2.Count
 
-                            Dim e1 As ScheduleModule.DailyEntry
-                            e1 = New ScheduleModule.DailyEntry
-                            e1.Date = dt
+                            Dim newEntry As ScheduleModule.DailyEntry
+                            newEntry = New ScheduleModule.DailyEntry
+                            newEntry.Date = entryDate
 
-                            e.Entries2.Insert(position, e1)
+                            combined.Entries2.Insert(position, newEntry)
 
                         End If
 
-                        Dim target As ScheduleModule.DailyEntry = e.Entries2(position)
+                        Dim target As ScheduleModule.DailyEntry = combined.Entries2(position)
                         With target
-                            .Totals.Gross += m.Totals.Gross
-                            .Totals.Net += m.Totals.Net
-                            .Totals.Tax += m.Totals.Tax
-                            .Totals.Discount += m.Totals.Discount
-                            .Totals.Interest += m.Totals.Interest
-                            .Totals.Penalty += m.Totals.Penalty
-                            .Totals.Refund += m.Totals.Refund
-                            .Totals.Outstanding += m.Totals.Outstanding
+                            .Totals.Cash += entry.Totals.Cash
+                            .Totals.RightOfUseAsset += entry.Totals.RightOfUseAsset
+                            .Totals.AccumulatedAmortization += entry.Totals.AccumulatedAmortization
+                            .Totals.LeaseLiability += entry.Totals.LeaseLiability
+                            .Totals.AmortizationExpense += entry.Totals.AmortizationExpense
+                            .Totals.InterestExpense += entry.Totals.InterestExpense
+                            .Totals.OperatingLeaseCost += entry.Totals.OperatingLeaseCost
+                            .Totals.TerminationLoss += entry.Totals.TerminationLoss
 
-                            ' Count is merged with Or rather than added.
-                            .Totals.Count = .Totals.Count Or m.Totals.Count
+                            ' NoteFlags are merged with Or rather than added.
+                            .Totals.NoteFlags = .Totals.NoteFlags Or entry.Totals.NoteFlags
                         End With
                         ' Store the updated entry back into the list so the sums are kept even if
                         ' the indexer returned a copy.
-                        e.Entries2(position) = target
+                        combined.Entries2(position) = target
                     Next
 
                 End With
             Next
 
-            ' Net, tax and discount run over the whole schedule. The other four restart whenever
+            ' The three balances run over the whole schedule. The other four restart whenever
             ' an entry's fiscal year differs from the previous entry's. Both depend on the date
             ' order built above.
-            netTotal = 0
-            taxTotal = 0
-            discountTotal = 0
-            interestYtd = 0
-            penaltyYtd = 0
-            refundYtd = 0
-            otherYtd = 0
-            For i As Integer = 0 To e.Entries2.Count - 1
+            assetBalance = 0
+            amortizationBalance = 0
+            liabilityBalance = 0
+            amortizationExpenseYtd = 0
+            interestExpenseYtd = 0
+            leaseCostYtd = 0
+            terminationLossYtd = 0
+            For i As Integer = 0 To combined.Entries2.Count - 1
                 ' The first entry has no predecessor to compare with, so it starts the first
                 ' fiscal year.
                 If i <> 0 Then
-                    If GetFiscalYear(e.Entries2(i).Date, FiscalYearStartMonth) <> _
-                        GetFiscalYear(e.Entries2(i - 1).Date, FiscalYearStartMonth) Then
+                    If GetFiscalYear(combined.Entries2(i).Date, FiscalYearStartMonth) <> _
+                        GetFiscalYear(combined.Entries2(i - 1).Date, FiscalYearStartMonth) Then
 
-                        interestYtd = 0
-                        penaltyYtd = 0
-                        refundYtd = 0
-                        otherYtd = 0
+                        amortizationExpenseYtd = 0
+                        interestExpenseYtd = 0
+                        leaseCostYtd = 0
+                        terminationLossYtd = 0
 
                     End If
                 End If
 
-                Dim current As ScheduleModule.DailyEntry = e.Entries2(i)
+                Dim current As ScheduleModule.DailyEntry = combined.Entries2(i)
                 With current
-                    netTotal += .Totals.Net
-                    taxTotal += .Totals.Tax
-                    discountTotal += .Totals.Discount
+                    assetBalance += .Totals.RightOfUseAsset
+                    amortizationBalance += .Totals.AccumulatedAmortization
+                    liabilityBalance += .Totals.LeaseLiability
 
-                    interestYtd += .Totals.Interest
-                    penaltyYtd += .Totals.Penalty
-                    refundYtd += .Totals.Refund
-                    otherYtd += .Totals.Outstanding
+                    amortizationExpenseYtd += .Totals.AmortizationExpense
+                    interestExpenseYtd += .Totals.InterestExpense
+                    leaseCostYtd += .Totals.OperatingLeaseCost
+                    terminationLossYtd += .Totals.TerminationLoss
 
-                    .Totals.NetReserve = netTotal
-                    .Totals.TaxReserve = taxTotal
-                    .Totals.DiscountReserve = discountTotal
+                    .Totals.RightOfUseAssetBalance = assetBalance
+                    .Totals.AccumulatedAmortizationBalance = amortizationBalance
+                    .Totals.LeaseLiabilityBalance = liabilityBalance
 
-                    .Totals.InterestReserve = interestYtd
-                    .Totals.PenaltyReserve = penaltyYtd
-                    .Totals.RefundReserve = refundYtd
-                    .Totals.OutstandingReserve = otherYtd
+                    .Totals.AmortizationExpenseYearToDate = amortizationExpenseYtd
+                    .Totals.InterestExpenseYearToDate = interestExpenseYtd
+                    .Totals.OperatingLeaseCostYearToDate = leaseCostYtd
+                    .Totals.TerminationLossYearToDate = terminationLossYtd
                 End With
                 ' Write the entry back so the to-date fields are kept.
-                e.Entries2(i) = current
+                combined.Entries2(i) = current
 
             Next
 
             With Me
-                bi.Section = e
-                ' Without this write-back the merged section would be lost, because bi is a copy.
-                Pages(CurrentIndex) = bi
+                page.Section = combined
+                ' Without this write-back the merged combined would be lost, because page is a copy.
+                Pages(CurrentIndex) = page
             End With
 
         End Sub
@@ -220,25 +220,25 @@ Partial Module ScheduleModule
 
             ' This runs only after every other sheet exists, so the workbook is never left without
             ' a worksheet.
-            Dim crT As Boolean = DateRangeHelper.Options.Workbook.DeleteWorksheet(StringTable.ReadString(16383))
+            DateRangeHelper.Options.Workbook.DeleteWorksheet(StringTable.ReadString(16383))
 
-            Dim oname As String = Pages(CurrentIndex).BaseName
-            Dim fn As String = IO.Path.Combine(Pages(CurrentIndex).FolderPath, _
-                                               oname + ".xlsx")
+            Dim baseName As String = Pages(CurrentIndex).BaseName
+            Dim fileName As String = IO.Path.Combine(Pages(CurrentIndex).FolderPath, _
+                                               baseName + ".xlsx")
             ' Finds an unused name by trying BaseName.xlsx, then BaseName(1).xlsx,
             ' BaseName(2).xlsx and so on.
-            Dim ii As Integer = 1
-            While IO.File.Exists(fn)
-                fn = IO.Path.Combine(Pages(CurrentIndex).FolderPath, _
-                                               oname + "(" + ii.ToString() + ").xlsx")
-                ii += 1
+            Dim copyNumber As Integer = 1
+            While IO.File.Exists(fileName)
+                fileName = IO.Path.Combine(Pages(CurrentIndex).FolderPath, _
+                                               baseName + "(" + copyNumber.ToString() + ").xlsx")
+                copyNumber += 1
             End While
 
             ' Save before Dispose, because the document cannot be written after it is disposed.
-            DateRangeHelper.Options.Workbook.SaveAs(fn)
+            DateRangeHelper.Options.Workbook.SaveAs(fileName)
 
             DateRangeHelper.Options.Workbook.Dispose()
-            Dim ur As System.Diagnostics.Process = System.Diagnostics.Process.Start(StringTable.ReadString(16425), StringTable.ReadString(16444) + fn + StringTable.ReadString(16444))
+            System.Diagnostics.Process.Start(StringTable.ReadString(16425), StringTable.ReadString(16444) + fileName + StringTable.ReadString(16444))
 
         End Sub
 
@@ -257,34 +257,33 @@ Partial Module ScheduleModule
             Dim sheetName As String
             sheetName = (sheetNumber).ToString + StringTable.ReadString(6302) + _
                 filtered.Substring(0, System.Math.Min(20, filtered.Length))
-            Dim cadd As Boolean = DateRangeHelper.Options.Workbook.AddWorksheet(sheetName)
-            Dim bb As Boolean = DateRangeHelper.Options.Workbook.SelectWorksheet(sheetName)
+            DateRangeHelper.Options.Workbook.AddWorksheet(sheetName)
+            DateRangeHelper.Options.Workbook.SelectWorksheet(sheetName)
             ' Width and date format are set on columns 1 to 16 before ExportSchedule writes the
             ' rows.
             DateRangeHelper.Options.Workbook.SetColumnWidth(1, 16, 15.5)
 
-            Dim scd As SLStyle = DateRangeHelper.Options.Workbook.CreateStyle()
-            scd.FormatCode = DateRangeHelper.DefaultFormatCode
-            DateRangeHelper.Options.Workbook.SetColumnStyle(1, 16, scd)
+            Dim columnStyle As SLStyle = DateRangeHelper.Options.Workbook.CreateStyle()
+            columnStyle.FormatCode = DateRangeHelper.DefaultFormatCode
+            DateRangeHelper.Options.Workbook.SetColumnStyle(1, 16, columnStyle)
 
             DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Spreadsheet
-            DateRangeHelper.Options.Workbook = DateRangeHelper.Options.Workbook
 
             DateRangeHelper.ExportSchedule(account)
 
             ' Keeps the first 8 rows and the first 2 columns in view while scrolling.
             DateRangeHelper.Options.Workbook.FreezePanes(8, 2)
 
-            Dim ppp As SLPageSettings = DateRangeHelper.Options.Workbook.GetPageSettings
+            Dim pageSettings As SLPageSettings = DateRangeHelper.Options.Workbook.GetPageSettings
             'setup the page
-            ppp.ScalePage(1, 999)
+            pageSettings.ScalePage(1, 999)
 
-            ppp.TopMargin = 0.5
-            ppp.LeftMargin = 0.5
-            ppp.RightMargin = 0.5
-            ppp.BottomMargin = 0.5
-            ppp.Orientation = Spreadsheet.OrientationValues.Landscape
-            DateRangeHelper.Options.Workbook.SetPageSettings(ppp)
+            pageSettings.TopMargin = 0.5
+            pageSettings.LeftMargin = 0.5
+            pageSettings.RightMargin = 0.5
+            pageSettings.BottomMargin = 0.5
+            pageSettings.Orientation = Spreadsheet.OrientationValues.Landscape
+            DateRangeHelper.Options.Workbook.SetPageSettings(pageSettings)
 
         End Sub
 
@@ -294,8 +293,8 @@ Partial Module ScheduleModule
             My.Forms.frmExportStatus.pgbExportStatus.Value = 0
             My.Forms.frmExportStatus.pgbExportStatus.Refresh()
 
-            Dim lTab As Boolean = DateRangeHelper.Options.Workbook.AddWorksheet(StringTable.ReadString(15256))
-            Dim bb As Boolean = DateRangeHelper.Options.Workbook.SelectWorksheet(StringTable.ReadString(15256))
+            DateRangeHelper.Options.Workbook.AddWorksheet(StringTable.ReadString(15256))
+            DateRangeHelper.Options.Workbook.SelectWorksheet(StringTable.ReadString(15256))
 
             ' The summary sheet is added last but moved to index 0 so it is the first tab.
             DateRangeHelper.Options.Workbook.MoveWorksheet(StringTable.ReadString(15256), 0)
@@ -309,16 +308,16 @@ Partial Module ScheduleModule
             DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Spreadsheet
             My.Forms.MainForm.PopulateDisclosures()
 
-            Dim ppp As SLPageSettings = DateRangeHelper.Options.Workbook.GetPageSettings
+            Dim pageSettings As SLPageSettings = DateRangeHelper.Options.Workbook.GetPageSettings
             'setup the page
-            ppp.ScalePage(1, 999)
+            pageSettings.ScalePage(1, 999)
 
-            ppp.TopMargin = 0.5
-            ppp.LeftMargin = 0.5
-            ppp.RightMargin = 0.5
-            ppp.BottomMargin = 0.5
-            ppp.Orientation = Spreadsheet.OrientationValues.Landscape
-            DateRangeHelper.Options.Workbook.SetPageSettings(ppp)
+            pageSettings.TopMargin = 0.5
+            pageSettings.LeftMargin = 0.5
+            pageSettings.RightMargin = 0.5
+            pageSettings.BottomMargin = 0.5
+            pageSettings.Orientation = Spreadsheet.OrientationValues.Landscape
+            DateRangeHelper.Options.Workbook.SetPageSettings(pageSettings)
 
         End Sub
 

@@ -712,14 +712,14 @@ Namespace Accounting
                             entry.Totals = batchTotals
                             .Entries2(j) = entry
                             If cIsBasePeriodOrPriorToBase = True Then
-                                .MinAmount = batchTotals.OutstandingReserve
+                                .MinAmount = batchTotals.TerminationLossYearToDate
                                 Exit For
                             End If
 
-                            ' Reserves are cleared only after the totals are stored on the entry,
+                            ' Year-to-date figures are cleared only after the totals are stored on the entry,
                             ' and only at a sequence break in the fiscal-year start month.
                             If .IsSequenceBreak(j) = True And entry.Date.Month = FiscalYearStartMonth Then
-                                batchTotals.ClearReserves()
+                                batchTotals.ClearYearToDate()
                             End If
 
                         Next j

@@ -131,10 +131,10 @@ Partial Module ScheduleModule
                                 ' nothing to Minimum, Maximum or Variance.
                                 Select Case account.Schedule 'observe which section we're adding to for the total
                                     Case AccountCategory.Finance
-                                        stats.Minimum += entry.Totals.Discount + entry.Totals.Penalty
+                                        stats.Minimum += entry.Totals.LeaseLiability + entry.Totals.InterestExpense
                                         stats.Variance += entry.Balance
                                     Case AccountCategory.Operating
-                                        stats.Maximum += entry.Totals.Discount + entry.Totals.Penalty
+                                        stats.Maximum += entry.Totals.LeaseLiability + entry.Totals.InterestExpense
                                         stats.Variance += entry.Balance
                                 End Select
                             End If
