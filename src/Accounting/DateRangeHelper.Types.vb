@@ -114,20 +114,20 @@ Partial Module DateRangeHelper
     End Structure
 
     Friend Structure SampleStatistics
-        Friend Values As List(Of Decimal)
-        Friend Weights As List(Of Decimal)
-        Friend Sum As Decimal
-        Friend Average As Decimal
+        Friend FinancePayments As List(Of Decimal)
+        Friend OperatingPayments As List(Of Decimal)
+        Friend FinanceInterest As Decimal
+        Friend OperatingInterest As Decimal
         Friend Minimum As Decimal
         Friend Maximum As Decimal
         Friend Variance As Decimal
-        Friend Deviations As List(Of Decimal)
-        Friend Ranks As List(Of Decimal)
-        Friend Scores As List(Of Decimal)
-        Friend Samples As List(Of Decimal)
-        Friend Median As Decimal
+        Friend FinancePrincipalByYear As List(Of Decimal)
+        Friend FinanceInterestByYear As List(Of Decimal)
+        Friend OperatingPrincipalByYear As List(Of Decimal)
+        Friend OperatingInterestByYear As List(Of Decimal)
+        Friend UnpaidInterest As Decimal
         Friend Range As Decimal
-        Friend Count As Integer
+        Friend LastFiscalYear As Integer
     End Structure
 
     Enum CellFill

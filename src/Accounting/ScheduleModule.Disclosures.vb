@@ -6,7 +6,7 @@ Partial Module ScheduleModule
         ExportBatch
 
         ''' <summary>
-        ''' Finance thresholds go to Low and Operating thresholds to High. Accounts in any other
+        ''' Finance thresholds go to Finance and Operating thresholds to Operating. Accounts in any other
         ''' category are ignored.
         ''' </summary>
         Friend Function TotalByCategory() As AmountTotals
@@ -19,13 +19,13 @@ Partial Module ScheduleModule
 
                     Case AccountCategory.Finance
 
-                        totals.Low +=
+                        totals.Finance +=
                             account.Threshold
 
                     Case AccountCategory.Operating
 
 
-                        totals.High +=
+                        totals.Operating +=
                             account.Threshold
 
                 End Select
@@ -139,11 +139,11 @@ Partial Module ScheduleModule
                                         month Then
 
 
-                                        row.Debit +=
+                                        row.FinanceAsset +=
                                             entry.Totals.RightOfUseAssetBalance
 
 
-                                        row.Balance +=
+                                        row.FinanceAmortization +=
                                             entry.Totals.AccumulatedAmortizationBalance
 
 
@@ -162,11 +162,11 @@ Partial Module ScheduleModule
                             ' entry are used instead.
                             If found = False Then
 
-                                row.Debit +=
+                                row.FinanceAsset +=
                                     account.Entries2.Last.Totals.RightOfUseAssetBalance
 
 
-                                row.Balance +=
+                                row.FinanceAmortization +=
                                     account.Entries2.Last.Totals.AccumulatedAmortizationBalance
 
                             End If
@@ -188,11 +188,11 @@ Partial Module ScheduleModule
                                         entry.Date.Month = _
                                         month Then
 
-                                        row.Credit +=
+                                        row.OperatingAsset +=
                                             entry.Totals.RightOfUseAssetBalance
 
 
-                                        row.Tax +=
+                                        row.OperatingAmortization +=
                                             entry.Totals.AccumulatedAmortizationBalance
 
 
@@ -209,11 +209,11 @@ Partial Module ScheduleModule
 
                             If found = False Then
 
-                                row.Credit +=
+                                row.OperatingAsset +=
                                     account.Entries2.Last.Totals.RightOfUseAssetBalance
 
 
-                                row.Tax +=
+                                row.OperatingAmortization +=
                                     account.Entries2.Last.Totals.AccumulatedAmortizationBalance
 
                             End If
@@ -237,17 +237,17 @@ Partial Module ScheduleModule
             For index As Integer = 0 To rows.Count - 2
 
 
-                totalRow.Credit +=
-                    rows(index).Credit
+                totalRow.OperatingAsset +=
+                    rows(index).OperatingAsset
 
-                totalRow.Debit +=
-                    rows(index).Debit
+                totalRow.FinanceAsset +=
+                    rows(index).FinanceAsset
 
-                totalRow.Tax +=
-                    rows(index).Tax
+                totalRow.OperatingAmortization +=
+                    rows(index).OperatingAmortization
 
-                totalRow.Balance +=
-                    rows(index).Balance
+                totalRow.FinanceAmortization +=
+                    rows(index).FinanceAmortization
 
 
             Next
@@ -261,8 +261,8 @@ Partial Module ScheduleModule
 
         ''' <summary>
         ''' For each account, takes the outstanding balance at this month and at the same month next
-        ''' year. Finance goes to Minimum, Opening and Closing, and Operating to Total, Maximum and
-        ''' Average.
+        ''' year. The balance, the part due within the year and the
+        ''' rest go to the Finance or Operating fields.
         ''' </summary>
         Friend Function SummarizeMonth( _
             ByVal year As Integer, _
@@ -411,28 +411,28 @@ Partial Module ScheduleModule
 
                         Case AccountCategory.Finance
 
-                            ' Opening holds the change in balance over the year, balance - balanceNextYear, with
-                            ' Closing the adjusted later balance.
-                            summary.Minimum += balance
+                            ' The current part is the change in balance over the year, balance - balanceNextYear,
+                            ' and the non-current part the adjusted later balance.
+                            summary.FinanceTotal += balance
 
 
-                            summary.Opening +=
+                            summary.FinanceCurrent +=
                                 balance - balanceNextYear
 
 
-                            summary.Closing +=
+                            summary.FinanceNonCurrent +=
                                 balanceNextYear
 
                         Case AccountCategory.Operating
 
-                            summary.Total += balance
+                            summary.OperatingTotal += balance
 
 
-                            summary.Maximum +=
+                            summary.OperatingCurrent +=
                                 balance - balanceNextYear
 
 
-                            summary.Average +=
+                            summary.OperatingNonCurrent +=
                                 balanceNextYear
 
                     End Select
@@ -447,7 +447,7 @@ Partial Module ScheduleModule
 
 
         ''' <summary>
-        ''' Sums Finance Interest and Penalty and Operating Refund over the fiscal year up to and
+        ''' Sums finance amortisation and interest and operating lease cost over the fiscal year up to and
         ''' including the given month.
         ''' </summary>
         Friend Function SumYearToDate( _
@@ -507,23 +507,23 @@ Partial Module ScheduleModule
 
                             Case AccountCategory.Finance
 
-                                totals.Second +=
+                                totals.FinanceInterest +=
                                     entry.Totals.InterestExpense
 
 
-                                totals.First +=
+                                totals.FinanceAmortization +=
                                     entry.Totals.AmortizationExpense
 
                             Case AccountCategory.Operating
 
-                                totals.Third +=
+                                totals.OperatingLeaseCost +=
                                     entry.Totals.OperatingLeaseCost
 
                         End Select
 
-                        ' Fourth is overwritten rather than summed. It ends as Remaining of the
+                        ' TerminationLoss is overwritten rather than summed. It ends as the year-to-date loss of the
                         ' last in-range entry of the last account.
-                        totals.Fourth =
+                        totals.TerminationLoss =
                             entry.Totals.TerminationLossYearToDate
 
                     End If
@@ -537,8 +537,8 @@ Partial Module ScheduleModule
         End Function
 
         ''' <summary>
-        ''' Computes balance-weighted averages per category. X and Width give the remaining months
-        ''' and ClosingBalance for Finance. Y and Height give the same for Operating.
+        ''' Computes balance-weighted averages per category. The remaining term in months and the
+        ''' discount rate are weighted by each lease's liability balance.
         ''' </summary>
         Friend Function ComputeTrend( _
             ByVal year As Integer, _
@@ -693,17 +693,17 @@ Partial Module ScheduleModule
             ' zero from averages = Nothing.
             If Not financeWeight = 0 Then
 
-                averages.X = financeTermSum / financeWeight
+                averages.FinanceRemainingTerm = financeTermSum / financeWeight
 
-                averages.Width = financeRateSum / financeWeight
+                averages.FinanceDiscountRate = financeRateSum / financeWeight
 
             End If
 
             If Not operatingWeight = 0 Then
 
-                averages.Y = operatingTermSum / operatingWeight
+                averages.OperatingRemainingTerm = operatingTermSum / operatingWeight
 
-                averages.Height = operatingRateSum / operatingWeight
+                averages.OperatingDiscountRate = operatingRateSum / operatingWeight
 
             End If
 

@@ -4,8 +4,8 @@ Partial Module ScheduleModule
     Partial Structure ExportBatch
 
         ''' <summary>
-        ''' There are two passes over the same accounts. The first fills Values, Weights, Sum,
-        ''' Average and the weekend totals from entries after each StartDate. The second splits
+        ''' There are two passes over the same accounts. The first fills FinancePayments,
+        ''' OperatingPayments, FinanceInterest, OperatingInterest and the weekend totals from entries after each StartDate. The second splits
         ''' payments into interest and principal by fiscal year, growing the later-year slots as
         ''' needed.
         ''' </summary>
@@ -14,30 +14,30 @@ Partial Module ScheduleModule
             'FiscalYearStartMonth = month, Year = year, Accounts = list of codes that make the JEs
 
             Dim stats As New DateRangeHelper.SampleStatistics
-            stats.Values = New List(Of Decimal)
-            stats.Weights = New List(Of Decimal)
-            stats.Deviations = New List(Of Decimal)
-            stats.Ranks = New List(Of Decimal)
-            stats.Scores = New List(Of Decimal)
-            stats.Samples = New List(Of Decimal)
-            stats.Count = 0
+            stats.FinancePayments = New List(Of Decimal)
+            stats.OperatingPayments = New List(Of Decimal)
+            stats.FinancePrincipalByYear = New List(Of Decimal)
+            stats.FinanceInterestByYear = New List(Of Decimal)
+            stats.OperatingPrincipalByYear = New List(Of Decimal)
+            stats.OperatingInterestByYear = New List(Of Decimal)
+            stats.LastFiscalYear = 0
 
             ' Six slots: indices 0 to 4 for fiscal years Year+1 to Year+5, and index 5 for all
             ' later years.
-            stats.Values.Add(0)
-            stats.Values.Add(0)
-            stats.Values.Add(0)
-            stats.Values.Add(0)
-            stats.Values.Add(0)
-            stats.Values.Add(0)
-            stats.Weights.Add(0)
-            stats.Weights.Add(0)
-            stats.Weights.Add(0)
-            stats.Weights.Add(0)
-            stats.Weights.Add(0)
-            stats.Weights.Add(0)
-            stats.Sum = 0
-            stats.Average = 0
+            stats.FinancePayments.Add(0)
+            stats.FinancePayments.Add(0)
+            stats.FinancePayments.Add(0)
+            stats.FinancePayments.Add(0)
+            stats.FinancePayments.Add(0)
+            stats.FinancePayments.Add(0)
+            stats.OperatingPayments.Add(0)
+            stats.OperatingPayments.Add(0)
+            stats.OperatingPayments.Add(0)
+            stats.OperatingPayments.Add(0)
+            stats.OperatingPayments.Add(0)
+            stats.OperatingPayments.Add(0)
+            stats.FinanceInterest = 0
+            stats.OperatingInterest = 0
 
             For Each account In Accounts
 
@@ -70,26 +70,26 @@ Partial Module ScheduleModule
 
                                     Select Case GetFiscalYear(entry.Date, FiscalYearStartMonth)
                                         Case Year + 1
-                                            stats.Values(0) += paidAmount
+                                            stats.FinancePayments(0) += paidAmount
                                         Case Year + 2
-                                            stats.Values(1) += paidAmount
+                                            stats.FinancePayments(1) += paidAmount
                                         Case Year + 3
-                                            stats.Values(2) += paidAmount
+                                            stats.FinancePayments(2) += paidAmount
                                         Case Year + 4
-                                            stats.Values(3) += paidAmount
+                                            stats.FinancePayments(3) += paidAmount
                                         Case Year + 5
-                                            stats.Values(4) += paidAmount
+                                            stats.FinancePayments(4) += paidAmount
                                         ' Index 5 collects every fiscal year past Year+5 in one
                                         ' slot, unlike the second pass, which opens a slot per
                                         ' five years.
                                         Case Is > Year + 5
-                                            stats.Values(5) += paidAmount
+                                            stats.FinancePayments(5) += paidAmount
                                     End Select
 
-                                    ' Accrued amounts go into Sum for every fiscal year from
+                                    ' Accrued amounts go into FinanceInterest for every fiscal year from
                                     ' Year+1 on, with no split by year.
                                     If Not GetFiscalYear(entry.Date, FiscalYearStartMonth) < Year + 1 Then
-                                        stats.Sum += accruedAmount
+                                        stats.FinanceInterest += accruedAmount
                                     End If
 
                                 Else
@@ -97,21 +97,21 @@ Partial Module ScheduleModule
                                     ' Any schedule other than Finance lands here.
                                     Select Case GetFiscalYear(entry.Date, FiscalYearStartMonth)
                                         Case Year + 1
-                                            stats.Weights(0) += paidAmount
+                                            stats.OperatingPayments(0) += paidAmount
                                         Case Year + 2
-                                            stats.Weights(1) += paidAmount
+                                            stats.OperatingPayments(1) += paidAmount
                                         Case Year + 3
-                                            stats.Weights(2) += paidAmount
+                                            stats.OperatingPayments(2) += paidAmount
                                         Case Year + 4
-                                            stats.Weights(3) += paidAmount
+                                            stats.OperatingPayments(3) += paidAmount
                                         Case Year + 5
-                                            stats.Weights(4) += paidAmount
+                                            stats.OperatingPayments(4) += paidAmount
                                         Case Is > Year + 5
-                                            stats.Weights(5) += paidAmount
+                                            stats.OperatingPayments(5) += paidAmount
                                     End Select
 
                                     If Not GetFiscalYear(entry.Date, FiscalYearStartMonth) < Year + 1 Then
-                                        stats.Average += accruedAmount
+                                        stats.OperatingInterest += accruedAmount
                                     End If
                                 End If
 
@@ -144,30 +144,30 @@ Partial Module ScheduleModule
             Next
 
             'Initialise things, amortization first
-            stats.Deviations.Add(0)
-            stats.Deviations.Add(0)
-            stats.Deviations.Add(0)
-            stats.Deviations.Add(0)
-            stats.Deviations.Add(0)
-            stats.Ranks.Add(0)
-            stats.Ranks.Add(0)
-            stats.Ranks.Add(0)
-            stats.Ranks.Add(0)
-            stats.Ranks.Add(0)
+            stats.FinancePrincipalByYear.Add(0)
+            stats.FinancePrincipalByYear.Add(0)
+            stats.FinancePrincipalByYear.Add(0)
+            stats.FinancePrincipalByYear.Add(0)
+            stats.FinancePrincipalByYear.Add(0)
+            stats.FinanceInterestByYear.Add(0)
+            stats.FinanceInterestByYear.Add(0)
+            stats.FinanceInterestByYear.Add(0)
+            stats.FinanceInterestByYear.Add(0)
+            stats.FinanceInterestByYear.Add(0)
 
             'Initialise things, flows
-            stats.Scores.Add(0)
-            stats.Scores.Add(0)
-            stats.Scores.Add(0)
-            stats.Scores.Add(0)
-            stats.Scores.Add(0)
-            stats.Samples.Add(0)
-            stats.Samples.Add(0)
-            stats.Samples.Add(0)
-            stats.Samples.Add(0)
-            stats.Samples.Add(0)
+            stats.OperatingPrincipalByYear.Add(0)
+            stats.OperatingPrincipalByYear.Add(0)
+            stats.OperatingPrincipalByYear.Add(0)
+            stats.OperatingPrincipalByYear.Add(0)
+            stats.OperatingPrincipalByYear.Add(0)
+            stats.OperatingInterestByYear.Add(0)
+            stats.OperatingInterestByYear.Add(0)
+            stats.OperatingInterestByYear.Add(0)
+            stats.OperatingInterestByYear.Add(0)
+            stats.OperatingInterestByYear.Add(0)
 
-            ' Deviations, Ranks, Scores and Samples start with five slots for Year+1 to Year+5,
+            ' The four by-year lists start with five slots for Year+1 to Year+5,
             ' and this pass appends one slot per further five-year window.
             For Each account In Accounts
 
@@ -217,9 +217,9 @@ Partial Module ScheduleModule
                     'here we check we're doing the last date of the month, and if we are allocate unpaid interest based as cash
                     If entry.Date = New DateTime(Year, FiscalYearStartMonth, Date.DaysInMonth(Year, FiscalYearStartMonth)) Then
                         ' Only an entry dated exactly the cutoff day at midnight gets here, so
-                        ' Median sums, over accounts, the interest still unpaid at the cutoff.
+                        ' UnpaidInterest sums, over accounts, the interest still unpaid at the cutoff.
                         If account.IsSequenceBreak(i) Then
-                            stats.Median += accumulatedInterest
+                            stats.UnpaidInterest += accumulatedInterest
                             ' The warning appears once per mismatching account and does not stop
                             ' the totals.
                             If entry.Balance <> accumulatedInterest Then
@@ -236,24 +236,24 @@ Partial Module ScheduleModule
 
                                     Select Case GetFiscalYear(entry.Date, FiscalYearStartMonth)
                                         Case Year + 1
-                                            stats.Deviations(0) += paidAmount - settledInterest
-                                            stats.Ranks(0) += settledInterest
+                                            stats.FinancePrincipalByYear(0) += paidAmount - settledInterest
+                                            stats.FinanceInterestByYear(0) += settledInterest
 
                                         Case Year + 2
-                                            stats.Deviations(1) += paidAmount - settledInterest
-                                            stats.Ranks(1) += settledInterest
+                                            stats.FinancePrincipalByYear(1) += paidAmount - settledInterest
+                                            stats.FinanceInterestByYear(1) += settledInterest
 
                                         Case Year + 3
-                                            stats.Deviations(2) += paidAmount - settledInterest
-                                            stats.Ranks(2) += settledInterest
+                                            stats.FinancePrincipalByYear(2) += paidAmount - settledInterest
+                                            stats.FinanceInterestByYear(2) += settledInterest
 
                                         Case Year + 4
-                                            stats.Deviations(3) += paidAmount - settledInterest
-                                            stats.Ranks(3) += settledInterest
+                                            stats.FinancePrincipalByYear(3) += paidAmount - settledInterest
+                                            stats.FinanceInterestByYear(3) += settledInterest
 
                                         Case Year + 5
-                                            stats.Deviations(4) += paidAmount - settledInterest
-                                            stats.Ranks(4) += settledInterest
+                                            stats.FinancePrincipalByYear(4) += paidAmount - settledInterest
+                                            stats.FinanceInterestByYear(4) += settledInterest
 
                                         Case Is > Year + 5
 
@@ -273,26 +273,26 @@ Partial Module ScheduleModule
                                                     ' bucketOffset always exists. The lists are shared
                                                     ' across accounts, so a later account only adds
                                                     ' slots that no earlier account made.
-                                                    If stats.Deviations.Count < 5 + bucketOffset Then
-                                                        stats.Deviations.Add(0)
-                                                        stats.Ranks.Add(0)
+                                                    If stats.FinancePrincipalByYear.Count < 5 + bucketOffset Then
+                                                        stats.FinancePrincipalByYear.Add(0)
+                                                        stats.FinanceInterestByYear.Add(0)
                                                     End If
                                                 Loop
 
-                                                stats.Deviations(4 + bucketOffset) += paidAmount - settledInterest
-                                                stats.Ranks(4 + bucketOffset) += settledInterest
+                                                stats.FinancePrincipalByYear(4 + bucketOffset) += paidAmount - settledInterest
+                                                stats.FinanceInterestByYear(4 + bucketOffset) += settledInterest
 
-                                                ' Count ends up as the latest fiscal year past
+                                                ' LastFiscalYear ends up as the latest fiscal year past
                                                 ' Year+5 across all accounts, or 0 if none, not a
                                                 ' number of items.
-                                                stats.Count = Math.Max(stats.Count, GetFiscalYear(entry.Date, FiscalYearStartMonth))
+                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearStartMonth))
                                             Else 'here we end up with any periods proceeding the next 5 periods following the budget+5
                                                 ' Reached when the fiscal year is still inside the
                                                 ' five-year window already opened for this account,
                                                 ' so the current slot is reused.
-                                                stats.Deviations(4 + bucketOffset) += paidAmount - settledInterest
-                                                stats.Ranks(4 + bucketOffset) += settledInterest
-                                                stats.Count = Math.Max(stats.Count, GetFiscalYear(entry.Date, FiscalYearStartMonth))
+                                                stats.FinancePrincipalByYear(4 + bucketOffset) += paidAmount - settledInterest
+                                                stats.FinanceInterestByYear(4 + bucketOffset) += settledInterest
+                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearStartMonth))
                                             End If
 
                                     End Select
@@ -301,20 +301,20 @@ Partial Module ScheduleModule
 
                                     Select Case GetFiscalYear(entry.Date, FiscalYearStartMonth)
                                         Case Year + 1
-                                            stats.Scores(0) += paidAmount - settledInterest
-                                            stats.Samples(0) += settledInterest
+                                            stats.OperatingPrincipalByYear(0) += paidAmount - settledInterest
+                                            stats.OperatingInterestByYear(0) += settledInterest
                                         Case Year + 2
-                                            stats.Scores(1) += paidAmount - settledInterest
-                                            stats.Samples(1) += settledInterest
+                                            stats.OperatingPrincipalByYear(1) += paidAmount - settledInterest
+                                            stats.OperatingInterestByYear(1) += settledInterest
                                         Case Year + 3
-                                            stats.Scores(2) += paidAmount - settledInterest
-                                            stats.Samples(2) += settledInterest
+                                            stats.OperatingPrincipalByYear(2) += paidAmount - settledInterest
+                                            stats.OperatingInterestByYear(2) += settledInterest
                                         Case Year + 4
-                                            stats.Scores(3) += paidAmount - settledInterest
-                                            stats.Samples(3) += settledInterest
+                                            stats.OperatingPrincipalByYear(3) += paidAmount - settledInterest
+                                            stats.OperatingInterestByYear(3) += settledInterest
                                         Case Year + 5
-                                            stats.Scores(4) += paidAmount - settledInterest
-                                            stats.Samples(4) += settledInterest
+                                            stats.OperatingPrincipalByYear(4) += paidAmount - settledInterest
+                                            stats.OperatingInterestByYear(4) += settledInterest
                                         Case Is > Year + 5
 
                                             If Not GetFiscalYear(entry.Date, FiscalYearStartMonth) < bucketYear + 5 Then
@@ -323,20 +323,20 @@ Partial Module ScheduleModule
                                                     bucketYear += 5
                                                     bucketOffset += 1
 
-                                                    If stats.Scores.Count < 5 + bucketOffset Then
-                                                        stats.Scores.Add(0)
-                                                        stats.Samples.Add(0)
+                                                    If stats.OperatingPrincipalByYear.Count < 5 + bucketOffset Then
+                                                        stats.OperatingPrincipalByYear.Add(0)
+                                                        stats.OperatingInterestByYear.Add(0)
                                                     End If
                                                 Loop
 
-                                                stats.Scores(4 + bucketOffset) += paidAmount - settledInterest
-                                                stats.Samples(4 + bucketOffset) += settledInterest
+                                                stats.OperatingPrincipalByYear(4 + bucketOffset) += paidAmount - settledInterest
+                                                stats.OperatingInterestByYear(4 + bucketOffset) += settledInterest
 
-                                                stats.Count = Math.Max(stats.Count, GetFiscalYear(entry.Date, FiscalYearStartMonth))
+                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearStartMonth))
                                             Else 'here we end up with any periods proceeding the next 5 periods following the budget+5
-                                                stats.Scores(4 + bucketOffset) += paidAmount - settledInterest
-                                                stats.Samples(4 + bucketOffset) += settledInterest
-                                                stats.Count = Math.Max(stats.Count, GetFiscalYear(entry.Date, FiscalYearStartMonth))
+                                                stats.OperatingPrincipalByYear(4 + bucketOffset) += paidAmount - settledInterest
+                                                stats.OperatingInterestByYear(4 + bucketOffset) += settledInterest
+                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearStartMonth))
 
                                             End If
 
@@ -354,7 +354,7 @@ Partial Module ScheduleModule
                     End If
                 Next
             Next
-            ' Values and Weights always hold six items, while the other four lists hold five plus
+            ' FinancePayments and OperatingPayments always hold six items, while the other four lists hold five plus
             ' one per five-year window reached.
             Return stats
 

@@ -72,38 +72,38 @@ Partial Module ScheduleModule
 
     Friend Structure LedgerLine
         Friend Description As String
-        Friend Debit As Decimal
-        Friend Credit As Decimal
-        Friend Balance As Decimal
-        Friend Tax As Decimal
+        Friend FinanceAsset As Decimal
+        Friend OperatingAsset As Decimal
+        Friend FinanceAmortization As Decimal
+        Friend OperatingAmortization As Decimal
     End Structure
 
     Friend Structure AmountTotals
-        Friend Low As Decimal
-        Friend High As Decimal
+        Friend Finance As Decimal
+        Friend Operating As Decimal
     End Structure
 
     Friend Structure MonthlySummary
-        Friend Opening As Decimal
-        Friend Closing As Decimal
-        Friend Minimum As Decimal
-        Friend Maximum As Decimal
-        Friend Average As Decimal
-        Friend Total As Decimal
+        Friend FinanceCurrent As Decimal
+        Friend FinanceNonCurrent As Decimal
+        Friend FinanceTotal As Decimal
+        Friend OperatingCurrent As Decimal
+        Friend OperatingNonCurrent As Decimal
+        Friend OperatingTotal As Decimal
     End Structure
 
     Friend Structure PeriodTotals2
-        Public First As Decimal
-        Public Second As Decimal
-        Public Third As Decimal
-        Public Fourth As Decimal
+        Public FinanceAmortization As Decimal
+        Public FinanceInterest As Decimal
+        Public OperatingLeaseCost As Decimal
+        Public TerminationLoss As Decimal
     End Structure
 
     Friend Structure FloatRectangle
-        Friend X As Single
-        Friend Y As Single
-        Friend Width As Single
-        Friend Height As Single
+        Friend FinanceRemainingTerm As Single
+        Friend OperatingRemainingTerm As Single
+        Friend FinanceDiscountRate As Single
+        Friend OperatingDiscountRate As Single
     End Structure
 
     Friend Enum AccrualPeriod

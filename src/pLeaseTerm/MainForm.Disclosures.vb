@@ -44,13 +44,13 @@ Partial Public Class MainForm
         Dim cost As ScheduleModule.PeriodTotals2 = page.SumYearToDate(year, month)
         label("Lease cost", DateRangeHelper.CellFill.On)
         row += 1
-        label("Finance lease amortisation", DateRangeHelper.CellFill.Off) : amount(3, cost.First) : row += 1
-        label("Finance lease interest", DateRangeHelper.CellFill.Off) : amount(3, cost.Second) : row += 1
-        label("Operating lease cost", DateRangeHelper.CellFill.Off) : amount(3, cost.Third) : row += 1
-        label("Termination loss (gain)", DateRangeHelper.CellFill.Off) : amount(3, cost.Fourth)
+        label("Finance lease amortisation", DateRangeHelper.CellFill.Off) : amount(3, cost.FinanceAmortization) : row += 1
+        label("Finance lease interest", DateRangeHelper.CellFill.Off) : amount(3, cost.FinanceInterest) : row += 1
+        label("Operating lease cost", DateRangeHelper.CellFill.Off) : amount(3, cost.OperatingLeaseCost) : row += 1
+        label("Termination loss (gain)", DateRangeHelper.CellFill.Off) : amount(3, cost.TerminationLoss)
         DateRangeHelper.UnderlineRange(3, 3, row, False)
         row += 1
-        label("Total lease cost", DateRangeHelper.CellFill.On) : amount(3, cost.First + cost.Second + cost.Third + cost.Fourth)
+        label("Total lease cost", DateRangeHelper.CellFill.On) : amount(3, cost.FinanceAmortization + cost.FinanceInterest + cost.OperatingLeaseCost + cost.TerminationLoss)
         DateRangeHelper.UnderlineRange(3, 3, row, True)
         row += 2
 
@@ -65,12 +65,12 @@ Partial Public Class MainForm
             If index = assets.Count - 1 Then
                 DateRangeHelper.UnderlineRange(3, 6, row - 1, False)
                 label("Total", DateRangeHelper.CellFill.On)
-            ElseIf line.Debit = 0 AndAlso line.Balance = 0 AndAlso line.Credit = 0 AndAlso line.Tax = 0 Then
+            ElseIf line.FinanceAsset = 0 AndAlso line.FinanceAmortization = 0 AndAlso line.OperatingAsset = 0 AndAlso line.OperatingAmortization = 0 Then
                 Continue For
             Else
                 label(line.Description, DateRangeHelper.CellFill.Off)
             End If
-            amount(3, line.Debit) : amount(4, line.Balance) : amount(5, line.Credit) : amount(6, line.Tax)
+            amount(3, line.FinanceAsset) : amount(4, line.FinanceAmortization) : amount(5, line.OperatingAsset) : amount(6, line.OperatingAmortization)
             row += 1
         Next
         row += 1
@@ -81,11 +81,11 @@ Partial Public Class MainForm
         heading(3, "Finance") : heading(4, "Operating")
         DateRangeHelper.UnderlineRange(3, 4, row, False)
         row += 1
-        label("Current", DateRangeHelper.CellFill.Off) : amount(3, liabilities.Opening) : amount(4, liabilities.Maximum) : row += 1
-        label("Non-current", DateRangeHelper.CellFill.Off) : amount(3, liabilities.Closing) : amount(4, liabilities.Average)
+        label("Current", DateRangeHelper.CellFill.Off) : amount(3, liabilities.FinanceCurrent) : amount(4, liabilities.OperatingCurrent) : row += 1
+        label("Non-current", DateRangeHelper.CellFill.Off) : amount(3, liabilities.FinanceNonCurrent) : amount(4, liabilities.OperatingNonCurrent)
         DateRangeHelper.UnderlineRange(3, 4, row, False)
         row += 1
-        label("Total", DateRangeHelper.CellFill.On) : amount(3, liabilities.Minimum) : amount(4, liabilities.Total)
+        label("Total", DateRangeHelper.CellFill.On) : amount(3, liabilities.FinanceTotal) : amount(4, liabilities.OperatingTotal)
         row += 2
 
         ' Balance-weighted averages.
@@ -95,10 +95,10 @@ Partial Public Class MainForm
         DateRangeHelper.UnderlineRange(3, 4, row, False)
         row += 1
         label("Remaining term (months)", DateRangeHelper.CellFill.Off)
-        amount(3, Math.Round(CDec(trend.X), 1)) : amount(4, Math.Round(CDec(trend.Y), 1))
+        amount(3, Math.Round(CDec(trend.FinanceRemainingTerm), 1)) : amount(4, Math.Round(CDec(trend.OperatingRemainingTerm), 1))
         row += 1
         label("Discount rate (%)", DateRangeHelper.CellFill.Off)
-        amount(3, Math.Round(CDec(trend.Width) * 100, 2)) : amount(4, Math.Round(CDec(trend.Height) * 100, 2))
+        amount(3, Math.Round(CDec(trend.FinanceDiscountRate) * 100, 2)) : amount(4, Math.Round(CDec(trend.OperatingDiscountRate) * 100, 2))
         row += 2
 
         ' Maturity analysis of the payments after the year end, with their principal and interest.
@@ -112,31 +112,31 @@ Partial Public Class MainForm
             ' Slot 5 of each list, and every slot after it, is past the fifth year.
             Dim later As Integer = If(index = 5, Integer.MaxValue, 1)
             label(If(index = 5, "Thereafter", CStr(year + 1 + index)), DateRangeHelper.CellFill.Off)
-            amount(3, maturity.Values(index))
-            amount(4, maturity.Deviations.Skip(index).Take(later).Sum())
-            amount(5, maturity.Ranks.Skip(index).Take(later).Sum())
-            amount(6, maturity.Weights(index))
-            amount(7, maturity.Scores.Skip(index).Take(later).Sum())
-            amount(8, maturity.Samples.Skip(index).Take(later).Sum())
+            amount(3, maturity.FinancePayments(index))
+            amount(4, maturity.FinancePrincipalByYear.Skip(index).Take(later).Sum())
+            amount(5, maturity.FinanceInterestByYear.Skip(index).Take(later).Sum())
+            amount(6, maturity.OperatingPayments(index))
+            amount(7, maturity.OperatingPrincipalByYear.Skip(index).Take(later).Sum())
+            amount(8, maturity.OperatingInterestByYear.Skip(index).Take(later).Sum())
             row += 1
         Next
         DateRangeHelper.UnderlineRange(3, 8, row - 1, False)
         label("Total payments", DateRangeHelper.CellFill.On)
-        amount(3, maturity.Values.Sum()) : amount(4, maturity.Deviations.Sum()) : amount(5, maturity.Ranks.Sum())
-        amount(6, maturity.Weights.Sum()) : amount(7, maturity.Scores.Sum()) : amount(8, maturity.Samples.Sum())
+        amount(3, maturity.FinancePayments.Sum()) : amount(4, maturity.FinancePrincipalByYear.Sum()) : amount(5, maturity.FinanceInterestByYear.Sum())
+        amount(6, maturity.OperatingPayments.Sum()) : amount(7, maturity.OperatingPrincipalByYear.Sum()) : amount(8, maturity.OperatingInterestByYear.Sum())
         row += 1
-        label("Less interest", DateRangeHelper.CellFill.Off) : amount(3, maturity.Sum) : amount(6, maturity.Average)
+        label("Less interest", DateRangeHelper.CellFill.Off) : amount(3, maturity.FinanceInterest) : amount(6, maturity.OperatingInterest)
         DateRangeHelper.UnderlineRange(3, 3, row, False) : DateRangeHelper.UnderlineRange(6, 6, row, False)
         row += 1
         label("Present value", DateRangeHelper.CellFill.On)
-        amount(3, maturity.Values.Sum() - maturity.Sum) : amount(6, maturity.Weights.Sum() - maturity.Average)
+        amount(3, maturity.FinancePayments.Sum() - maturity.FinanceInterest) : amount(6, maturity.OperatingPayments.Sum() - maturity.OperatingInterest)
         DateRangeHelper.UnderlineRange(3, 3, row, True) : DateRangeHelper.UnderlineRange(6, 6, row, True)
         row += 2
 
         ' Present value of every lease at its commencement, by category.
         Dim commencement As ScheduleModule.AmountTotals = page.TotalByCategory()
         label("Value at commencement", DateRangeHelper.CellFill.On)
-        amount(3, commencement.Low) : amount(6, commencement.High)
+        amount(3, commencement.Finance) : amount(6, commencement.Operating)
 
         ' The picture box is 8 cells wide and row + 1 rows tall, centred in its panel like the
         ' schedule boxes.
