@@ -60,7 +60,7 @@ Public Class EditLeaseTests
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).AddEntry()
         Edit()
         Dim lease = Current()
-        Assert.Equal(lease.Code, _dialog.txtLeaseName.Text)
+        Assert.Equal(lease.LeaseName, _dialog.txtLeaseName.Text)
         Assert.Equal("5.0%", _dialog.txtDiscountRate.Text)
         Assert.Equal(New Date(Today.Year, 1, 1), _dialog.dtpLeaseBeginDate.Value)
         Assert.Equal(New Date(Today.Year + 2, 12, 31), _dialog.dtpLeaseEndDate.Value)
@@ -70,11 +70,11 @@ Public Class EditLeaseTests
         Assert.Equal("36", RowPart(Of TextBox)(0, "RateTextBox").Text)
         ' The totals: 36 payments of 1000, and their value discounted at 5%.
         Assert.Equal("36000.00", _dialog.lblTotalPaymentsAmount.Text)
-        Assert.InRange(lease.Threshold, 32000D, 34000D)
-        Assert.Equal(lease.Threshold.ToString("0.00"), _dialog.lblDiscountedValueAmount.Text)
+        Assert.InRange(lease.DiscountedValue, 32000D, 34000D)
+        Assert.Equal(lease.DiscountedValue.ToString("0.00"), _dialog.lblDiscountedValueAmount.Text)
         ' The schedule box is sized to its rows and drawn.
         Dim picture = PaintSchedule()
-        Assert.True(_dialog.pbLeaseAmort.Height > DateRangeHelper.CellSize.Height * lease.Entries2.Count)
+        Assert.True(_dialog.pbLeaseAmort.Height > DateRangeHelper.CellSize.Height * lease.Schedule.Count)
         Assert.Contains(Enumerable.Range(0, 200), Function(y) picture.GetPixel(150, y).ToArgb() <> Color.White.ToArgb())
     End Sub
 
@@ -84,23 +84,23 @@ Public Class EditLeaseTests
         AddWorkedLease()
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         Dim lease = page.Accounts(0)
-        lease.Label = "Vehicles"
+        lease.AssetClass = "Vehicles"
         page.Accounts(0) = lease
         Edit()
 
         _dialog.txtLeaseName.Text = " Office "
-        Assert.Equal("Office", Current().Code)
+        Assert.Equal("Office", Current().LeaseName)
         Assert.True(Modified())
         ' A class chosen from the list; its names are hidden strings.
         _dialog.cmbAssetClass.SelectedIndex = 2
-        Assert.Equal(CStr(_dialog.cmbAssetClass.Items(2)), Current().Label)
+        Assert.Equal(CStr(_dialog.cmbAssetClass.Items(2)), Current().AssetClass)
 
         ' The rate is typed as a percentage, kept as a fraction and shown back as typed.
         _dialog.txtDiscountRate.Text = "7.25"
         Raise(_dialog, "OnDiscountRateValidated")
-        Assert.Equal(0.0725D, Current().ClosingBalance)
+        Assert.Equal(0.0725D, Current().DiscountRate)
         Assert.Equal("7.25%", _dialog.txtDiscountRate.Text)
-        Assert.True(Current().Threshold > 2970.4D)
+        Assert.True(Current().DiscountedValue > 2970.4D)
         ' Only digits and control keys can be typed; an emptied rate is kept as 0.
         Dim letter As New KeyPressEventArgs("a"c), digit As New KeyPressEventArgs("7"c)
         Raise(_dialog, "OnDiscountRateKeyPress", letter)
@@ -108,7 +108,7 @@ Public Class EditLeaseTests
         Assert.Equal({True, False}, {letter.Handled, digit.Handled})
         _dialog.txtDiscountRate.Text = ""
         Raise(_dialog, "OnDiscountRateValidated")
-        Assert.Equal(0D, Current().ClosingBalance)
+        Assert.Equal(0D, Current().DiscountRate)
         Assert.Equal("0.0%", _dialog.txtDiscountRate.Text)
     End Sub
 
@@ -118,7 +118,7 @@ Public Class EditLeaseTests
         ' A begin after the end moves the end to a year on.
         _dialog.dtpLeaseBeginDate.Value = #5/15/2024#
         Assert.Equal(#5/14/2025#, Current().EndDate)
-        Assert.Equal(Current().EndDate, Current().LastPosted)
+        Assert.Equal(Current().EndDate, Current().UsefulLifeEndDate)
         Assert.Equal({"1", "0", "0"}, Term())
 
         ' Years, months and days give the end date, which gives the term back.
@@ -151,30 +151,30 @@ Public Class EditLeaseTests
     Public Sub UsefulLife_IsTheTermOrItsOwnEndAfterTheBegin()
         EditWorkedLease()
         _dialog.chkEqualToLeaseTerm.Checked = False
-        Assert.False(Current().IsOpen)
+        Assert.False(Current().UsefulLifeIsLeaseTerm)
         Assert.True(_dialog.txtUsefulLifeYears.Enabled)
         ' An end on or before the begin is moved to the day after it.
         _dialog.dtpUsefulLifeEndDate.Value = #1/1/2024#
-        Assert.Equal(#2/1/2024#, Current().LastPosted)
+        Assert.Equal(#2/1/2024#, Current().UsefulLifeEndDate)
         _dialog.txtUsefulLifeYears.Text = "5"
         _dialog.txtUsefulLifeMonths.Text = "0"
         _dialog.txtUsefulLifeDays.Text = "0"
         Raise(_dialog, "UpdateUsefulLifeEndDate")
-        Assert.Equal(#1/30/2029#, Current().LastPosted)
+        Assert.Equal(#1/30/2029#, Current().UsefulLifeEndDate)
         Assert.Equal({"5", "0", "0"}, {_dialog.txtUsefulLifeYears.Text, _dialog.txtUsefulLifeMonths.Text, _dialog.txtUsefulLifeDays.Text})
         ' Under a year, the days count and the end is still the day before.
         _dialog.txtUsefulLifeYears.Text = "0"
         _dialog.txtUsefulLifeMonths.Text = "6"
         _dialog.txtUsefulLifeDays.Text = "10"
         Raise(_dialog, "UpdateUsefulLifeEndDate")
-        Assert.Equal(#8/9/2024#, Current().LastPosted)
+        Assert.Equal(#8/9/2024#, Current().UsefulLifeEndDate)
 
         _dialog.chkEqualToLeaseTerm.Checked = True
-        Assert.Equal(#4/30/2024#, Current().LastPosted)
+        Assert.Equal(#4/30/2024#, Current().UsefulLifeEndDate)
         Assert.False(_dialog.txtUsefulLifeYears.Enabled)
         ' The same dialog loaded with a lease of its own useful life clears the box.
         Dim lease = Current()
-        lease.IsOpen = False
+        lease.UsefulLifeIsLeaseTerm = False
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = lease
         _dialog.RefreshView(False)
         Assert.False(_dialog.chkEqualToLeaseTerm.Checked)
@@ -185,33 +185,33 @@ Public Class EditLeaseTests
     Public Sub Termination_KeepsItsDateInsideTheTermAndShowsTheGainOrLoss()
         EditWorkedLease()
         _dialog.chkTerminateLease.Checked = True
-        Assert.True(Current().IsFrozen)
-        Assert.Equal(#4/30/2024#, Current().ReportDate)
+        Assert.True(Current().IsTerminated)
+        Assert.Equal(#4/30/2024#, Current().TerminationDate)
         Assert.True(_dialog.txtConsideration.Enabled)
 
         _dialog.dtpTerminationDate.Value = #3/15/2024#
         _dialog.txtConsideration.Text = "500"
         Raise(_dialog, "ValidateConsideration")
-        Assert.Equal(500D, Current().OpeningBalance)
-        Assert.Equal(#3/15/2024#, Current().Entries2.Last().Date)
+        Assert.Equal(500D, Current().Consideration)
+        Assert.Equal(#3/15/2024#, Current().Schedule.Last().Date)
         ' Loss = 500 + asset 1501.00 - liability 2000.05, as worked in the engine tests.
         Assert.Equal("0.95", _dialog.lblGainLossAmount.Text)
 
         _dialog.dtpTerminationDate.Value = #6/1/2024#
-        Assert.Equal(#4/29/2024#, Current().ReportDate)
+        Assert.Equal(#4/29/2024#, Current().TerminationDate)
         _dialog.dtpTerminationDate.Value = #1/1/2024#
-        Assert.Equal(#2/1/2024#, Current().ReportDate)
+        Assert.Equal(#2/1/2024#, Current().TerminationDate)
 
         _dialog.chkTerminateLease.Checked = False
-        Assert.False(Current().IsFrozen)
-        Assert.Equal(#4/30/2024#, Current().Entries2.Last().Date)
+        Assert.False(Current().IsTerminated)
+        Assert.Equal(#4/30/2024#, Current().Schedule.Last().Date)
         Assert.Equal("", _dialog.lblGainLossAmount.Text)
 
         ' A term of one day holds no date strictly inside it: the date is moved once, not forever.
         _dialog.dtpLeaseEndDate.Value = #2/1/2024#
         _dialog.chkTerminateLease.Checked = True
         _dialog.dtpTerminationDate.Value = #6/1/2024#
-        Assert.Equal(#1/31/2024#, Current().ReportDate)
+        Assert.Equal(#1/31/2024#, Current().TerminationDate)
     End Sub
 
     <Fact>
@@ -219,7 +219,7 @@ Public Class EditLeaseTests
         EditWorkedLease()
         Assert.False(RowPart(Of Button)(0, "CancelButton").Enabled)
         Raise(_dialog, "AddPaymentRow", sender:=AppendButton())
-        Dim added = Current().Entries(1)
+        Dim added = Current().Payments(1)
         Assert.Equal({#3/31/2024#.ToString(), "3", "1010", "Monthly"}, {added.Date.ToString(), CStr(added.Repeats), CStr(added.Amount), added.Frequency.ToString()})
         Assert.Equal("6060.00", _dialog.lblTotalPaymentsAmount.Text)
         Assert.True(RowPart(Of Button)(0, "CancelButton").Enabled)
@@ -233,7 +233,7 @@ Public Class EditLeaseTests
         Assert.Equal("3", repeats.Text)
         repeats.Text = "5"
         Raise(_dialog, "ValidateMonths", sender:=repeats)
-        Assert.Equal(5, Current().Entries(1).Repeats)
+        Assert.Equal(5, Current().Payments(1).Repeats)
 
         ' The amount box, entered with its amount shown as currency.
         Dim amount = RowPart(Of TextBox)(0, "ConsiderationBox")
@@ -241,15 +241,15 @@ Public Class EditLeaseTests
         Raise(_dialog, "CommitAmount", sender:=amount)
         amount.Text = "0"
         Raise(_dialog, "LeaseTextBoxValidated", sender:=amount)
-        Assert.Equal(1010D, Current().Entries(0).Amount)
+        Assert.Equal(1010D, Current().Payments(0).Amount)
         amount.Text = "1200"
         Raise(_dialog, "LeaseTextBoxValidated", sender:=amount)
-        Assert.Equal(1200D, Current().Entries(0).Amount)
+        Assert.Equal(1200D, Current().Payments(0).Amount)
 
         ' A new first payment date moves the schedule.
         RowPart(Of DateTimePicker)(0, "TerminationPicker").Value = #3/15/2024#
-        Assert.Equal(#3/15/2024#, Current().Entries(0).Date)
-        Assert.Contains(Current().Entries2, Function(e) e.Date = #3/15/2024# AndAlso e.Amount = 1200D)
+        Assert.Equal(#3/15/2024#, Current().Payments(0).Date)
+        Assert.Contains(Current().Schedule, Function(e) e.Date = #3/15/2024# AndAlso e.Amount = 1200D)
     End Sub
 
     <Fact>
@@ -261,11 +261,11 @@ Public Class EditLeaseTests
             {ScheduleModule.Frequency.Quarterly, #4/30/2024#}, {ScheduleModule.Frequency.Yearly, #1/31/2025#}}
         For Each frequency In steps.Keys
             ' One payment on 31 January, so its row shows that date.
-            Current().Entries.Clear()
-            Current().Entries.Add(New ScheduleModule.EntryLine With {.Date = #1/31/2024#, .Amount = 100D, .Repeats = 1, .Frequency = frequency})
+            Current().Payments.Clear()
+            Current().Payments.Add(New ScheduleModule.EntryLine With {.Date = #1/31/2024#, .Amount = 100D, .Repeats = 1, .Frequency = frequency})
             _dialog.RefreshView(True)
             Raise(_dialog, "AddPaymentRow", sender:=AppendButton())
-            Assert.Equal(steps(frequency), Current().Entries(1).Date)
+            Assert.Equal(steps(frequency), Current().Payments(1).Date)
         Next
     End Sub
 
@@ -276,7 +276,7 @@ Public Class EditLeaseTests
         Raise(_dialog, "AddPaymentRow", sender:=AppendButton())
         Assert.True(_dialog.btnSortAndMerge.Enabled)
         Raise(_dialog, "ResetPaymentSchedule")
-        Dim folded = Current().Entries.Select(Function(e) e.Date.ToShortDateString() & " " & e.Amount & " x" & e.Repeats).ToArray()
+        Dim folded = Current().Payments.Select(Function(e) e.Date.ToShortDateString() & " " & e.Amount & " x" & e.Repeats).ToArray()
         Assert.Equal({#2/29/2024#.ToShortDateString() & " 1010 x1", #3/31/2024#.ToShortDateString() & " 2020 x2", #5/31/2024#.ToShortDateString() & " 1010 x1"}, folded)
         Assert.False(_dialog.btnSortAndMerge.Enabled)
         Assert.Equal("6060.00", _dialog.lblTotalPaymentsAmount.Text)

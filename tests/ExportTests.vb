@@ -63,8 +63,8 @@ Public Class ExportTests
             Assert.StartsWith("Fiscal year ended", Text(book.Worksheet(1), 2, 1))
             Dim sheet = book.Worksheet("1")
             Dim lease = TestSupport.Lease(0)
-            For index As Integer = 0 To lease.Entries2.Count - 1
-                Dim entry = lease.Entries2(index)
+            For index As Integer = 0 To lease.Schedule.Count - 1
+                Dim entry = lease.Schedule(index)
                 Assert.Equal(CStr(entry.Date), Text(sheet, 9 + index, 1))
                 Assert.Equal(entry.Totals.Cash, sheet.Cell(9 + index, 2).GetValue(Of Decimal)())
                 Assert.Equal(entry.Totals.AmortizationExpense, sheet.Cell(9 + index, 6).GetValue(Of Decimal)())
@@ -72,22 +72,22 @@ Public Class ExportTests
                 Assert.Equal(entry.Totals.LeaseLiabilityBalance, sheet.Cell(9 + index, 12).GetValue(Of Decimal)())
             Next
             ' The year row follows the detail rows.
-            Assert.Equal("2024", Text(sheet, 9 + lease.Entries2.Count, 1))
+            Assert.Equal("2024", Text(sheet, 9 + lease.Schedule.Count, 1))
             ' The consolidated sheet carries the merged schedule at Detail.
             Dim section = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Section
-            Assert.Equal(CStr(section.Entries2.Last().Date), Text(book.Worksheet("0"), 8 + section.Entries2.Count, 1))
+            Assert.Equal(CStr(section.Schedule.Last().Date), Text(book.Worksheet("0"), 8 + section.Schedule.Count, 1))
         End Using
     End Sub
 
     <Fact>
     Public Sub Export_AtMonthlyAndAnnually_WritesOneRowPerMonthOrYear()
         Dim lease = TestSupport.Lease(1)
-        Dim monthEnds = lease.Entries2.Select(Function(e) DateRangeHelper.GetEndOfMonth(e.Date)).Distinct().ToList()
-        Assert.True(monthEnds.Count < lease.Entries2.Count)
+        Dim monthEnds = lease.Schedule.Select(Function(e) DateRangeHelper.GetEndOfMonth(e.Date)).Distinct().ToList()
+        Assert.True(monthEnds.Count < lease.Schedule.Count)
         Using book = Export(My.MyProject.Forms.frmEditLease.rbtLeaseMonthly)
             Dim sheet = book.Worksheet("1")
             Dim first = TestSupport.Lease(0)
-            Dim firstMonths = first.Entries2.Select(Function(e) DateRangeHelper.GetEndOfMonth(e.Date)).Distinct().ToList()
+            Dim firstMonths = first.Schedule.Select(Function(e) DateRangeHelper.GetEndOfMonth(e.Date)).Distinct().ToList()
             For index As Integer = 0 To firstMonths.Count - 1
                 Assert.Equal(CStr(firstMonths(index)), Text(sheet, 9 + index, 1))
             Next
@@ -98,7 +98,7 @@ Public Class ExportTests
             Assert.True(File.Exists(Path.Combine(_folder, "Portfolio(1).xlsx")))
             Dim sheet = book.Worksheet("1")
             Assert.Equal("2024", Text(sheet, 9, 1))
-            Assert.Equal(TestSupport.Lease(0).Entries2.Sum(Function(e) e.Totals.Cash), sheet.Cell(9, 2).GetValue(Of Decimal)())
+            Assert.Equal(TestSupport.Lease(0).Schedule.Sum(Function(e) e.Totals.Cash), sheet.Cell(9, 2).GetValue(Of Decimal)())
             Assert.Equal("", Text(sheet, 10, 1))
         End Using
     End Sub

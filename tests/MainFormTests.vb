@@ -73,13 +73,13 @@ Public Class MainFormTests
         Assert.Equal(1, ScheduleModule.CurrentIndex)
         Assert.Equal("Second", _form.txtPortfolioName.Text)
         Assert.Contains(second, _form.Text)
-        Assert.Equal(2970.4D, Current().Accounts(0).Threshold)
+        Assert.Equal(2970.4D, Current().Accounts(0).DiscountedValue)
         ' One row per lease, its columns filled from the lease.
         Assert.Equal(2, _form.grdLeases.Rows.Count)
         For index As Integer = 0 To 1
             Dim lease = saved.Accounts(index)
             Dim cells = _form.grdLeases.Rows(index).Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value)).ToArray()
-            Assert.Equal({lease.Code, lease.Label, lease.Schedule.ToString(), lease.ClosingBalance.ToString(), CStr(lease.StartDate), CStr(lease.EndDate),
+            Assert.Equal({lease.LeaseName, lease.AssetClass, lease.LeaseType.ToString(), lease.DiscountRate.ToString(), CStr(lease.StartDate), CStr(lease.EndDate),
                           DateRangeHelper.DescribePeriod(lease.StartDate, lease.EndDate).Description}, cells.Take(7).ToArray())
         Next
         For Each page In ScheduleModule.Pages
@@ -124,14 +124,14 @@ Public Class MainFormTests
 
         ' A year ending in February: March starts a new fiscal year, so the amortisation to
         ' date restarts there and the years run to 2025.
-        Assert.Equal(1959.2D, TestSupport.Lease(0).Entries2(2).Totals.AmortizationExpenseYearToDate)
+        Assert.Equal(1959.2D, TestSupport.Lease(0).Schedule(2).Totals.AmortizationExpenseYearToDate)
         Dim page = Current()
         page.IsModified = False
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
         _form.cmbFYEMonth.SelectedIndex = 1
         Assert.Equal(2, Current().FiscalYearStartMonth)
         Assert.True(Current().IsModified)
-        Assert.Equal(979.6D, TestSupport.Lease(0).Entries2(2).Totals.AmortizationExpenseYearToDate)
+        Assert.Equal(979.6D, TestSupport.Lease(0).Schedule(2).Totals.AmortizationExpenseYearToDate)
         Assert.Equal({2024, 2025}, _form.cmbDisclosureYear.Items.Cast(Of Integer)().ToArray())
 
         page = Current()
@@ -163,9 +163,9 @@ Public Class MainFormTests
         ' Each copy has its source's terms and its own computed schedule.
         For Each copy In leases.Skip(2)
             Assert.Single(leases.Take(2), Function(source) ScheduleModule.AreEntriesEqual(source, copy))
-            Assert.NotEmpty(copy.Entries2)
+            Assert.NotEmpty(copy.Schedule)
         Next
-        Assert.NotEqual(leases(2).Threshold, leases(3).Threshold)
+        Assert.NotEqual(leases(2).DiscountedValue, leases(3).DiscountedValue)
     End Sub
 
     <Fact>
@@ -178,8 +178,8 @@ Public Class MainFormTests
         Assert.False(MadeVisible(_form.pnlLeases))
         Assert.Equal(Color.LightGray, _form.btnConsolidated.BackColor)
         ' The portfolio is merged, one entry per date.
-        Dim dates = Current().Accounts.SelectMany(Function(a) a.Entries2).Select(Function(e) e.Date).Distinct().OrderBy(Function(d) d)
-        Assert.Equal(dates, Current().Section.Entries2.Select(Function(e) e.Date))
+        Dim dates = Current().Accounts.SelectMany(Function(a) a.Schedule).Select(Function(e) e.Date).Distinct().OrderBy(Function(d) d)
+        Assert.Equal(dates, Current().Section.Schedule.Select(Function(e) e.Date))
 
         ' Detail, Monthly, Annually: each level is kept on the portfolio and draws fewer rows.
         Dim heights As New List(Of Integer)

@@ -19,14 +19,14 @@ Public Class ProjectFileTests
         AddLease(ScheduleModule.AccountCategory.Operating, #2/15/2024#, #5/14/2024#, 0.08D, #2/15/2024#, 3, 1000D)
         Dim page = ScheduleModule.Pages(0)
         Dim lease = page.Accounts(1)
-        lease.IsFrozen = True
-        lease.ReportDate = #3/20/2024#
-        lease.OpeningBalance = 250D
-        lease.IsOpen = False
-        lease.LastPosted = #12/31/2025#
-        lease.Grouping = ScheduleModule.AccrualPeriod.Yearly
-        lease.Label = "Vehicles"
-        lease.Entries.Add(New ScheduleModule.EntryLine With {.Date = #6/1/2024#, .Amount = 50D, .Repeats = 4, .Frequency = ScheduleModule.Frequency.Weekly})
+        lease.IsTerminated = True
+        lease.TerminationDate = #3/20/2024#
+        lease.Consideration = 250D
+        lease.UsefulLifeIsLeaseTerm = False
+        lease.UsefulLifeEndDate = #12/31/2025#
+        lease.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly
+        lease.AssetClass = "Vehicles"
+        lease.Payments.Add(New ScheduleModule.EntryLine With {.Date = #6/1/2024#, .Amount = 50D, .Repeats = 4, .Frequency = ScheduleModule.Frequency.Weekly})
         page.Accounts(1) = lease
         page.Name = "Saved"
         page.Year = 2025
@@ -107,10 +107,10 @@ Public Class ProjectFileTests
         ' The stored paths give way to where the file was opened from.
         Assert.Equal(_file, opened.FilePath)
         Dim lease = opened.Accounts.Single()
-        Assert.Equal({"Lease A", "Buildings", "Yearly", "Operating"}, {lease.Code, lease.Label, lease.Grouping.ToString(), lease.Schedule.ToString()})
-        Assert.True(lease.IsOpen)
-        Assert.Equal(#4/30/2024#, lease.LastPosted)
-        Assert.Equal(1010D, lease.Entries.Single().Amount)
+        Assert.Equal({"Lease A", "Buildings", "Yearly", "Operating"}, {lease.LeaseName, lease.AssetClass, lease.CompoundingPeriod.ToString(), lease.LeaseType.ToString()})
+        Assert.True(lease.UsefulLifeIsLeaseTerm)
+        Assert.Equal(#4/30/2024#, lease.UsefulLifeEndDate)
+        Assert.Equal(1010D, lease.Payments.Single().Amount)
         opened.FileHandle.Dispose()
 
         ' A version this program does not know is refused, not read as an empty portfolio.
@@ -134,14 +134,14 @@ Public Class ProjectFileTests
         AddWorkedLease()
         AddWorkedLease()
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        Assert.Equal(3, page.Accounts.Select(Function(a) a.Code).Distinct().Count())
+        Assert.Equal(3, page.Accounts.Select(Function(a) a.LeaseName).Distinct().Count())
 
         ' Lines in another order are another schedule.
         Dim reordered = ScheduleModule.CloneEntry(page.Accounts(0))
         Assert.True(ScheduleModule.AreEntriesEqual(page.Accounts(0), reordered))
-        reordered.Entries.Insert(0, New ScheduleModule.EntryLine With {.Date = #1/31/2024#, .Amount = 5D, .Repeats = 1})
-        page.Accounts(0).Entries.Add(reordered.Entries(0))
-        reordered.Entries.RemoveAt(reordered.Entries.Count - 1)
+        reordered.Payments.Insert(0, New ScheduleModule.EntryLine With {.Date = #1/31/2024#, .Amount = 5D, .Repeats = 1})
+        page.Accounts(0).Payments.Add(reordered.Payments(0))
+        reordered.Payments.RemoveAt(reordered.Payments.Count - 1)
         Assert.False(ScheduleModule.AreEntriesEqual(page.Accounts(0), reordered))
 
         ' Removing a lease moves the selection only when it would point past the end.

@@ -14,19 +14,19 @@ Public Class ScheduleEngineTests
     Public Sub ProcessSchedules_DiscountsPaymentsAndBooksEachMonth()
         Dim lease = TestSupport.Lease(0)
         ' 1010 / 1.01 = 1000.00; (1000 + 1010) / 1.01 = 1990.10; (1990.10 + 1010) / 1.01 = 2970.40.
-        Assert.Equal(2970.4D, lease.Threshold)
-        Assert.Equal(3030D, lease.MaxAmount)
-        Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#}, lease.Entries2.Select(Function(e) e.Date).ToArray())
+        Assert.Equal(2970.4D, lease.DiscountedValue)
+        Assert.Equal(3030D, lease.TotalPayments)
+        Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#}, lease.Schedule.Select(Function(e) e.Date).ToArray())
         ' Interest: 2970.40 x 1% = 29.70, then 1990.10 x 1% = 19.90, then 10.00.
-        Assert.Equal({0D, 29.7D, 19.9D, 10D}, lease.Entries2.Select(Function(e) e.Debit).ToArray())
+        Assert.Equal({0D, 29.7D, 19.9D, 10D}, lease.Schedule.Select(Function(e) e.Debit).ToArray())
 
-        Dim opening = lease.Entries2(0).Totals
+        Dim opening = lease.Schedule(0).Totals
         Assert.Equal(2970.4D, opening.RightOfUseAssetBalance)           ' right-of-use asset
         Assert.Equal(-2970.4D, opening.LeaseLiabilityBalance)     ' lease liability
 
         ' February: payment 1010 = interest 29.70 + principal 980.30; amortisation is the monthly
         ' share of 2970.40 over 1/31 + 2 + 1 months, 979.60.
-        Dim february = lease.Entries2(1).Totals
+        Dim february = lease.Schedule(1).Totals
         Assert.Equal(-1010D, february.Cash)
         Assert.Equal(980.3D, february.LeaseLiability)
         Assert.Equal(29.7D, february.InterestExpense)
@@ -37,7 +37,7 @@ Public Class ScheduleEngineTests
 
         ' April closes the lease: the liability is paid off, and the 31.60 the start month's share
         ' left on the asset is written off.
-        Dim april = lease.Entries2(3).Totals
+        Dim april = lease.Schedule(3).Totals
         Assert.Equal(0D, april.LeaseLiabilityBalance)
         Assert.Equal(0D, april.RightOfUseAssetBalance)
         Assert.Equal(31.6D, april.TerminationLoss)
@@ -49,23 +49,23 @@ Public Class ScheduleEngineTests
     Public Sub ProcessSchedules_TerminationProratesToTheMarkerAndBooksTheGainOrLoss()
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         Dim lease = page.Accounts(0)
-        lease.IsFrozen = True
-        lease.ReportDate = #3/15/2024#
-        lease.OpeningBalance = 500D
+        lease.IsTerminated = True
+        lease.TerminationDate = #3/15/2024#
+        lease.Consideration = 500D
         page.Accounts(0) = lease
         page.ProcessSchedules(0)
         lease = TestSupport.Lease(0)
 
         ' The schedule stops at the marker.
-        Assert.Equal(#3/15/2024#, lease.Entries2.Last().Date)
-        Assert.Equal(3, lease.Entries2.Count)
-        Dim marker = lease.Entries2.Last().Totals
+        Assert.Equal(#3/15/2024#, lease.Schedule.Last().Date)
+        Assert.Equal(3, lease.Schedule.Count)
+        Dim marker = lease.Schedule.Last().Totals
         ' 16 of the 32 days from 29 Feb to 31 Mar: interest 19.90 / 2 = 9.95, amortisation
         ' 979.60 / 2 = 489.80.
         Assert.Equal(9.95D, marker.InterestExpense)
         Assert.Equal(489.8D, marker.AmortizationExpense)
         ' Loss = consideration 500 + asset (2970.40 - 1469.40) - liability (1990.10 + 9.95) = 0.95.
-        Assert.Equal(0.95D, lease.MinAmount)
+        Assert.Equal(0.95D, lease.GainLoss)
         Assert.Equal(0.95D, marker.TerminationLossYearToDate)
     End Sub
 
@@ -79,40 +79,40 @@ Public Class ScheduleEngineTests
 
         Assert.Equal(#1/31/2024#, section.StartDate)
         Assert.Equal(#5/31/2024#, section.EndDate)
-        Assert.Equal(first.Threshold + second.Threshold, section.Threshold)
+        Assert.Equal(first.DiscountedValue + second.DiscountedValue, section.DiscountedValue)
         ' One entry per date, in order.
-        Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#, #5/31/2024#}, section.Entries2.Select(Function(e) e.Date).ToArray())
+        Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#, #5/31/2024#}, section.Schedule.Select(Function(e) e.Date).ToArray())
         ' March carries both leases' payments.
-        Assert.Equal(-2020D, section.Entries2(2).Totals.Cash)
+        Assert.Equal(-2020D, section.Schedule(2).Totals.Cash)
         ' The balances run over the whole schedule.
-        Dim allEntries = first.Entries2.Concat(second.Entries2)
-        Assert.Equal(allEntries.Sum(Function(e) e.Totals.LeaseLiability), section.Entries2.Last().Totals.LeaseLiabilityBalance)
-        Assert.Equal(allEntries.Where(Function(e) e.Date <= #2/29/2024#).Sum(Function(e) e.Totals.RightOfUseAsset), section.Entries2(1).Totals.RightOfUseAssetBalance)
+        Dim allEntries = first.Schedule.Concat(second.Schedule)
+        Assert.Equal(allEntries.Sum(Function(e) e.Totals.LeaseLiability), section.Schedule.Last().Totals.LeaseLiabilityBalance)
+        Assert.Equal(allEntries.Where(Function(e) e.Date <= #2/29/2024#).Sum(Function(e) e.Totals.RightOfUseAsset), section.Schedule(1).Totals.RightOfUseAssetBalance)
         ' Merging again starts over.
         page.MergeSections()
-        Assert.Equal(first.Threshold + second.Threshold, ScheduleModule.Pages(ScheduleModule.CurrentIndex).Section.Threshold)
+        Assert.Equal(first.DiscountedValue + second.DiscountedValue, ScheduleModule.Pages(ScheduleModule.CurrentIndex).Section.DiscountedValue)
     End Sub
 
     <Fact>
     Public Sub SortAndMerge_FoldsTheExpandedScheduleBackIntoRuns()
         Dim line = Function(start As Date, amount As Decimal, repeats As Integer, frequency As ScheduleModule.Frequency) _
             New ScheduleModule.EntryLine With {.Date = start, .Amount = amount, .Repeats = repeats, .Frequency = frequency}
-        Dim lease As New ScheduleModule.LedgerAccount With {.Entries = New List(Of ScheduleModule.EntryLine) From {
+        Dim lease As New ScheduleModule.LedgerAccount With {.Payments = New List(Of ScheduleModule.EntryLine) From {
             line(#4/30/2024#, 1000D, 2, ScheduleModule.Frequency.Monthly),
             line(#1/31/2024#, 1000D, 3, ScheduleModule.Frequency.Monthly),
             line(#6/1/2024#, 50D, 3, ScheduleModule.Frequency.Weekly),
             line(#7/1/2024#, 0D, 9, ScheduleModule.Frequency.Daily)}}
         ' Month ends stay month ends; zero lines give nothing; the result is in date order.
-        lease.Entries2 = lease.ExpandSchedule()
+        lease.Schedule = lease.ExpandSchedule()
         Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#, #5/31/2024#, #6/1/2024#, #6/8/2024#, #6/15/2024#},
-                     lease.Entries2.Select(Function(e) e.Date).ToArray())
+                     lease.Schedule.Select(Function(e) e.Date).ToArray())
         ' The two monthly lines run on into one.
         Dim folded = lease.BuildSummaries()
         Assert.Equal(2, folded.Count)
         Assert.Equal(line(#1/31/2024#, 1000D, 5, ScheduleModule.Frequency.Monthly), folded(0))
         Assert.Equal(line(#6/1/2024#, 50D, 3, ScheduleModule.Frequency.Weekly), folded(1))
         Assert.True(lease.HasSummaryChanges())
-        lease.Entries = folded
+        lease.Payments = folded
         Assert.False(lease.HasSummaryChanges())
     End Sub
 

@@ -26,12 +26,12 @@ Friend Module TestSupport
         page.AddEntry()
         page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         Dim lease = page.Accounts.Last()
-        lease.Schedule = category
+        lease.LeaseType = category
         lease.StartDate = startDate
         lease.EndDate = endDate
-        lease.LastPosted = endDate
-        lease.ClosingBalance = rate
-        lease.Entries(0) = New ScheduleModule.EntryLine With {.Date = firstPayment, .Repeats = repeats, .Amount = amount, .Frequency = ScheduleModule.Frequency.Monthly}
+        lease.UsefulLifeEndDate = endDate
+        lease.DiscountRate = rate
+        lease.Payments(0) = New ScheduleModule.EntryLine With {.Date = firstPayment, .Repeats = repeats, .Amount = amount, .Frequency = ScheduleModule.Frequency.Monthly}
         page.Accounts(page.Accounts.Count - 1) = lease
         page.ProcessSchedules(page.Accounts.Count - 1)
     End Sub

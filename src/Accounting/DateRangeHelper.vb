@@ -11,7 +11,7 @@ Partial Module DateRangeHelper
         Dim cIsConsolidated As Boolean = False
         ' Accounts whose code equals the 7341 string take the start rule and the combined report
         ' view. All other accounts take the end rule and the lease view.
-        If clAccount.Code = StringTable.ReadString(7341) Then
+        If clAccount.LeaseName = StringTable.ReadString(7341) Then
             cIsConsolidated = True
 
             ' In spreadsheet mode the rule comes from the settings dialog, so that dialog must
@@ -54,11 +54,11 @@ Partial Module DateRangeHelper
         If Options.Mode = DateRangeHelper.OutputMode.Screen Then
             Dim cStringFormat As New StringFormat
             cStringFormat.FormatFlags = StringFormatFlags.MeasureTrailingSpaces
-            Dim cThreshold As Decimal = Math.Abs(clAccount.Threshold)
+            Dim cThreshold As Decimal = Math.Abs(clAccount.DiscountedValue)
             If cThreshold < 100000 Then
                 CellSize = Options.Canvas.MeasureString(StringTable.ReadString(7396), BaseFont, 10000, cStringFormat)
             Else
-                CellSize = Options.Canvas.MeasureString(clAccount.Threshold.ToString(StringTable.ReadString(7423)) + StringTable.ReadString(7440), BaseFont, 10000, cStringFormat)
+                CellSize = Options.Canvas.MeasureString(clAccount.DiscountedValue.ToString(StringTable.ReadString(7423)) + StringTable.ReadString(7440), BaseFont, 10000, cStringFormat)
             End If
             cStringFormat.Dispose()
         End If
@@ -83,19 +83,19 @@ Partial Module DateRangeHelper
                     cRow += 1
                 Else
                     DrawCellText(2, 2, cRow, cRow, StringTable.ReadString(7447), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
-                    DrawCellText(3, 3, cRow, cRow, StringTable.ReadString(7607) + clAccount.Code, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(3, 3, cRow, cRow, StringTable.ReadString(7607) + clAccount.LeaseName, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
                     DrawCellText(6, 6, cRow, cRow, StringTable.ReadString(7616), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
                     DrawCellText(7, 7, cRow, cRow, CStr(clAccount.StartDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
                     cRow += 1
                     DrawCellText(2, 2, cRow, cRow, StringTable.ReadString(7651), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
-                    DrawCellText(3, 3, cRow, cRow, StringTable.ReadString(7607) + clAccount.Schedule.ToString(), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
+                    DrawCellText(3, 3, cRow, cRow, StringTable.ReadString(7607) + clAccount.LeaseType.ToString(), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
                     DrawCellText(6, 6, cRow, cRow, StringTable.ReadString(7674), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
                     DrawCellText(7, 7, cRow, cRow, CStr(clAccount.EndDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
                     cRow += 1
                     DrawCellText(2, 2, cRow, cRow, StringTable.ReadString(7705), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
-                    DrawCellText(3, 3, cRow, cRow, CStr(clAccount.ClosingBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Rate)
+                    DrawCellText(3, 3, cRow, cRow, CStr(clAccount.DiscountRate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Rate)
                     DrawCellText(6, 6, cRow, cRow, StringTable.ReadString(7734), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.On, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
-                    DrawCellText(7, 7, cRow, cRow, CStr(clAccount.Threshold), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                    DrawCellText(7, 7, cRow, cRow, CStr(clAccount.DiscountedValue), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                 End If
                 cRow += 6
         End Select
@@ -104,11 +104,11 @@ Partial Module DateRangeHelper
         cYearStartRow = cRow
         ' Maximum is the last index the loop reaches. A ProgressBar rejects a negative Maximum, so
         ' spreadsheet export needs at least one entry.
-        If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then My.Forms.frmExportStatus.pgbExportStatus.Maximum = clAccount.Entries2.Count - 1
+        If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then My.Forms.frmExportStatus.pgbExportStatus.Maximum = clAccount.Schedule.Count - 1
 
         ' This is an index loop because the monthly rule looks one entry ahead.
-        For cEntryIndex As Integer = 0 To clAccount.Entries2.Count - 1
-            Dim clPayment = clAccount.Entries2(cEntryIndex)
+        For cEntryIndex As Integer = 0 To clAccount.Schedule.Count - 1
+            Dim clPayment = clAccount.Schedule(cEntryIndex)
             cPeriodCash = cPeriodCash + clPayment.Totals.Cash
             cPeriodRightOfUseAsset = cPeriodRightOfUseAsset + clPayment.Totals.RightOfUseAsset
             cPeriodAccumulatedAmortization = cPeriodAccumulatedAmortization + clPayment.Totals.AccumulatedAmortization
@@ -203,9 +203,9 @@ Partial Module DateRangeHelper
                     ' has the same month-end, nothing is written and the period sums keep growing.
                     ' A row is written at the last entry, or when the next entry's month-end
                     ' differs. AndAlso stops the look-ahead from indexing past the end on the last
-                    ' entry. Only adjacent entries merge, so Entries2 must be in date order to
+                    ' entry. Only adjacent entries merge, so Schedule must be in date order to
                     ' give one row per month.
-                    If cEntryIndex <> clAccount.Entries2.Count - 1 AndAlso cMonthEnd = GetEndOfMonth(clAccount.Entries2(cEntryIndex + 1).Date) Then
+                    If cEntryIndex <> clAccount.Schedule.Count - 1 AndAlso cMonthEnd = GetEndOfMonth(clAccount.Schedule(cEntryIndex + 1).Date) Then
                     Else
                         DrawCellText(1, 1, cRow, cRow, CStr(cMonthEnd), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
                         DrawCellText(2, 2, cRow, cRow, CStr(cPeriodCash), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
@@ -244,7 +244,7 @@ Partial Module DateRangeHelper
             End If
 
             Dim cEndsYear As Boolean = False
-            If cEntryIndex = clAccount.Entries2.Count - 1 Then
+            If cEntryIndex = clAccount.Schedule.Count - 1 Then
                 cEndsYear = True
             Else
                 ' A year also closes at a sequence break, but only when the breaking entry falls

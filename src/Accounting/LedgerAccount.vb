@@ -1,39 +1,39 @@
 Namespace Accounting
 Partial Module ScheduleModule
     Partial Public Structure LedgerAccount
-        Friend Code As String
-        Friend Schedule As AccountCategory
+        Friend LeaseName As String
+        Friend LeaseType As AccountCategory
         Friend StartDate As Date
         Friend EndDate As Date
-        Friend IsOpen As Boolean
-        Friend LastPosted As Date
-        Friend IsFrozen As Boolean
-        Friend ReportDate As Date
-        Friend OpeningBalance As Decimal
-        Friend Entries As List(Of EntryLine)
-        Friend ClosingBalance As Decimal
-        Friend Label As String
-        Friend Grouping As AccrualPeriod
-        Friend Entries2 As List(Of DailyEntry)
-        Friend MinAmount As Decimal
-        Friend MaxAmount As Decimal
-        Friend Threshold As Decimal
+        Friend UsefulLifeIsLeaseTerm As Boolean
+        Friend UsefulLifeEndDate As Date
+        Friend IsTerminated As Boolean
+        Friend TerminationDate As Date
+        Friend Consideration As Decimal
+        Friend Payments As List(Of EntryLine)
+        Friend DiscountRate As Decimal
+        Friend AssetClass As String
+        Friend CompoundingPeriod As AccrualPeriod
+        Friend Schedule As List(Of DailyEntry)
+        Friend GainLoss As Decimal
+        Friend TotalPayments As Decimal
+        Friend DiscountedValue As Decimal
 
         ''' <summary>
         ''' True when the entry at index is the last one or the next entry falls in another calendar
-        ''' month. Index must lie within Entries2. Only neighbours are compared, so the list is
+        ''' month. Index must lie within Schedule. Only neighbours are compared, so the list is
         ''' expected in date order.
         ''' </summary>
         Friend Function IsSequenceBreak(ByVal index As Integer) As Boolean
 
-            If index = Entries2.Count - 1 Then Return True
+            If index = Schedule.Count - 1 Then Return True
             ' Year * 100 + month gives one key per calendar month. Month 12 and month 1 of the
             ' following year give different keys, so a year change also counts as a break.
-            Dim currentPeriod As Integer = Entries2(index).Date.Year * 100 +
-                        Entries2(index).Date.Month
+            Dim currentPeriod As Integer = Schedule(index).Date.Year * 100 +
+                        Schedule(index).Date.Month
 
-            Dim nextPeriod As Integer = Entries2(index + 1).Date.Year * 100 +
-                    Entries2(index + 1).Date.Month
+            Dim nextPeriod As Integer = Schedule(index + 1).Date.Year * 100 +
+                    Schedule(index + 1).Date.Month
 
             If (currentPeriod = nextPeriod) Then Return False
 
@@ -44,27 +44,27 @@ Partial Module ScheduleModule
         ''' <summary>
         ''' Rebuilds summaries from the expanded schedule and returns True on any difference in
         ''' count, or in Date, Amount, Repeats or Frequency at the same position. Position matters,
-        ''' and Entries must not be Nothing.
+        ''' and Payments must not be Nothing.
         ''' </summary>
         Friend Function HasSummaryChanges() As Boolean
 
             'rent reconciliation should be saved if there are any changes
 
             Dim summaryAccount As LedgerAccount
-            ' A fresh account is enough because BuildSummaries reads only Entries2. Its other
+            ' A fresh account is enough because BuildSummaries reads only Schedule. Its other
             ' fields stay at their defaults.
             summaryAccount = New LedgerAccount
-            summaryAccount.Entries2 = ExpandSchedule()
+            summaryAccount.Schedule = ExpandSchedule()
             Dim list As List(Of EntryLine)
             list = summaryAccount.BuildSummaries()
 
-            If list.Count <> Entries.Count Then Return True
+            If list.Count <> Payments.Count Then Return True
 
             For i = 0 To list.Count - 1
-                If list(i).Date = Entries(i).Date AndAlso
-                    list(i).Amount = Entries(i).Amount AndAlso
-                    list(i).Repeats = Entries(i).Repeats AndAlso
-                    list(i).Frequency = Entries(i).Frequency Then
+                If list(i).Date = Payments(i).Date AndAlso
+                    list(i).Amount = Payments(i).Amount AndAlso
+                    list(i).Repeats = Payments(i).Repeats AndAlso
+                    list(i).Frequency = Payments(i).Frequency Then
                 Else
                     Return True
 
@@ -77,9 +77,9 @@ Partial Module ScheduleModule
         End Function
 
         ''' <summary>
-        ''' Folds Entries2 into runs of equal amount. Entries of 50 on three consecutive days give
+        ''' Folds Schedule into runs of equal amount. Entries of 50 on three consecutive days give
         ''' one line with the first day's date, Amount 50, Repeats 3 and Daily. A lone entry gives
-        ''' Repeats 1 and Unspecified. An empty Entries2 throws at Entries2(0).
+        ''' Repeats 1 and Unspecified. An empty Schedule throws at Schedule(0).
         ''' </summary>
         Friend Function BuildSummaries() As List(Of EntryLine)
             'eliminate from reconcil amount with all other values duplicates
@@ -98,26 +98,26 @@ Partial Module ScheduleModule
             Dim mergedEntries As List(Of DailyEntry)
             mergedEntries = New List(Of DailyEntry)
 
-            If Entries2.Count = 1 Then
-                mergedEntries.Add(Entries2(0))
+            If Schedule.Count = 1 Then
+                mergedEntries.Add(Schedule(0))
             Else
                 Dim mergedEntry As DailyEntry
                 ' DailyEntry is a structure, so adding to mergedEntry.Amount changes the copy, not
-                ' Entries2. Only adjacent entries with the same date merge, so Entries2 must be
+                ' Schedule. Only adjacent entries with the same date merge, so Schedule must be
                 ' sorted by date.
-                mergedEntry = Entries2(0)
-                For index = 1 To Entries2.Count - 1
-                    If mergedEntry.Date = Entries2(index).Date Then
-                        mergedEntry.Amount += Entries2(index).Amount
+                mergedEntry = Schedule(0)
+                For index = 1 To Schedule.Count - 1
+                    If mergedEntry.Date = Schedule(index).Date Then
+                        mergedEntry.Amount += Schedule(index).Amount
                     Else
                         mergedEntries.Add(mergedEntry)
-                        mergedEntry = Entries2(index)
+                        mergedEntry = Schedule(index)
 
                     End If
 
                     ' The final merged entry is never followed by a date change, so it has to be
                     ' added here.
-                    If index = Entries2.Count - 1 Then mergedEntries.Add(mergedEntry)
+                    If index = Schedule.Count - 1 Then mergedEntries.Add(mergedEntry)
                 Next
             End If
 

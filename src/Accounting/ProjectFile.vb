@@ -283,7 +283,7 @@ Module ProjectFile
             'reading file
 
             batch.Section = New ScheduleModule.LedgerAccount                         ' blank row
-            batch.Section.Entries2 = New List(Of ScheduleModule.DailyEntry)
+            batch.Section.Schedule = New List(Of ScheduleModule.DailyEntry)
 
             'read version
             fileVersion = reader.ReadSingle
@@ -347,22 +347,22 @@ Module ProjectFile
         If isWriting Then
             writer.Write(accounts.Count)
             For index As Integer = 0 To accounts.Count - 1
-                writer.Write(accounts(index).Code)
-                writer.Write(CInt(accounts(index).Schedule))
+                writer.Write(accounts(index).LeaseName)
+                writer.Write(CInt(accounts(index).LeaseType))
                 ' Dates are stored as Int64 ticks and rebuilt with New Date(ticks). DateTimeKind
                 ' is not stored, so dates come back as Unspecified.
                 writer.Write(accounts(index).StartDate.Ticks)
                 writer.Write(accounts(index).EndDate.Ticks)
-                writer.Write(accounts(index).IsOpen)
-                writer.Write(accounts(index).LastPosted.Ticks)
-                writer.Write(accounts(index).IsFrozen)
-                writer.Write(accounts(index).ReportDate.Ticks)
-                writer.Write(accounts(index).OpeningBalance)
+                writer.Write(accounts(index).UsefulLifeIsLeaseTerm)
+                writer.Write(accounts(index).UsefulLifeEndDate.Ticks)
+                writer.Write(accounts(index).IsTerminated)
+                writer.Write(accounts(index).TerminationDate.Ticks)
+                writer.Write(accounts(index).Consideration)
                 ' Each account's entry lines are nested between its opening and closing balances.
-                Dim lines As List(Of ScheduleModule.EntryLine) = TransferTags(accounts(index).Entries)
-                writer.Write(accounts(index).ClosingBalance)
-                writer.Write(accounts(index).Label)
-                writer.Write(CInt(accounts(index).Grouping))
+                Dim lines As List(Of ScheduleModule.EntryLine) = TransferTags(accounts(index).Payments)
+                writer.Write(accounts(index).DiscountRate)
+                writer.Write(accounts(index).AssetClass)
+                writer.Write(CInt(accounts(index).CompoundingPeriod))
             Next
             Return Nothing
         Else
@@ -374,49 +374,49 @@ Module ProjectFile
             Dim account As New ScheduleModule.LedgerAccount
             For index As Integer = 0 To count - 1
 
-                account.Entries2 = New List(Of ScheduleModule.DailyEntry)
+                account.Schedule = New List(Of ScheduleModule.DailyEntry)
 
                 Select Case fileVersion
                     Case 1.0
 
-                        account.Code = reader.ReadString
+                        account.LeaseName = reader.ReadString
                         account.StartDate = New Date(reader.ReadInt64)
                         account.EndDate = New Date(reader.ReadInt64)
-                        account.Entries = TransferTags(Nothing)
-                        account.Entries2 = New List(Of ScheduleModule.DailyEntry)
-                        account.MaxAmount = reader.ReadDecimal
-                        account.ClosingBalance = reader.ReadDecimal
-                        account.Threshold = reader.ReadDecimal
-                        account.Label = reader.ReadString
+                        account.Payments = TransferTags(Nothing)
+                        account.Schedule = New List(Of ScheduleModule.DailyEntry)
+                        account.TotalPayments = reader.ReadDecimal
+                        account.DiscountRate = reader.ReadDecimal
+                        account.DiscountedValue = reader.ReadDecimal
+                        account.AssetClass = reader.ReadString
 
                         ' Version 1 stored grouping as a Boolean: True maps to Yearly, False to
                         ' Monthly.
-                        If reader.ReadBoolean Then account.Grouping = ScheduleModule.AccrualPeriod.Yearly Else account.Grouping = ScheduleModule.AccrualPeriod.Monthly
-                        account.Schedule = CType(reader.ReadInt32, ScheduleModule.AccountCategory)
+                        If reader.ReadBoolean Then account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly Else account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Monthly
+                        account.LeaseType = CType(reader.ReadInt32, ScheduleModule.AccountCategory)
                         ' Version 1 files lack these fields, so they get defaults: open, last
                         ' posted equal to the end date, not frozen, and a report date of today.
-                        account.IsOpen = True
-                        account.LastPosted = account.EndDate
-                        account.IsFrozen = False
-                        account.ReportDate = Date.Today
+                        account.UsefulLifeIsLeaseTerm = True
+                        account.UsefulLifeEndDate = account.EndDate
+                        account.IsTerminated = False
+                        account.TerminationDate = Date.Today
                     Case 2.0
-                        account.Code = reader.ReadString
+                        account.LeaseName = reader.ReadString
 
-                        account.Schedule = CType(reader.ReadInt32, ScheduleModule.AccountCategory)
+                        account.LeaseType = CType(reader.ReadInt32, ScheduleModule.AccountCategory)
                         account.StartDate = New Date(reader.ReadInt64)
                         account.EndDate = New Date(reader.ReadInt64)
 
-                        account.IsOpen = reader.ReadBoolean
-                        account.LastPosted = New Date(reader.ReadInt64)
-                        account.IsFrozen = reader.ReadBoolean
-                        account.ReportDate = New Date(reader.ReadInt64)
+                        account.UsefulLifeIsLeaseTerm = reader.ReadBoolean
+                        account.UsefulLifeEndDate = New Date(reader.ReadInt64)
+                        account.IsTerminated = reader.ReadBoolean
+                        account.TerminationDate = New Date(reader.ReadInt64)
 
-                        account.OpeningBalance = reader.ReadDecimal
-                        account.Entries = TransferTags(Nothing)
+                        account.Consideration = reader.ReadDecimal
+                        account.Payments = TransferTags(Nothing)
 
-                        account.ClosingBalance = reader.ReadDecimal
-                        account.Label = reader.ReadString
-                        account.Grouping = CType(reader.ReadInt32, ScheduleModule.AccrualPeriod)
+                        account.DiscountRate = reader.ReadDecimal
+                        account.AssetClass = reader.ReadString
+                        account.CompoundingPeriod = CType(reader.ReadInt32, ScheduleModule.AccrualPeriod)
                 End Select
 
                 result.Add(account)                  'add to collection

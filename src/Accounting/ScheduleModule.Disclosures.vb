@@ -15,18 +15,18 @@ Partial Module ScheduleModule
 
             For Each account As LedgerAccount In Accounts
 
-                Select Case account.Schedule
+                Select Case account.LeaseType
 
                     Case AccountCategory.Finance
 
                         totals.Finance +=
-                            account.Threshold
+                            account.DiscountedValue
 
                     Case AccountCategory.Operating
 
 
                         totals.Operating +=
-                            account.Threshold
+                            account.DiscountedValue
 
                 End Select
 
@@ -38,7 +38,7 @@ Partial Module ScheduleModule
 
         ''' <summary>
         ''' Builds nine labelled rows, the last being the grand total, and adds each account's
-        ''' amounts for the month into the row whose description equals its Label.
+        ''' amounts for the month into the row whose description equals its AssetClass.
         ''' </summary>
         Friend Function BuildReportRows( _
             ByVal year As Integer, _
@@ -90,7 +90,7 @@ Partial Module ScheduleModule
                 For index As Integer = 0 To rows.Count - 1
 
                     ' Matching is by exact text, and the first equal row wins.
-                    If rows(index).Description = account.Label Then
+                    If rows(index).Description = account.AssetClass Then
 
                         row = rows(index)
 
@@ -104,7 +104,7 @@ Partial Module ScheduleModule
 
                 Dim firstEntry As DailyEntry
 
-                firstEntry = account.Entries2(0)
+                firstEntry = account.Schedule(0)
 
                 ' Only accounts whose first entry is on or before the last day of the month
                 ' contribute.
@@ -117,7 +117,7 @@ Partial Module ScheduleModule
                     Dim found As Boolean
 
 
-                    Select Case account.Schedule
+                    Select Case account.LeaseType
 
                         Case AccountCategory.Finance
 
@@ -125,13 +125,13 @@ Partial Module ScheduleModule
 
                             ' Uses the first IsSequenceBreak entry dated in the requested month,
                             ' then stops.
-                            For entryIndex As Integer = 0 To account.Entries2.Count - 1
+                            For entryIndex As Integer = 0 To account.Schedule.Count - 1
 
                                 If account.IsSequenceBreak(entryIndex) Then
 
                                     Dim entry As DailyEntry
 
-                                    entry = account.Entries2(entryIndex)
+                                    entry = account.Schedule(entryIndex)
 
                                     If entry.Date.Year = _
                                         year And _
@@ -163,11 +163,11 @@ Partial Module ScheduleModule
                             If found = False Then
 
                                 row.FinanceAsset +=
-                                    account.Entries2.Last.Totals.RightOfUseAssetBalance
+                                    account.Schedule.Last.Totals.RightOfUseAssetBalance
 
 
                                 row.FinanceAmortization +=
-                                    account.Entries2.Last.Totals.AccumulatedAmortizationBalance
+                                    account.Schedule.Last.Totals.AccumulatedAmortizationBalance
 
                             End If
 
@@ -175,13 +175,13 @@ Partial Module ScheduleModule
 
                             found = False
 
-                            For entryIndex As Integer = 0 To account.Entries2.Count - 1
+                            For entryIndex As Integer = 0 To account.Schedule.Count - 1
 
                                 If account.IsSequenceBreak(entryIndex) Then
 
                                     Dim entry As DailyEntry
 
-                                    entry = account.Entries2(entryIndex)
+                                    entry = account.Schedule(entryIndex)
 
                                     If entry.Date.Year = _
                                         year And _
@@ -210,11 +210,11 @@ Partial Module ScheduleModule
                             If found = False Then
 
                                 row.OperatingAsset +=
-                                    account.Entries2.Last.Totals.RightOfUseAssetBalance
+                                    account.Schedule.Last.Totals.RightOfUseAssetBalance
 
 
                                 row.OperatingAmortization +=
-                                    account.Entries2.Last.Totals.AccumulatedAmortizationBalance
+                                    account.Schedule.Last.Totals.AccumulatedAmortizationBalance
 
                             End If
 
@@ -312,20 +312,20 @@ Partial Module ScheduleModule
 
                     nextYearStart = 0
 
-                    For index As Integer = 0 To account.Entries2.Count - 1
+                    For index As Integer = 0 To account.Schedule.Count - 1
 
                         If account.IsSequenceBreak(index) Then
 
                             Dim entry As DailyEntry
 
-                            entry = account.Entries2(index)
+                            entry = account.Schedule(index)
 
                             If entry.Date.Year = _
                                 year And _
                                 entry.Date.Month = _
                                 month Then
 
-                                Select Case account.Schedule
+                                Select Case account.LeaseType
 
                                     Case AccountCategory.Finance
 
@@ -356,11 +356,11 @@ Partial Module ScheduleModule
 
                     creditsNextYear = Nothing
 
-                    For index As Integer = nextYearStart To account.Entries2.Count - 1
+                    For index As Integer = nextYearStart To account.Schedule.Count - 1
 
                         Dim entry As DailyEntry
 
-                        entry = account.Entries2(index)
+                        entry = account.Schedule(index)
 
                         ' creditsNextYear is added to before the break check, so the entry that ends the scan
                         ' also counts when it is negative and in fiscal year year + 1.
@@ -382,7 +382,7 @@ Partial Module ScheduleModule
                                 entry.Date.Month = _
                                 month Then
 
-                                Select Case account.Schedule
+                                Select Case account.LeaseType
 
                                     Case AccountCategory.Finance
 
@@ -407,7 +407,7 @@ Partial Module ScheduleModule
                     ' 950.
                     balanceNextYear = balanceNextYear - creditsNextYear
 
-                    Select Case account.Schedule
+                    Select Case account.LeaseType
 
                         Case AccountCategory.Finance
 
@@ -492,7 +492,7 @@ Partial Module ScheduleModule
 
             For Each account As LedgerAccount In Accounts
 
-                For Each entry As DailyEntry In account.Entries2
+                For Each entry As DailyEntry In account.Schedule
 
                     Dim entryKey As Integer
 
@@ -503,7 +503,7 @@ Partial Module ScheduleModule
                     ' 202304, so entries from May 2023 through March 2024 are summed.
                     If entryKey > startKey And entryKey <= endKey Then
 
-                        Select Case account.Schedule
+                        Select Case account.LeaseType
 
                             Case AccountCategory.Finance
 
@@ -561,15 +561,15 @@ Partial Module ScheduleModule
 
             For Each account As LedgerAccount In Accounts
 
-                For index As Integer = 0 To account.Entries2.Count - 1
+                For index As Integer = 0 To account.Schedule.Count - 1
 
                     If account.IsSequenceBreak(index) Then
 
                         Dim entry As DailyEntry
 
-                        entry = account.Entries2(index)
+                        entry = account.Schedule(index)
 
-                        Select Case account.Schedule
+                        Select Case account.LeaseType
 
                             Case AccountCategory.Finance
 
@@ -583,12 +583,12 @@ Partial Module ScheduleModule
                                         fromMonth As Integer
 
                                     ' An entry dated before the account starts is weighted by the
-                                    ' negated Threshold. Its remaining term is counted from the
+                                    ' negated DiscountedValue. Its remaining term is counted from the
                                     ' month before StartDate.
                                     If entry.Date < _
                                         account.StartDate Then
 
-                                        weight = -account.Threshold
+                                        weight = -account.DiscountedValue
 
                                         fromYear = account.StartDate.AddDays(-1).Year
                                         fromMonth = account.StartDate.AddDays(-1).Month
@@ -622,7 +622,7 @@ Partial Module ScheduleModule
                                     financeTermSum += weight * remainingMonths
 
 
-                                    financeRateSum += weight * account.ClosingBalance
+                                    financeRateSum += weight * account.DiscountRate
 
 
                                     ' Only the first qualifying entry in the month counts per
@@ -645,7 +645,7 @@ Partial Module ScheduleModule
                                     If entry.Date < _
                                         account.StartDate Then
 
-                                        weight = -account.Threshold
+                                        weight = -account.DiscountedValue
 
                                         fromYear = account.StartDate.AddDays(-1).Year
                                         fromMonth = account.StartDate.AddDays(-1).Month
@@ -673,7 +673,7 @@ Partial Module ScheduleModule
                                     operatingTermSum += weight * remainingMonths
 
 
-                                    operatingRateSum += weight * account.ClosingBalance
+                                    operatingRateSum += weight * account.DiscountRate
 
 
                                     Exit For

@@ -18,12 +18,12 @@ Partial Module ScheduleModule
 
             ' Resets the combined section. StartDate starts at Date.MaxValue and the later dates
             ' at midnight of the earliest Date, so the first account always replaces them.
-            combined.Code = StringTable.ReadString(7341)
-            combined.Entries2.Clear()
+            combined.LeaseName = StringTable.ReadString(7341)
+            combined.Schedule.Clear()
             combined.StartDate = Date.MaxValue
             combined.EndDate = #12:00:00 AM#
-            combined.LastPosted = #12:00:00 AM#
-            combined.Threshold = 0
+            combined.UsefulLifeEndDate = #12:00:00 AM#
+            combined.DiscountedValue = 0
             Dim assetBalance As Decimal
             Dim amortizationBalance As Decimal
             Dim liabilityBalance As Decimal
@@ -32,12 +32,12 @@ Partial Module ScheduleModule
             Dim leaseCostYtd As Decimal
             Dim terminationLossYtd As Decimal
 
-            ' Each account's entries are merged into combined.Entries2, which stays sorted by date with
+            ' Each account's entries are merged into combined.Schedule, which stays sorted by date with
             ' one entry per date. For example, if it holds Jan 1 and Jan 3, an entry dated Jan 2
             ' is inserted at index 1 and an entry dated Jan 3 adds into the existing row.
             For index As Integer = 0 To Accounts.Count - 1
                 With Accounts(index)
-                    combined.Threshold += .Threshold
+                    combined.DiscountedValue += .DiscountedValue
 
                     If .StartDate < combined.StartDate Then
                         combined.StartDate = .StartDate
@@ -45,19 +45,19 @@ Partial Module ScheduleModule
                     If .EndDate > combined.EndDate Then
                         combined.EndDate = .EndDate
                     End If
-                    If .LastPosted > combined.LastPosted Then
-                        combined.LastPosted = .LastPosted
+                    If .UsefulLifeEndDate > combined.UsefulLifeEndDate Then
+                        combined.UsefulLifeEndDate = .UsefulLifeEndDate
                     End If
 
-                    For Each entry As ScheduleModule.DailyEntry In .Entries2
+                    For Each entry As ScheduleModule.DailyEntry In .Schedule
                         Dim entryDate As Date = entry.Date
                         Dim found As Boolean = False
                         Dim position As Integer
-                        For i As Integer = 0 To combined.Entries2.Count - 1
+                        For i As Integer = 0 To combined.Schedule.Count - 1
 
                             ' This is the first later date, so the new date goes just before it to
                             ' keep the order.
-                            If entryDate < combined.Entries2(i).Date Then
+                            If entryDate < combined.Schedule(i).Date Then
                                 'when entryDate is less than, insert a new one
 
                                 position = i
@@ -68,11 +68,11 @@ Partial Module ScheduleModule
                                 newEntry = New ScheduleModule.DailyEntry
                                 newEntry.Date = entryDate
 
-                                combined.Entries2.Insert(i, newEntry)
+                                combined.Schedule.Insert(i, newEntry)
 
                                 Exit For
 
-                            ElseIf entryDate = combined.Entries2(i).Date Then
+                            ElseIf entryDate = combined.Schedule(i).Date Then
                                 position = i
                                 found = True
 
@@ -85,17 +85,17 @@ Partial Module ScheduleModule
                         ' appended.
                         If found = False Then
 
-                            position = combined.Entries2.Count
+                            position = combined.Schedule.Count
 
                             Dim newEntry As ScheduleModule.DailyEntry
                             newEntry = New ScheduleModule.DailyEntry
                             newEntry.Date = entryDate
 
-                            combined.Entries2.Insert(position, newEntry)
+                            combined.Schedule.Insert(position, newEntry)
 
                         End If
 
-                        Dim target As ScheduleModule.DailyEntry = combined.Entries2(position)
+                        Dim target As ScheduleModule.DailyEntry = combined.Schedule(position)
                         With target
                             .Totals.Cash += entry.Totals.Cash
                             .Totals.RightOfUseAsset += entry.Totals.RightOfUseAsset
@@ -111,7 +111,7 @@ Partial Module ScheduleModule
                         End With
                         ' Store the updated entry back into the list so the sums are kept even if
                         ' the indexer returned a copy.
-                        combined.Entries2(position) = target
+                        combined.Schedule(position) = target
                     Next
 
                 End With
@@ -127,12 +127,12 @@ Partial Module ScheduleModule
             interestExpenseYtd = 0
             leaseCostYtd = 0
             terminationLossYtd = 0
-            For i As Integer = 0 To combined.Entries2.Count - 1
+            For i As Integer = 0 To combined.Schedule.Count - 1
                 ' The first entry has no predecessor to compare with, so it starts the first
                 ' fiscal year.
                 If i <> 0 Then
-                    If GetFiscalYear(combined.Entries2(i).Date, FiscalYearStartMonth) <> _
-                        GetFiscalYear(combined.Entries2(i - 1).Date, FiscalYearStartMonth) Then
+                    If GetFiscalYear(combined.Schedule(i).Date, FiscalYearStartMonth) <> _
+                        GetFiscalYear(combined.Schedule(i - 1).Date, FiscalYearStartMonth) Then
 
                         amortizationExpenseYtd = 0
                         interestExpenseYtd = 0
@@ -142,7 +142,7 @@ Partial Module ScheduleModule
                     End If
                 End If
 
-                Dim current As ScheduleModule.DailyEntry = combined.Entries2(i)
+                Dim current As ScheduleModule.DailyEntry = combined.Schedule(i)
                 With current
                     assetBalance += .Totals.RightOfUseAsset
                     amortizationBalance += .Totals.AccumulatedAmortization
@@ -163,7 +163,7 @@ Partial Module ScheduleModule
                     .Totals.TerminationLossYearToDate = terminationLossYtd
                 End With
                 ' Write the entry back so the to-date fields are kept.
-                combined.Entries2(i) = current
+                combined.Schedule(i) = current
 
             Next
 
@@ -200,7 +200,7 @@ Partial Module ScheduleModule
                 My.Forms.frmExportStatus.pgbExportStatus.Refresh()
 
                 My.Forms.frmExportStatus.lblExportStatus.Text = StringTable.ReadString(16279) & _
-                    sheetNumber + 1 & StringTable.ReadString(16296) & Me.Accounts.Count & StringTable.ReadString(12962) & account.Code
+                    sheetNumber + 1 & StringTable.ReadString(16296) & Me.Accounts.Count & StringTable.ReadString(12962) & account.LeaseName
 
                 My.Forms.frmExportStatus.Refresh()
 
@@ -248,7 +248,7 @@ Partial Module ScheduleModule
             ' prefix keeps sheet names distinct even when two filtered codes match or are empty.
             Dim filtered As String = ""
             Dim allowedChars As String = StringTable.ReadString(16447)
-            For Each ch As Char In account.Code
+            For Each ch As Char In account.LeaseName
                 If allowedChars.Contains(ch) Then
                     filtered += ch
                 End If

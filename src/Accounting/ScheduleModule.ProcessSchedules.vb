@@ -6,7 +6,7 @@ Namespace Accounting
 
             ''' <summary>
             ''' Rebuilds the schedule and per-period totals for one account, or for every account
-            ''' when accountIndex is negative. The date scans assume Entries2 is in ascending date
+            ''' when accountIndex is negative. The date scans assume Schedule is in ascending date
             ''' order.
             ''' </summary>
             Friend Sub ProcessSchedules(ByVal accountIndex As Integer)
@@ -30,27 +30,27 @@ Namespace Accounting
 
                     With account
 
-                        ' MaxAmount is the plain sum of the scheduled amounts. Every entry
+                        ' TotalPayments is the plain sum of the scheduled amounts. Every entry
                         ' inserted afterwards has a zero amount, so none of them change it.
-                        .Entries2 = .ExpandSchedule()
-                        .MaxAmount = 0
+                        .Schedule = .ExpandSchedule()
+                        .TotalPayments = 0
 
-                        For Each item In .Entries2
-                            .MaxAmount += item.Amount
+                        For Each item In .Schedule
+                            .TotalPayments += item.Amount
                         Next item
 
                         'BEGIN THIS BLOCK PREPARES DATES
-                        For k = 0 To .Entries2.Count - 1
+                        For k = 0 To .Schedule.Count - 1
                             ' Insert a zero-amount entry dated StartDate just before the first
                             ' entry dated after StartDate. When every entry is on or before
                             ' StartDate, nothing is inserted.
-                            If .StartDate < .Entries2(k).Date Then
+                            If .StartDate < .Schedule(k).Date Then
                                 'there must always be a pmt on first day of lease trmn
                                 'if no 1st pmt date found then insert one
                                 Dim newEntry As New DailyEntry
                                 newEntry.Amount = 0
                                 newEntry.Date = .StartDate
-                                .Entries2.Insert(k, newEntry)
+                                .Schedule.Insert(k, newEntry)
                                 Exit For
                             End If
                         Next k
@@ -60,7 +60,7 @@ Namespace Accounting
                         ' priorDate starts one period (a year or a month) after StartDate. When
                         ' that lands on the 1st, it moves back one more day to the end of the
                         ' preceding month.
-                        If .Grouping = AccrualPeriod.Yearly Then
+                        If .CompoundingPeriod = AccrualPeriod.Yearly Then
                             priorDate = AddYearsClamped(.StartDate, -1)
                             If priorDate.Day = 1 Then
                                 priorDate = priorDate.AddDays(-1)
@@ -73,35 +73,35 @@ Namespace Accounting
                         End If
 
                         Dim j As Integer = 0
-                        While j < .Entries2.Count
-                            If .Entries2(j).Date <= .StartDate Then
+                        While j < .Schedule.Count
+                            If .Schedule(j).Date <= .StartDate Then
                                 j += 1
 
-                            ElseIf priorDate < .Entries2(j).Date Then
+                            ElseIf priorDate < .Schedule(j).Date Then
                                 Dim newEntry As New DailyEntry
                                 newEntry.IsClosed = True
                                 newEntry.Date = priorDate
                                 newEntry.Amount = 0
-                                .Entries2.Insert(j, newEntry)
+                                .Schedule.Insert(j, newEntry)
                                 j += 1
-                                If .Grouping = AccrualPeriod.Yearly Then
+                                If .CompoundingPeriod = AccrualPeriod.Yearly Then
                                     priorDate = AddYearsClamped(priorDate, -1)
                                 Else
                                     priorDate = AddMonthsClamped(priorDate, -1)
                                 End If
 
-                            ElseIf priorDate = .Entries2(j).Date Then
-                                If .Grouping = AccrualPeriod.Yearly Then
+                            ElseIf priorDate = .Schedule(j).Date Then
+                                If .CompoundingPeriod = AccrualPeriod.Yearly Then
                                     priorDate = AddYearsClamped(priorDate, -1)
                                 Else
                                     priorDate = AddMonthsClamped(priorDate, -1)
                                 End If
                                 j += 1
                             Else
-                                If .Grouping = AccrualPeriod.Yearly Then
-                                    priorDate = AddYearsClamped(.Entries2(j).Date, -1)
+                                If .CompoundingPeriod = AccrualPeriod.Yearly Then
+                                    priorDate = AddYearsClamped(.Schedule(j).Date, -1)
                                 Else
-                                    priorDate = AddMonthsClamped(.Entries2(j).Date, -1)
+                                    priorDate = AddMonthsClamped(.Schedule(j).Date, -1)
                                 End If
                                 j += 1
                             End If
@@ -112,9 +112,9 @@ Namespace Accounting
                         'BEGIN THIS BLOCK CALCULATES BASE RENT
                         Dim bIsLeapYear As Boolean
 
-                        For j = 1 To .Entries2.Count - 1
-                            Dim current As DailyEntry = .Entries2(j)
-                            Dim previous As DailyEntry = .Entries2(j - 1)
+                        For j = 1 To .Schedule.Count - 1
+                            Dim current As DailyEntry = .Schedule(j)
+                            Dim previous As DailyEntry = .Schedule(j - 1)
                             ' Sequence is the gap in days from the previous entry; for example, 15
                             ' Jan to 15 Feb gives 31.
                             current.Sequence = current.Date.Subtract(previous.Date).Days
@@ -159,19 +159,19 @@ Namespace Accounting
                                 End If
                             End If
 
-                            .Entries2(j) = current
+                            .Schedule(j) = current
                         Next j
 
-                        ' ClosingBalance is used here as an annual rate. Entries are discounted
+                        ' DiscountRate is an annual rate. Entries are discounted
                         ' from the last one back towards StartDate, and each step adds the value
                         ' carried from the later entry.
-                        Dim rate As Decimal = .ClosingBalance
+                        Dim rate As Decimal = .DiscountRate
                         Dim carried As Decimal = 0
                         Dim baseRent As Decimal
 
-                        For j = .Entries2.Count - 2 To 0 Step -1
-                            Dim laterEntry As DailyEntry = .Entries2(j + 1)
-                            Dim earlierEntry As DailyEntry = .Entries2(j)
+                        For j = .Schedule.Count - 2 To 0 Step -1
+                            Dim laterEntry As DailyEntry = .Schedule(j + 1)
+                            Dim earlierEntry As DailyEntry = .Schedule(j)
 
                             If laterEntry.IsPosted = True Then
                                 ' Monthly periods use rate/12, annual periods use the full rate,
@@ -191,8 +191,8 @@ Namespace Accounting
                             ' its value is carried back.
                             laterEntry.Credit = Math.Round(((baseRent * -1) + laterEntry.Amount + carried), 2)
                             carried = baseRent
-                            .Entries2(j) = earlierEntry
-                            .Entries2(j + 1) = laterEntry
+                            .Schedule(j) = earlierEntry
+                            .Schedule(j + 1) = laterEntry
 
                             ' Stop once the earlier entry is the StartDate entry, so entries
                             ' before the start are never discounted and baseRent ends as the value
@@ -203,7 +203,7 @@ Namespace Accounting
                             End If
                         Next j
 
-                        .Threshold = baseRent
+                        .DiscountedValue = baseRent
 
                         'BEGIN PREP FOR PREVIOUS QUARTERS BASERENT ADJ
                         Dim baseRentTotal As Decimal = baseRent
@@ -211,15 +211,15 @@ Namespace Accounting
                         ' Amounts dated on or before StartDate are added undiscounted. For
                         ' example, a present value of 1000.00 plus a 200.00 prepayment gives
                         ' 1200.00.
-                        For j = 0 To .Entries2.Count - 1
-                            Dim priorEntry As DailyEntry = .Entries2(j)
+                        For j = 0 To .Schedule.Count - 1
+                            Dim priorEntry As DailyEntry = .Schedule(j)
                             If priorEntry.Date <= .StartDate Then
                                 baseRentTotal = baseRentTotal + priorEntry.Amount
                             End If
                         Next j
                         'END PREP FOR PREVIOUS QUARTERS BASERENT ADJ
 
-                        Dim firstEntry As DailyEntry = .Entries2(0)
+                        Dim firstEntry As DailyEntry = .Schedule(0)
                         Dim firstDate As Date = firstEntry.Date
                         ' Month-end marker entries are inserted starting from the end of the first
                         ' entry's month. Markers that fall before a payment dated after StartDate
@@ -228,22 +228,22 @@ Namespace Accounting
                                                         DateTime.DaysInMonth(firstDate.Year, firstDate.Month)) 'first pmt
 
                         j = 0
-                        While j < .Entries2.Count
-                            Dim monthEntry As DailyEntry = .Entries2(j)
+                        While j < .Schedule.Count
+                            Dim monthEntry As DailyEntry = .Schedule(j)
 
                             If monthEnd < monthEntry.Date Then
                                 'month end comes before this payment
                                 Dim monthEndEntry As New DailyEntry
-                                If .Entries2(j).Date > .StartDate Then
+                                If .Schedule(j).Date > .StartDate Then
                                     monthEndEntry.IsHoliday = True
                                 End If
 
                                 monthEndEntry.Date = monthEnd
                                 monthEndEntry.Amount = 0
-                                .Entries2.Insert(j, monthEndEntry)
+                                .Schedule.Insert(j, monthEndEntry)
                                 j += 1
                                 monthEnd = AddMonthsClamped(monthEnd, 0)
-                            ElseIf monthEnd = .Entries2(j).Date Then
+                            ElseIf monthEnd = .Schedule(j).Date Then
                                 monthEnd = AddMonthsClamped(monthEnd, 0)
                                 j += 1
                             Else
@@ -252,7 +252,7 @@ Namespace Accounting
                         End While
 
                         'get last date and add entries up to end of lease date
-                        Dim lastEntry As DailyEntry = .Entries2.Last
+                        Dim lastEntry As DailyEntry = .Schedule.Last
                         ' The schedule must end on a month end, so a zero-amount closing entry is
                         ' appended when the last entry is not one.
                         If Not lastEntry.IsMonthEnd() Then
@@ -261,18 +261,18 @@ Namespace Accounting
                             closingEntry.Date = New Date(lastEntry.Date.Year, lastEntry.Date.Month,
                                                          DateTime.DaysInMonth(lastEntry.Date.Year, lastEntry.Date.Month))
                             closingEntry.Amount = 0
-                            .Entries2.Add(closingEntry)
+                            .Schedule.Add(closingEntry)
                         End If
 
-                        lastEntry = .Entries2.Last
+                        lastEntry = .Schedule.Last
                         Dim lastDate As Date = lastEntry.Date
                         'while lease trmn > last computed date, add another entry
-                        While .LastPosted > lastDate
+                        While .UsefulLifeEndDate > lastDate
                             Dim extraEntry As New DailyEntry
                             extraEntry.IsHoliday = False
                             extraEntry.Date = AddMonthsClamped(lastDate, 0)
                             extraEntry.Amount = 0
-                            .Entries2.Add(extraEntry)
+                            .Schedule.Add(extraEntry)
                             lastDate = extraEntry.Date
                         End While
                         'END THIS BLOCK CALCULATES BASE RENT
@@ -283,8 +283,8 @@ Namespace Accounting
                         Dim runningBalance As Decimal
                         ' The loop starts at 1, so entry 0 never receives a retro debit or a
                         ' balance.
-                        For j = 1 To .Entries2.Count - 1
-                            Dim entry As DailyEntry = .Entries2(j)
+                        For j = 1 To .Schedule.Count - 1
+                            Dim entry As DailyEntry = .Schedule(j)
                             If entry.IsHoliday = True Then
                                 Dim holidayDate As Date = entry.Date
                                 Dim found As Boolean
@@ -292,12 +292,12 @@ Namespace Accounting
                                 Dim retroCredit As Decimal
                                 ' Each month end is measured against the next valid or closed
                                 ' entry and that entry's Credit.
-                                For k As Integer = j + 1 To .Entries2.Count - 1
-                                    found = .Entries2(k).IsValid Or
-                                        .Entries2(k).IsClosed
+                                For k As Integer = j + 1 To .Schedule.Count - 1
+                                    found = .Schedule(k).IsValid Or
+                                        .Schedule(k).IsClosed
                                     If found = True Then
-                                        retroEndDate = .Entries2(k).Date
-                                        retroCredit = .Entries2(k).Credit
+                                        retroEndDate = .Schedule(k).Date
+                                        retroCredit = .Schedule(k).Credit
                                         Exit For
                                     End If
                                 Next k
@@ -341,7 +341,7 @@ Namespace Accounting
                                 End If
                             End If
                             entry.Balance = runningBalance
-                            .Entries2(j) = entry
+                            .Schedule(j) = entry
                         Next j
 
                         Dim termStart As Date = .StartDate
@@ -351,7 +351,7 @@ Namespace Accounting
                         Dim firstMonthFraction As Single = (DateTime.DaysInMonth(termStart.Year, termStart.Month) -
                                                            termStart.Day + 1) / DateTime.DaysInMonth(termStart.Year, termStart.Month)
                         'first month
-                        Dim termEnd As Date = .LastPosted
+                        Dim termEnd As Date = .UsefulLifeEndDate
                         Dim lastMonthFraction As Single = (termEnd.Day) / DateTime.DaysInMonth(termEnd.Year, termEnd.Month)
                         'lease trmn month 
 
@@ -381,18 +381,18 @@ Namespace Accounting
                         ' monthlyBase spreads the base rent total, and monthlyMax the scheduled
                         ' amounts, evenly over the fractional month count.
                         Dim monthlyBase As Decimal = Math.Round(baseRentTotal / CDec(totalMonths), 2)
-                        Dim monthlyMax As Decimal = Math.Round(.MaxAmount / CDec(totalMonths), 2)
+                        Dim monthlyMax As Decimal = Math.Round(.TotalPayments / CDec(totalMonths), 2)
                         Dim maxAllocated As Decimal = 0
                         Dim feeTotal As Decimal = 0
                         Dim baseRemaining As Decimal = baseRentTotal
-                        Dim maxRemaining As Decimal = .MaxAmount
+                        Dim maxRemaining As Decimal = .TotalPayments
 
-                        Dim termEndMonth As New Date(.LastPosted.Year, .LastPosted.Month,
-                                                     DateTime.DaysInMonth(.LastPosted.Year, .LastPosted.Month))
+                        Dim termEndMonth As New Date(.UsefulLifeEndDate.Year, .UsefulLifeEndDate.Month,
+                                                     DateTime.DaysInMonth(.UsefulLifeEndDate.Year, .UsefulLifeEndDate.Month))
 
                         Dim accumulatedDebit As Decimal
-                        For j = 0 To .Entries2.Count - 1
-                            Dim entry As DailyEntry = .Entries2(j)
+                        For j = 0 To .Schedule.Count - 1
+                            Dim entry As DailyEntry = .Schedule(j)
                             accumulatedDebit += entry.Debit
                             'just incs retro hist exp
 
@@ -410,7 +410,7 @@ Namespace Accounting
                                         ' debits accumulated since the previous break.
                                         maxAllocated = maxAllocated + monthShare
                                         maxRemaining = maxRemaining - monthShare
-                                        If .Schedule = AccountCategory.Finance Then
+                                        If .LeaseType = AccountCategory.Finance Then
                                             entry.Fee = Math.Round(monthlyBase * CDec(firstMonthFraction), 2)
                                             feeTotal += entry.Fee
                                             baseRemaining -= entry.Fee
@@ -421,7 +421,7 @@ Namespace Accounting
                                         End If
                                     Else
                                         ' The termination month takes whatever is left of
-                                        ' MaxAmount and of the base total. Rounding left over from
+                                        ' TotalPayments and of the base total. Rounding left over from
                                         ' earlier months lands here, and the fees assigned in the
                                         ' term add up to baseRentTotal.
                                         If entry.Date.Month = termEnd.Month And entry.Date.Year = termEnd.Year Then
@@ -437,7 +437,7 @@ Namespace Accounting
                                             Dim monthShare As Decimal = Math.Round(monthlyMax, 2)
                                             maxAllocated = maxAllocated + monthShare
                                             maxRemaining = maxRemaining - monthShare
-                                            If .Schedule = AccountCategory.Finance Then
+                                            If .LeaseType = AccountCategory.Finance Then
                                                 entry.Fee = Math.Round(monthlyBase, 2)
                                                 feeTotal += entry.Fee
                                                 baseRemaining -= entry.Fee
@@ -453,40 +453,40 @@ Namespace Accounting
                                 ' not the break is inside the term.
                                 accumulatedDebit = 0
                             End If
-                            .Entries2(j) = entry
+                            .Schedule(j) = entry
                         Next j
 
-                        ' A frozen account gets a marker entry at ReportDate. It is placed before
-                        ' the first entry dated after ReportDate, or at the end if there is none,
+                        ' A terminated lease gets a marker entry at TerminationDate. It is placed before
+                        ' the first entry dated after TerminationDate, or at the end if there is none,
                         ' and copies the balance of the entry before it.
-                        If .IsFrozen = True Then 'is flagged at bstrmn
+                        If .IsTerminated = True Then 'is flagged at bstrmn
                             Dim insertAt As Integer = -1
-                            For j = 0 To .Entries2.Count - 1
+                            For j = 0 To .Schedule.Count - 1
                                 'find pmt after bstrmn
-                                If .Entries2(j).Date > .ReportDate Then
+                                If .Schedule(j).Date > .TerminationDate Then
                                     insertAt = j
                                     Exit For
                                 End If
                             Next j 'insert bstrmn in
-                            If insertAt = -1 Then insertAt = .Entries2.Count
+                            If insertAt = -1 Then insertAt = .Schedule.Count
                             'following pmt was after
                             Dim frozenEntry As New DailyEntry
-                            frozenEntry.Date = .ReportDate
+                            frozenEntry.Date = .TerminationDate
                             frozenEntry.IsWeekend = True
                             ' At least one entry must come before the insertion point, because
                             ' index insertAt - 1 is read.
-                            frozenEntry.Balance = .Entries2(insertAt - 1).Balance
+                            frozenEntry.Balance = .Schedule(insertAt - 1).Balance
 
-                            .Entries2.Insert(insertAt, frozenEntry)
+                            .Schedule.Insert(insertAt, frozenEntry)
                             'add it before next pmt & copy balance going fwd
                         End If
                         Dim cIsBasePeriodOrPriorToBase As Boolean = False
 
                         Dim batchTotals As New PeriodTotals
-                        For j = 0 To .Entries2.Count - 1
+                        For j = 0 To .Schedule.Count - 1
                             ' Totals are rebuilt from zero for each entry.
                             batchTotals.Reset()
-                            Dim entry As DailyEntry = .Entries2(j)
+                            Dim entry As DailyEntry = .Schedule(j)
                             If entry.Date < .StartDate Then
                                 'pmt is before lease trmn
                                 If entry.IsValid = True Then
@@ -512,20 +512,20 @@ Namespace Accounting
                                             0, 0, 0, 0, 0)
                                     End If
                                     ' When several entries share StartDate, only the last of them
-                                    ' adds the base-period cash adjustment with Threshold.
-                                    If j <> .Entries2.Count - 1 Then
-                                        Dim nextEntry As DailyEntry = .Entries2(j + 1)
+                                    ' adds the base-period cash adjustment with DiscountedValue.
+                                    If j <> .Schedule.Count - 1 Then
+                                        Dim nextEntry As DailyEntry = .Schedule(j + 1)
                                         If nextEntry.Date = .StartDate Then
                                             'only add one base rent
                                         Else
                                             'add cash adjustment for base period
                                             batchTotals.AddBatch(4, -entry.Amount,
-                                                                 entry.Amount + .Threshold, 0, -.Threshold, 0, 0, 0)
+                                                                 entry.Amount + .DiscountedValue, 0, -.DiscountedValue, 0, 0, 0)
                                         End If
                                     Else
                                         'add cash adjustment for base period
-                                        batchTotals.AddBatch(4, -entry.Amount, entry.Amount + .Threshold,
-                                                             0, -.Threshold, 0, 0, 0)
+                                        batchTotals.AddBatch(4, -entry.Amount, entry.Amount + .DiscountedValue,
+                                                             0, -.DiscountedValue, 0, 0, 0)
                                     End If
 
                                 Else
@@ -533,7 +533,7 @@ Namespace Accounting
                                     ' prorated up to the marker, counting both end days. For a
                                     ' period starting 1 Mar, a next debit of 31.00 on 31 Mar and a
                                     ' marker on 10 Mar, that is 10 of 31 days, or 10.00.
-                                    If .IsFrozen = True AndAlso entry.IsWeekend = True Then 'IS LAST PER IN AN AMENDMENT AT STRT BSTRMN
+                                    If .IsTerminated = True AndAlso entry.IsWeekend = True Then 'IS LAST PER IN AN AMENDMENT AT STRT BSTRMN
 
                                         Dim nextDebit As Decimal = 0
                                         Dim proratedDebit As Decimal = 0
@@ -542,8 +542,8 @@ Namespace Accounting
                                         ' a debit, or else at StartDate.
                                         For p = j - 1 To 0 Step -1
                                             'go back to the trmn before bstrmn
-                                            If .Entries2(p).Debit <> 0 Or .Entries2(p).Date = .StartDate Then
-                                                periodStart = .Entries2(p).Date
+                                            If .Schedule(p).Debit <> 0 Or .Schedule(p).Date = .StartDate Then
+                                                periodStart = .Schedule(p).Date
                                                 Exit For
                                             End If
                                         Next p
@@ -554,10 +554,10 @@ Namespace Accounting
                                             'do nothing
                                         Else
                                             Dim nextDebitDate As Date
-                                            For k As Integer = j + 1 To .Entries2.Count - 1
-                                                If .Entries2(k).Debit <> 0 Then
-                                                    nextDebitDate = .Entries2(k).Date
-                                                    nextDebit = .Entries2(k).Debit
+                                            For k As Integer = j + 1 To .Schedule.Count - 1
+                                                If .Schedule(k).Debit <> 0 Then
+                                                    nextDebitDate = .Schedule(k).Date
+                                                    nextDebit = .Schedule(k).Debit
                                                     Exit For
                                                 End If
                                             Next k
@@ -569,7 +569,7 @@ Namespace Accounting
                                             entry.Debit = proratedDebit
 
                                             If proratedDebit <> 0 Then
-                                                If .Schedule = AccountCategory.Finance Then
+                                                If .LeaseType = AccountCategory.Finance Then
                                                     batchTotals.AddBatch(16, 0, 0, 0, -proratedDebit, 0,
                                                                          proratedDebit, 0)
                                                 Else
@@ -582,8 +582,8 @@ Namespace Accounting
                                         Dim nextFee As Decimal = 0
                                         Dim proratedFee As Decimal = 0
                                         For p = j - 1 To 0 Step -1
-                                            If .Entries2(p).Fee <> 0 Or .Entries2(p).Date = .StartDate Then
-                                                periodStart = .Entries2(p).Date
+                                            If .Schedule(p).Fee <> 0 Or .Schedule(p).Date = .StartDate Then
+                                                periodStart = .Schedule(p).Date
                                                 'is that the pmt before
                                                 Exit For
                                             End If
@@ -593,11 +593,11 @@ Namespace Accounting
                                             'if this trmn is bstrmn then nothing to prorate
                                         Else
                                             Dim nextFeeDate As Date
-                                            For k As Integer = j + 1 To .Entries2.Count - 1
+                                            For k As Integer = j + 1 To .Schedule.Count - 1
                                                 'next past pmt till now
-                                                If .Entries2(k).Fee <> 0 Then
-                                                    nextFeeDate = .Entries2(k).Date
-                                                    nextFee = .Entries2(k).Fee
+                                                If .Schedule(k).Fee <> 0 Then
+                                                    nextFeeDate = .Schedule(k).Date
+                                                    nextFee = .Schedule(k).Fee
                                                     Exit For
                                                 End If
                                             Next k
@@ -609,7 +609,7 @@ Namespace Accounting
 
                                         If proratedFee <> 0 Then
                                             'only add a tran line if unaccounted
-                                            If .Schedule = AccountCategory.Finance Then
+                                            If .LeaseType = AccountCategory.Finance Then
                                                 batchTotals.AddBatch(128, 0, 0, -proratedFee, 0,
                                                                      proratedFee, 0, 0)
                                             Else
@@ -618,20 +618,20 @@ Namespace Accounting
                                             End If
                                         End If
 
-                                        batchTotals.AddAmount(-.OpeningBalance)
+                                        batchTotals.AddAmount(-.Consideration)
 
                                         'drop the entries after this one
-                                        For x = .Entries2.Count - 1 To j + 1 Step -1
-                                            .Entries2.RemoveAt(j)
+                                        For x = .Schedule.Count - 1 To j + 1 Step -1
+                                            .Schedule.RemoveAt(j)
                                         Next x
                                         ' This flag ends the loop after the marker's totals are
-                                        ' stored, and MinAmount takes their running total.
+                                        ' stored, and GainLoss takes their running total.
                                         cIsBasePeriodOrPriorToBase = True
 
                                     Else
                                         If entry.IsValid = True Or entry.IsClosed = True Then
                                             If entry.IsClosed = True Then
-                                                If .Schedule = AccountCategory.Finance Then
+                                                If .LeaseType = AccountCategory.Finance Then
                                                     batchTotals.AddBatch(32, 0, 0, 0, -entry.Debit, 0,
                                                         entry.Debit, 0)
                                                 Else
@@ -653,7 +653,7 @@ Namespace Accounting
                                                 ' Throughout this loop, Finance accounts put a debit
                                                 ' in the sixth amount argument and a fee in the
                                                 ' fifth. Other accounts put both in the seventh.
-                                                If .Schedule = AccountCategory.Finance Then
+                                                If .LeaseType = AccountCategory.Finance Then
                                                     batchTotals.AddBatch(batchKind, -entry.Amount,
                                                         0, 0, entry.Amount - entry.Debit, 0, entry.Debit, 0)
                                                 Else
@@ -663,7 +663,7 @@ Namespace Accounting
                                             End If
 
                                             If .IsSequenceBreak(j) AndAlso entry.Fee <> 0 Then
-                                                If .Schedule = AccountCategory.Finance Then
+                                                If .LeaseType = AccountCategory.Finance Then
                                                     batchTotals.AddBatch(128, 0, 0, -entry.Fee,
                                                         0, entry.Fee, 0, 0)
                                                 Else
@@ -675,7 +675,7 @@ Namespace Accounting
                                         Else
                                             If entry.IsHoliday = True Then
                                                 If entry.Debit <> 0 Then
-                                                    If .Schedule = AccountCategory.Finance Then
+                                                    If .LeaseType = AccountCategory.Finance Then
                                                         batchTotals.AddBatch(16, 0, 0, 0, -entry.Debit, 0,
                                                             entry.Debit, 0)
                                                     Else
@@ -685,7 +685,7 @@ Namespace Accounting
                                                 End If
 
                                                 If .IsSequenceBreak(j) AndAlso entry.Fee <> 0 Then
-                                                    If .Schedule = AccountCategory.Finance Then
+                                                    If .LeaseType = AccountCategory.Finance Then
                                                         batchTotals.AddBatch(128, 0, 0, -entry.Fee,
                                                          0, entry.Fee, 0, 0)
                                                     Else
@@ -694,7 +694,7 @@ Namespace Accounting
                                                     End If
                                                 End If
                                             ElseIf .IsSequenceBreak(j) AndAlso Not entry.Fee = 0 Then
-                                                If .Schedule = AccountCategory.Finance Then
+                                                If .LeaseType = AccountCategory.Finance Then
                                                     batchTotals.AddBatch(128, 0, 0, -entry.Fee, 0,
                                                      entry.Fee, 0, 0)
                                                 Else
@@ -704,15 +704,15 @@ Namespace Accounting
                                             End If
                                         End If
 
-                                        If j = .Entries2.Count - 1 Then Call batchTotals.AddAmount(0)
+                                        If j = .Schedule.Count - 1 Then Call batchTotals.AddAmount(0)
                                     End If
                                 End If
                             End If
 
                             entry.Totals = batchTotals
-                            .Entries2(j) = entry
+                            .Schedule(j) = entry
                             If cIsBasePeriodOrPriorToBase = True Then
-                                .MinAmount = batchTotals.TerminationLossYearToDate
+                                .GainLoss = batchTotals.TerminationLossYearToDate
                                 Exit For
                             End If
 

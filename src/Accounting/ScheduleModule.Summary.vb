@@ -48,9 +48,9 @@ Partial Module ScheduleModule
 
                 Dim paidAmount As Decimal = 0
                 Dim accruedAmount As Decimal = 0
-                For i = 0 To account.Entries2.Count - 1 'this is so we can see ahead when doing the below allocation
+                For i = 0 To account.Schedule.Count - 1 'this is so we can see ahead when doing the below allocation
 
-                    Dim entry = account.Entries2(i)
+                    Dim entry = account.Schedule(i)
 
                     ' Entries on or before StartDate are left out of both the yearly buckets and
                     ' the weekend totals below.
@@ -62,10 +62,10 @@ Partial Module ScheduleModule
                         If account.IsSequenceBreak(i) Then
                             ' Amounts keep accumulating across sequence breaks in other months
                             ' until one falls in FiscalYearStartMonth or on the last entry.
-                            If entry.Date.Month = FiscalYearStartMonth Or i = account.Entries2.Count - 1 Then
+                            If entry.Date.Month = FiscalYearStartMonth Or i = account.Schedule.Count - 1 Then
                                 'here we know that we're at the last entry for the month
 
-                                If account.Schedule = AccountCategory.Finance Then
+                                If account.LeaseType = AccountCategory.Finance Then
                                     'here we add the amount allocated but only for finance
 
                                     Select Case GetFiscalYear(entry.Date, FiscalYearStartMonth)
@@ -129,7 +129,7 @@ Partial Module ScheduleModule
                             If Not GetFiscalYear(entry.Date, FiscalYearStartMonth) < Year + 1 Then
                                 ' Only Finance and Operating are totalled, so other schedules add
                                 ' nothing to Minimum, Maximum or Variance.
-                                Select Case account.Schedule 'observe which section we're adding to for the total
+                                Select Case account.LeaseType 'observe which section we're adding to for the total
                                     Case AccountCategory.Finance
                                         stats.Minimum += entry.Totals.LeaseLiability + entry.Totals.InterestExpense
                                         stats.Variance += entry.Balance
@@ -184,9 +184,9 @@ Partial Module ScheduleModule
                 ' pass needs the account's entries in ascending date order. An earlier fiscal year
                 ' met after a later one would land in the later five-year slot.
                 Dim bucketOffset As Integer = 0
-                For i As Integer = 0 To account.Entries2.Count - 1
+                For i As Integer = 0 To account.Schedule.Count - 1
 
-                    Dim entry = account.Entries2(i)
+                    Dim entry = account.Schedule(i)
                     ' Unlike the first pass, every entry counts here, including those on or before
                     ' the account's StartDate.
                     accumulatedInterest += entry.Debit
@@ -230,8 +230,8 @@ Partial Module ScheduleModule
 
                     'here we check we're doing the last date of the month, and if we are show opening captialised interest not paid
                     If account.IsSequenceBreak(i) Then 'we only show accumulated interest when 
-                        If entry.Date.Month = FiscalYearStartMonth Or i = account.Entries2.Count - 1 Then 'we rolls in a new year, we reset the accumulated
-                            Select Case account.Schedule
+                        If entry.Date.Month = FiscalYearStartMonth Or i = account.Schedule.Count - 1 Then 'we rolls in a new year, we reset the accumulated
+                            Select Case account.LeaseType
                                 Case AccountCategory.Finance
 
                                     Select Case GetFiscalYear(entry.Date, FiscalYearStartMonth)

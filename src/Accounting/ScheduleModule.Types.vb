@@ -8,7 +8,7 @@ Partial Module ScheduleModule
         ''' </summary>
         Friend Function ExpandSchedule() As List(Of DailyEntry)
             Dim result As New List(Of DailyEntry)
-            For Each line In Me.Entries
+            For Each line In Me.Payments
                 If line.Amount = 0 Then Continue For
                 'The day of month for final output entry.
                 Dim dayOfMonth As Integer = 0

@@ -63,28 +63,28 @@ Partial Module ScheduleModule
 
             account = New LedgerAccount
 
-            account.Label = StringTable.ReadString(16118)
+            account.AssetClass = StringTable.ReadString(16118)
             ' Scale 2 makes this 0.05.
-            account.ClosingBalance = New Decimal(5, 0, 0, False, 2)
-            account.Schedule = AccountCategory.Finance
+            account.DiscountRate = New Decimal(5, 0, 0, False, 2)
+            account.LeaseType = AccountCategory.Finance
             account.StartDate = New Date(Now.Year, 1, 1)
             ' Going back one day and then forward three years turns Y-01-01 into (Y+2)-12-31. That
             ' matches the 36 monthly repeats of the default line.
             account.EndDate = account.StartDate.AddDays(-1).AddYears(3)
-            account.IsOpen = True
-            account.LastPosted = account.EndDate
-            account.IsFrozen = False
-            account.ReportDate = Date.Today
-            account.Entries2 = New List(Of DailyEntry)
-            account.Entries = New List(Of EntryLine)
-            account.Grouping = AccrualPeriod.Monthly
+            account.UsefulLifeIsLeaseTerm = True
+            account.UsefulLifeEndDate = account.EndDate
+            account.IsTerminated = False
+            account.TerminationDate = Date.Today
+            account.Schedule = New List(Of DailyEntry)
+            account.Payments = New List(Of EntryLine)
+            account.CompoundingPeriod = AccrualPeriod.Monthly
             Dim line As EntryLine
             line = New EntryLine
             line.Repeats = 36
             line.Frequency = ScheduleModule.Frequency.Monthly
             line.Amount = New Decimal(1000)
             line.Date = account.StartDate
-            account.Entries.Add(line)
+            account.Payments.Add(line)
 
             Dim codePrefix As String
             codePrefix = StringTable.ReadString(16143)
@@ -101,7 +101,7 @@ Partial Module ScheduleModule
                 found = False
 
                 For Each existing As LedgerAccount In Accounts
-                    If (existing.Code = code) Then
+                    If (existing.LeaseName = code) Then
                         found = True
                         number += 1
                         code = codePrefix +
@@ -116,7 +116,7 @@ Partial Module ScheduleModule
 
             Loop Until found = False
 
-            account.Code = code
+            account.LeaseName = code
             Accounts.Add(account)
 
             ' SetCurrentEntryIndex writes to Pages(CurrentIndex), so the selection lands on the
@@ -175,7 +175,7 @@ Partial Module ScheduleModule
         newPage.Frequency = Frequency2.Off
         newPage.Accounts = New List(Of LedgerAccount)
         newPage.Section = New LedgerAccount
-        newPage.Section.Entries2 = New List(Of DailyEntry)
+        newPage.Section.Schedule = New List(Of DailyEntry)
         newPage.Name = pageName
         newPage.BaseName = pageName
         newPage.FilePath =
@@ -208,8 +208,8 @@ Partial Module ScheduleModule
     End Function
 
     ''' <summary>
-    ''' True only when every listed field matches and Entries match line by line in the same order.
-    ''' Entries2 takes no part in the comparison.
+    ''' True only when every listed field matches and Payments match line by line in the same order.
+    ''' Schedule takes no part in the comparison.
     ''' </summary>
     Public Function AreEntriesEqual(ByVal first As LedgerAccount,
                                     ByVal second As LedgerAccount) As Boolean
@@ -217,34 +217,34 @@ Partial Module ScheduleModule
 
         result = False
 
-        If (first.Label = second.Label) Then
-            If (first.Grouping = second.Grouping) Then
-                If (first.Threshold = second.Threshold) Then
-                    If (first.ClosingBalance = second.ClosingBalance) Then
-                        If (first.MinAmount = second.MinAmount) Then
+        If (first.AssetClass = second.AssetClass) Then
+            If (first.CompoundingPeriod = second.CompoundingPeriod) Then
+                If (first.DiscountedValue = second.DiscountedValue) Then
+                    If (first.DiscountRate = second.DiscountRate) Then
+                        If (first.GainLoss = second.GainLoss) Then
                             If _
                                 first.StartDate =
                                 second.StartDate Then
                                 If _
                                     first.EndDate =
                                     second.EndDate Then
-                                    If (first.Code = second.Code) Then
-                                        If (first.IsFrozen =
-                                           second.IsFrozen) Then
+                                    If (first.LeaseName = second.LeaseName) Then
+                                        If (first.IsTerminated =
+                                           second.IsTerminated) Then
                                             If _
-                                                first.OpeningBalance =
-                                                second.OpeningBalance Then
-                                                If first.ReportDate =
-                                                   second.ReportDate Then
-                                                    If first.Schedule _
-                                                        = second.Schedule Then
-                                                        If first.LastPosted =
-                                                           second.LastPosted Then
-                                                            If (first.IsOpen =
-                                                               second.IsOpen) Then
+                                                first.Consideration =
+                                                second.Consideration Then
+                                                If first.TerminationDate =
+                                                   second.TerminationDate Then
+                                                    If first.LeaseType _
+                                                        = second.LeaseType Then
+                                                        If first.UsefulLifeEndDate =
+                                                           second.UsefulLifeEndDate Then
+                                                            If (first.UsefulLifeIsLeaseTerm =
+                                                               second.UsefulLifeIsLeaseTerm) Then
                                                                 If _
-                                                                    first.Entries.Count =
-                                                                    second.Entries.Count Then
+                                                                    first.Payments.Count =
+                                                                    second.Payments.Count Then
                                                                     Dim allEqual As Boolean
                                                                     allEqual = True
 
@@ -252,17 +252,17 @@ Partial Module ScheduleModule
                                                                     ' in another order count as different.
                                                                     For i As Int32 =
                                                                         0 To _
-                                                                        first.Entries.Count -
+                                                                        first.Payments.Count -
                                                                         1
-                                                                        If (first.Entries(i).Date =
-                                                                           second.Entries(i).Date) Then
+                                                                        If (first.Payments(i).Date =
+                                                                           second.Payments(i).Date) Then
                                                                             If _
-                                                                                first.Entries(i).Amount =
-                                                                                second.Entries(i).Amount Then
-                                                                                If first.Entries(i).Repeats =
-                                                                                   second.Entries(i).Repeats Then
-                                                                                    If first.Entries(i).Frequency <>
-                                                                                       second.Entries(i).Frequency Then
+                                                                                first.Payments(i).Amount =
+                                                                                second.Payments(i).Amount Then
+                                                                                If first.Payments(i).Repeats =
+                                                                                   second.Payments(i).Repeats Then
+                                                                                    If first.Payments(i).Frequency <>
+                                                                                       second.Payments(i).Frequency Then
                                                                                         allEqual = False
                                                                                         Exit For
                                                                                     End If
@@ -420,18 +420,18 @@ Partial Module ScheduleModule
     End Function
 
     ''' <summary>
-    ''' Entries and Entries2 on the returned value are replaced with new List instances filled from
+    ''' Payments and Schedule on the returned value are replaced with new List instances filled from
     ''' source.
     ''' </summary>
     Friend Function CloneEntry(ByVal source As LedgerAccount) As LedgerAccount
         Dim clone As LedgerAccount = source
 
         With clone
-            .Entries = New List(Of EntryLine)
-            .Entries.AddRange(source.Entries)
+            .Payments = New List(Of EntryLine)
+            .Payments.AddRange(source.Payments)
 
-            .Entries2 = New List(Of DailyEntry)
-            .Entries2.AddRange(source.Entries2)
+            .Schedule = New List(Of DailyEntry)
+            .Schedule.AddRange(source.Schedule)
         End With
 
         Return clone

@@ -315,7 +315,7 @@ Partial Public Class MainForm
         End If
         ' This lists the code of every selected lease in the confirmation text.
         For currentIndex As Integer = grdLeases.SelectedRows.Count - 1 To 0 Step -1
-            textMsg += StringTable.ReadString(8043) + ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)).Code + StringTable.ReadString(12962)
+            textMsg += StringTable.ReadString(8043) + ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)).LeaseName + StringTable.ReadString(12962)
         Next
         If MsgBox(textMsg, vbYesNo) = vbYes Then
             ' Indexes are walked from highest to lowest, so each removal does not shift the lower
@@ -340,8 +340,8 @@ Partial Public Class MainForm
     Private Sub btnCopy_Click(sender As Object, e As EventArgs) Handles btnCopy.Click
         For currentIndex As Integer = grdLeases.SelectedRows.Count - 1 To 0 Step -1
             Dim copiedLease As ScheduleModule.LedgerAccount = ScheduleModule.CloneEntry(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)))
-            ' The copy gets a prefix on its Code so it can be told apart from its source.
-            copiedLease.Code = StringTable.ReadString(12967) + copiedLease.Code
+            ' The copy gets a prefix on its LeaseName so it can be told apart from its source.
+            copiedLease.LeaseName = StringTable.ReadString(12967) + copiedLease.LeaseName
             ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts.Add(copiedLease)
             ' Each copy is appended, so its index is the last one.
             SelectLease(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts.Count - 1, False)

@@ -105,18 +105,18 @@ Partial Public Class MainForm
                         minDate = lse.StartDate
                     End If
 
-                    ' Every account needs at least one entry in Entries2, or reading the first
+                    ' Every account needs at least one entry in Schedule, or reading the first
                     ' entry throws. The range covers both the lease dates and the entry dates.
-                    If lse.Entries2(0).Date < minDate Then
-                        minDate = lse.Entries2(0).Date
+                    If lse.Schedule(0).Date < minDate Then
+                        minDate = lse.Schedule(0).Date
                     End If
 
                     If lse.EndDate > maxDate Then
                         maxDate = lse.EndDate
                     End If
 
-                    If lse.Entries2.Last.Date > maxDate Then
-                        maxDate = lse.Entries2.Last.Date
+                    If lse.Schedule.Last.Date > maxDate Then
+                        maxDate = lse.Schedule.Last.Date
                     End If
                 Next
 
@@ -184,11 +184,11 @@ Partial Public Class MainForm
                 Dim periodMonth As String = ld.Description
                 Dim element As String = ""
                 ' The report date column is filled only for frozen accounts.
-                If l.IsFrozen Then
-                    element = l.ReportDate
+                If l.IsTerminated Then
+                    element = l.TerminationDate
                 End If
 
-                Dim index As Integer = grdLeases.Rows.Add(New String() {l.Code, l.Label, l.Schedule.ToString, l.ClosingBalance.ToString(StringTable.ReadString(9622)), l.StartDate, l.EndDate, periodMonth, element, StringTable.ReadString(9641)})
+                Dim index As Integer = grdLeases.Rows.Add(New String() {l.LeaseName, l.AssetClass, l.LeaseType.ToString, l.DiscountRate.ToString(StringTable.ReadString(9622)), l.StartDate, l.EndDate, periodMonth, element, StringTable.ReadString(9641)})
                 ' Row i is tagged with account index i before any sort, so the Tag maps a row back
                 ' to Accounts after sorting.
                 grdLeases.Rows.Item(grdLeases.Rows.Count - 1).Tag = i

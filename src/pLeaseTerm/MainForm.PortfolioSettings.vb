@@ -116,7 +116,7 @@ Partial Public Class MainForm
                 If .Frequency = ScheduleModule.Frequency2.Off Then
                     Dim iCountOperatingLeases As Integer = 0
                     For Each leaseitem In .Accounts
-                        If leaseitem.Schedule = ScheduleModule.AccountCategory.Operating Then
+                        If leaseitem.LeaseType = ScheduleModule.AccountCategory.Operating Then
                             iCountOperatingLeases = iCountOperatingLeases + 1
                         End If
                     Next
@@ -135,13 +135,13 @@ Partial Public Class MainForm
                         .Frequency = ScheduleModule.Frequency2.On
                         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
                         ' Each account is read by index, changed and stored back at the same index
-                        ' so the list holds the new Schedule.
+                        ' so the list holds the new LeaseType.
                         For i As Integer = 0 To .Accounts.Count - 1
                             Dim listleases As ScheduleModule.LedgerAccount = .Accounts.Item(i)
-                            If listleases.Schedule = ScheduleModule.AccountCategory.Operating Then
+                            If listleases.LeaseType = ScheduleModule.AccountCategory.Operating Then
                                 ' Only Operating accounts become Finance; nothing in this handler
                                 ' turns them back when the other standard is chosen later.
-                                listleases.Schedule = ScheduleModule.AccountCategory.Finance
+                                listleases.LeaseType = ScheduleModule.AccountCategory.Finance
                                 .Accounts.Item(i) = listleases
                             End If
                         Next

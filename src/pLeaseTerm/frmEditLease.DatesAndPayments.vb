@@ -13,8 +13,8 @@ Partial Public Class frmEditLease
     Private Sub SaveAssetClass(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbAssetClass.SelectedValueChanged
         If _isUpdating Then Exit Sub
         Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
-        If account.Label <> Trim(cmbAssetClass.Text) Then
-            account.Label = Trim(cmbAssetClass.Text)
+        If account.AssetClass <> Trim(cmbAssetClass.Text) Then
+            account.AssetClass = Trim(cmbAssetClass.Text)
             ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
             ScheduleModule.MarkCurrentModified()
             RefreshView(False)
@@ -37,15 +37,15 @@ Partial Public Class frmEditLease
         ' Only these two texts change the grouping, and only when it differs, so any other text
         ' leaves the account untouched.
         If cmbCompoundingPeriod.Text = StringTable.ReadString(1687) Then
-            If account.Grouping = ScheduleModule.AccrualPeriod.Monthly Then
-                account.Grouping = ScheduleModule.AccrualPeriod.Yearly
+            If account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Monthly Then
+                account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly
                 ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
                 ScheduleModule.MarkCurrentModified()
                 RefreshView(True)
             End If
         ElseIf cmbCompoundingPeriod.Text = StringTable.ReadString(1670) Then
-            If account.Grouping = ScheduleModule.AccrualPeriod.Yearly Then
-                account.Grouping = ScheduleModule.AccrualPeriod.Monthly
+            If account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly Then
+                account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Monthly
                 ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
                 ScheduleModule.MarkCurrentModified()
                 RefreshView(True)
@@ -74,20 +74,20 @@ Partial Public Class frmEditLease
         ' then days are added and one day taken off, so a life of 2 years, 3 months and 10 days
         ' ends the day before start + 2y + 3m + 10d. Months go before days because AddMonths
         ' clamps to the month's last day.
-        If account.IsOpen Then
-            account.LastPosted = account.EndDate
+        If account.UsefulLifeIsLeaseTerm Then
+            account.UsefulLifeEndDate = account.EndDate
         Else
             Dim usefulLifeDate As DateTime = account.StartDate
             usefulLifeDate = usefulLifeDate.AddYears(CInt(txtUsefulLifeYears.Text))
             usefulLifeDate = usefulLifeDate.AddMonths(CInt(txtUsefulLifeMonths.Text))
             usefulLifeDate = usefulLifeDate.AddDays(CDbl(txtUsefulLifeDays.Text))
             usefulLifeDate = usefulLifeDate.AddDays(-1)
-            account.LastPosted = usefulLifeDate
+            account.UsefulLifeEndDate = usefulLifeDate
         End If
         ' A frozen account keeps its report date at least one day after the start.
-        If account.IsFrozen Then
-            If account.ReportDate <= account.StartDate Then
-                account.ReportDate = account.StartDate.AddDays(1)
+        If account.IsTerminated Then
+            If account.TerminationDate <= account.StartDate Then
+                account.TerminationDate = account.StartDate.AddDays(1)
             End If
         End If
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
@@ -112,20 +112,20 @@ Partial Public Class frmEditLease
         If dtpLeaseEndDate.Value <= dtpLeaseBeginDate.Value Then
             account.StartDate = dtpLeaseEndDate.Value.AddYears(-1).AddDays(1)
         End If
-        If account.IsOpen Then
-            account.LastPosted = account.EndDate
+        If account.UsefulLifeIsLeaseTerm Then
+            account.UsefulLifeEndDate = account.EndDate
         Else
             Dim usefulLifeDate As DateTime = account.StartDate
             usefulLifeDate = usefulLifeDate.AddYears(CInt(txtUsefulLifeYears.Text))
             usefulLifeDate = usefulLifeDate.AddMonths(CInt(txtUsefulLifeMonths.Text))
             usefulLifeDate = usefulLifeDate.AddDays(CDbl(txtUsefulLifeDays.Text))
             usefulLifeDate = usefulLifeDate.AddDays(-1)
-            account.LastPosted = usefulLifeDate
+            account.UsefulLifeEndDate = usefulLifeDate
         End If
         ' A frozen account keeps its report date at least one day before the end.
-        If account.IsFrozen Then
-            If account.ReportDate >= account.EndDate Then
-                account.ReportDate = account.EndDate.AddDays(-1)
+        If account.IsTerminated Then
+            If account.TerminationDate >= account.EndDate Then
+                account.TerminationDate = account.EndDate.AddDays(-1)
             End If
         End If
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
@@ -147,7 +147,7 @@ Partial Public Class frmEditLease
             dtpUsefulLifeEndDate.Value = dtpLeaseBeginDate.Value.AddDays(1)
         End If
         Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
-        account.LastPosted = dtpUsefulLifeEndDate.Value
+        account.UsefulLifeEndDate = dtpUsefulLifeEndDate.Value
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
@@ -165,8 +165,8 @@ Partial Public Class frmEditLease
         If _isUpdating Then Exit Sub
         Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
         While account.HasSummaryChanges()
-            account.Entries2 = account.ExpandSchedule()
-            account.Entries = account.BuildSummaries()
+            account.Schedule = account.ExpandSchedule()
+            account.Payments = account.BuildSummaries()
         End While
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
         ScheduleModule.MarkCurrentModified()
@@ -185,15 +185,15 @@ Partial Public Class frmEditLease
         Dim newPmt As ScheduleModule.EntryLine
         Dim pmtIndex As Integer
         If rowNumber = -1 Then
-            pmt = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries.Last()
-            pmtIndex = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries.Count - 1
+            pmt = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments.Last()
+            pmtIndex = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments.Count - 1
             rowNumber = pmtIndex + 1
         ElseIf rowNumber = 0 Then
-            pmt = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries(0)
+            pmt = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments(0)
             pmtIndex = 0
         Else
-            If rowNumber <= ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries.Count - 1 Then
-                pmt = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries(rowNumber - 1)
+            If rowNumber <= ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments.Count - 1 Then
+                pmt = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments(rowNumber - 1)
                 pmtIndex = rowNumber - 1
             End If
         End If
@@ -231,7 +231,7 @@ Partial Public Class frmEditLease
                 Next
         End Select
         newPmt.Amount = pmt.Amount
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries.Insert(rowNumber, newPmt)
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments.Insert(rowNumber, newPmt)
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
         ' Reads the rebuilt row list after RefreshView, so the focus lands on the inserted row.

@@ -12,7 +12,7 @@ Partial Public Class frmEditLease
         Dim lease As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         Dim lease_item As ScheduleModule.LedgerAccount = lease.Accounts(lease.SelectedEntryIndex)
 
-        txtLeaseName.Text = lease_item.Code
+        txtLeaseName.Text = lease_item.LeaseName
 
         ' The lease type combo can only be edited while the page's frequency is Off.
         Select Case lease.Frequency
@@ -22,10 +22,10 @@ Partial Public Class frmEditLease
                 cmbLeaseType.Enabled = False
         End Select
 
-        txtDiscountRate.Text = (lease_item.ClosingBalance * 100).ToString("0.0###") & "%"
+        txtDiscountRate.Text = (lease_item.DiscountRate * 100).ToString("0.0###") & "%"
 
         ' Any other category leaves the combo on its previous selection.
-        Select Case lease_item.Schedule
+        Select Case lease_item.LeaseType
             Case ScheduleModule.AccountCategory.Finance
                 cmbLeaseType.SelectedIndex = 0
             Case ScheduleModule.AccountCategory.Operating
@@ -35,14 +35,14 @@ Partial Public Class frmEditLease
         dtpLeaseBeginDate.Value = lease_item.StartDate
         dtpLeaseEndDate.Value = lease_item.EndDate
 
-        dtpUsefulLifeEndDate.Value = lease_item.LastPosted
-        Dim usefulLifeYMD As DateRangeHelper.PeriodResult = DateRangeHelper.DescribePeriod(lease_item.StartDate, lease_item.LastPosted)
+        dtpUsefulLifeEndDate.Value = lease_item.UsefulLifeEndDate
+        Dim usefulLifeYMD As DateRangeHelper.PeriodResult = DateRangeHelper.DescribePeriod(lease_item.StartDate, lease_item.UsefulLifeEndDate)
         txtUsefulLifeYears.Text = usefulLifeYMD.Years
         txtUsefulLifeMonths.Text = usefulLifeYMD.Months
         txtUsefulLifeDays.Text = usefulLifeYMD.Days
-        ' When IsOpen, useful life equals the lease term, so its fields still show values but are
+        ' When UsefulLifeIsLeaseTerm, useful life equals the lease term, so its fields still show values but are
         ' locked.
-        If lease_item.IsOpen Then
+        If lease_item.UsefulLifeIsLeaseTerm Then
             chkEqualToLeaseTerm.Checked = True
             lblUsefulLifeThruDate.Enabled = False
             lblUsefulLifeYears.Enabled = False
@@ -64,18 +64,18 @@ Partial Public Class frmEditLease
             txtUsefulLifeDays.Enabled = True
         End If
 
-        chkTerminateLease.Checked = lease_item.IsFrozen
-        If lease_item.IsFrozen Then
-            dtpTerminationDate.Value = lease_item.ReportDate
+        chkTerminateLease.Checked = lease_item.IsTerminated
+        If lease_item.IsTerminated Then
+            dtpTerminationDate.Value = lease_item.TerminationDate
             dtpTerminationDate.CustomFormat = "MM/dd/yyyy"
             dtpTerminationDate.Enabled = True
             lblConsideration.Enabled = True
             txtConsideration.Enabled = True
-            txtConsideration.Text = lease_item.OpeningBalance.ToString("0.00")
+            txtConsideration.Text = lease_item.Consideration.ToString("0.00")
             lblTerminationDate.Enabled = True
             lblGainLossLabel.Enabled = True
             lblGainLossAmount.Enabled = True
-            lblGainLossAmount.Text = lease_item.MinAmount.ToString("0.00")
+            lblGainLossAmount.Text = lease_item.GainLoss.ToString("0.00")
         Else
             ' A single space as the format makes the disabled picker look blank while keeping its
             ' Value.
@@ -95,12 +95,12 @@ Partial Public Class frmEditLease
         txtLeaseTermMonths.Text = ymd.Months
         txtLeaseTermDays.Text = ymd.Days
 
-        lblTotalPaymentsAmount.Text = lease_item.MaxAmount.ToString("0.00")
-        lblDiscountedValueAmount.Text = lease_item.Threshold.ToString("0.00")
+        lblTotalPaymentsAmount.Text = lease_item.TotalPayments.ToString("0.00")
+        lblDiscountedValueAmount.Text = lease_item.DiscountedValue.ToString("0.00")
 
-        cmbAssetClass.Text = lease_item.Label
+        cmbAssetClass.Text = lease_item.AssetClass
 
-        If lease_item.Grouping = ScheduleModule.AccrualPeriod.Yearly Then
+        If lease_item.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly Then
             cmbCompoundingPeriod.Text = "Annually"
         Else
             cmbCompoundingPeriod.Text = "Monthly"
@@ -118,9 +118,9 @@ Partial Public Class frmEditLease
         End Select
 
         ' Rows are pooled: missing ones are created and excess ones removed, so afterwards
-        ' _defaultValues.Count equals Entries.Count.
-        If lease_item.Entries.Count > _defaultValues.Count Then
-            For version As Integer = 1 To lease_item.Entries.Count - _defaultValues.Count
+        ' _defaultValues.Count equals Payments.Count.
+        If lease_item.Payments.Count > _defaultValues.Count Then
+            For version As Integer = 1 To lease_item.Payments.Count - _defaultValues.Count
                 Dim newRow As PaymentRow = CreateControls()
                 pnlLeasePayments.Controls.Add(newRow.SaveButton)
                 pnlLeasePayments.Controls.Add(newRow.CancelButton)
@@ -173,11 +173,11 @@ Partial Public Class frmEditLease
 
                 _defaultValues.Add(newRow)
             Next
-        ElseIf lease_item.Entries.Count < _defaultValues.Count Then
+        ElseIf lease_item.Payments.Count < _defaultValues.Count Then
             Dim index As Integer
             ' Counting down from the end means RemoveAt never shifts a row still waiting to be
             ' removed.
-            For index = _defaultValues.Count - 1 To lease_item.Entries.Count Step -1
+            For index = _defaultValues.Count - 1 To lease_item.Payments.Count Step -1
                 Dim temp_row As PaymentRow = _defaultValues(index)
                 pnlLeasePayments.Controls.Remove(temp_row.SaveButton)
                 pnlLeasePayments.Controls.Remove(temp_row.CancelButton)
@@ -213,7 +213,7 @@ Partial Public Class frmEditLease
         Dim nextTop As Integer = pmtRowHeight + pnlLeasePayments.AutoScrollPosition.Y
         Dim leftPos As Integer
 
-        For irow As Integer = 0 To lease_item.Entries.Count - 1
+        For irow As Integer = 0 To lease_item.Payments.Count - 1
             Dim pmtRow As PaymentRow = _defaultValues(irow)
             With pmtRow
 
@@ -226,10 +226,10 @@ Partial Public Class frmEditLease
                 .AmortPanel.TabIndex = irow * 6 + 4
                 .TerminationPicker.TabIndex = irow * 6 + 5
 
-                .RateTextBox.Text = lease_item.Entries(irow).Repeats
+                .RateTextBox.Text = lease_item.Payments(irow).Repeats
 
                 ' "C" formats with the current culture's currency settings.
-                .ConsiderationBox.Text = lease_item.Entries(irow).Amount.ToString("C")
+                .ConsiderationBox.Text = lease_item.Payments(irow).Amount.ToString("C")
 
                 .TypeComboBox.Items.Clear()
                 ' A single repeat offers only the one-time choice, which is selected at index 0.
@@ -247,15 +247,15 @@ Partial Public Class frmEditLease
                     .TypeComboBox.Items.Add("Annually")
                     ' The item order above must match the numbering of Frequency; an index outside
                     ' 0 to 5 throws.
-                    .TypeComboBox.SelectedIndex = lease_item.Entries(irow).Frequency
+                    .TypeComboBox.SelectedIndex = lease_item.Payments(irow).Frequency
                     .TypeLabel.Text = "Beginning"
                 End If
 
-                .TerminationPicker.Value = lease_item.Entries(irow).Date
+                .TerminationPicker.Value = lease_item.Payments(irow).Date
 
                 ' This must follow filling the combo, because the end date uses the selected
                 ' item's text.
-                Dim endDate As DateTime = AdvanceByFrequency(lease_item.Entries(irow).Repeats, .TypeComboBox.SelectedItem, lease_item.Entries(irow).Date)
+                Dim endDate As DateTime = AdvanceByFrequency(lease_item.Payments(irow).Repeats, .TypeComboBox.SelectedItem, lease_item.Payments(irow).Date)
                 .ConsiderationLabel.Text = endDate.ToString("MM/dd/yyyy")
 
                 leftPos = 10
@@ -289,7 +289,7 @@ Partial Public Class frmEditLease
                 End With
 
                 ' A lone row cannot be deleted.
-                If lease_item.Entries.Count > 1 Then
+                If lease_item.Payments.Count > 1 Then
                     .CancelButton.Enabled = True
                 Else
                     .CancelButton.Enabled = False

@@ -22,7 +22,7 @@ Partial Public Class frmEditLease
     Private Sub DeleteEntry(sender As Object, e As EventArgs)
         If _isUpdating Then Return
         Dim ExampleButton = TryCast(sender, Button)
-        ' The Tag holds the index of this line in the current account's Entries.
+        ' The Tag holds the index of this line in the current account's Payments.
         Dim O = CInt(ExampleButton.Tag)
         Dim Result As Integer = MsgBox(StringTable.ReadString(6110), MsgBoxStyle.YesNo, StringTable.ReadString(6173))
         If Result = MsgBoxResult.Yes Then
@@ -30,7 +30,7 @@ Partial Public Class frmEditLease
             Dim UnitItem As ScheduleModule.LedgerAccount = LeaseItem.Accounts(ScheduleModule.GetCurrentEntryIndex())
             ' Later entries shift down by one, so other rows' Tags no longer match their entries
             ' until the view is redrawn.
-            UnitItem.Entries.RemoveAt(O)
+            UnitItem.Payments.RemoveAt(O)
             ScheduleModule.MarkCurrentModified()
             RefreshView(True)
         End If
@@ -151,7 +151,7 @@ Partial Public Class frmEditLease
             _amountTextBox.Text = CStr(_defaultValues(Tag).SelectedIndex)
         End If
 
-        Dim CurrentUnitChargeProperty As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries(Tag)
+        Dim CurrentUnitChargeProperty As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments(Tag)
         ' The model is written back and refreshed only when the count really changed, which avoids
         ' redrawing on every focus change.
         If CurrentUnitChargeProperty.Repeats <> CDbl(_amountTextBox.Text) Then
@@ -160,7 +160,7 @@ Partial Public Class frmEditLease
 
             Dim LeaseInfo As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
             Dim UnitInfo As ScheduleModule.LedgerAccount = LeaseInfo.Accounts(ScheduleModule.GetCurrentEntryIndex())
-            UnitInfo.Entries(Tag) = CurrentUnitChargeProperty
+            UnitInfo.Payments(Tag) = CurrentUnitChargeProperty
 
             ScheduleModule.MarkCurrentModified()
             'update totals when property has changed
@@ -191,12 +191,12 @@ Partial Public Class frmEditLease
 
         Dim Lease As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         Dim UnitInfo As ScheduleModule.LedgerAccount = Lease.Accounts(ScheduleModule.GetCurrentEntryIndex())
-        Dim ChargeInfo As ScheduleModule.EntryLine = UnitInfo.Entries(Tag)
+        Dim ChargeInfo As ScheduleModule.EntryLine = UnitInfo.Payments(Tag)
         If ChargeInfo.Frequency = result Then
             'nothing has changed, return
         Else
             ChargeInfo.Frequency = result
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries(Tag) = ChargeInfo
+            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments(Tag) = ChargeInfo
             ScheduleModule.MarkCurrentModified()
             'update totals when property has changed
             RefreshView(True)

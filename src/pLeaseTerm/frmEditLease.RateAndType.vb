@@ -199,9 +199,9 @@ Partial Public Class frmEditLease
 
         ' The record is compared first, so a change that leaves the trimmed name the same does not
         ' mark the entry modified.
-        If ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Code <> Trim(Me.txtLeaseName.Text) Then
+        If ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).LeaseName <> Trim(Me.txtLeaseName.Text) Then
             Dim T As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
-            T.Code = Trim(Me.txtLeaseName.Text)
+            T.LeaseName = Trim(Me.txtLeaseName.Text)
             ' The page and entry indices are looked up again for the write-back, so the current
             ' page and entry must not change between the read and the write.
             ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = T
@@ -297,8 +297,8 @@ Partial Public Class frmEditLease
         Dim T As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
         ' The record is written back and marked modified only when the rate differs, so leaving
         ' the box without an edit changes nothing.
-        If T.ClosingBalance <> decDiscountRate Then
-            T.ClosingBalance = decDiscountRate
+        If T.DiscountRate <> decDiscountRate Then
+            T.DiscountRate = decDiscountRate
 
             ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = T
 
@@ -376,8 +376,8 @@ Partial Public Class frmEditLease
         ' The branch is chosen by the displayed text. Any other text changes nothing.
         Select Case Me.cmbLeaseType.Text
             Case StringTable.ReadString(2180)
-                If ExpenseAge.Schedule <> ScheduleModule.AccountCategory.Finance Then
-                    ExpenseAge.Schedule = ScheduleModule.AccountCategory.Finance
+                If ExpenseAge.LeaseType <> ScheduleModule.AccountCategory.Finance Then
+                    ExpenseAge.LeaseType = ScheduleModule.AccountCategory.Finance
 
                     ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = ExpenseAge
 
@@ -391,8 +391,8 @@ Partial Public Class frmEditLease
                     MsgBox(StringTable.ReadString(5750), MsgBoxStyle.OkOnly, StringTable.ReadString(5886))
                     RefreshView(True)
                 Else
-                    If ExpenseAge.Schedule <> ScheduleModule.AccountCategory.Operating Then
-                        ExpenseAge.Schedule = ScheduleModule.AccountCategory.Operating
+                    If ExpenseAge.LeaseType <> ScheduleModule.AccountCategory.Operating Then
+                        ExpenseAge.LeaseType = ScheduleModule.AccountCategory.Operating
 
                         ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = ExpenseAge
 

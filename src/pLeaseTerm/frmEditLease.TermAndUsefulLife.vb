@@ -14,12 +14,12 @@ Partial Class frmEditLease
             Beep()
             _activeTextBox.Text = CStr(_defaultValues(rowIndex).ConsiderationAmount)
         End If
-        Dim entry As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries(rowIndex)
+        Dim entry As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments(rowIndex)
         ' Only a real change marks the schedule modified; an unchanged value just redraws with
         ' RefreshView(False).
         If Not (CDbl(entry.Amount) = CDbl(_activeTextBox.Text)) Then
             entry.Amount = CDec(_activeTextBox.Text)
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries(rowIndex) = entry
+            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments(rowIndex) = entry
             ScheduleModule.MarkCurrentModified()
             RefreshView(True)
         Else
@@ -31,9 +31,9 @@ Partial Class frmEditLease
         If _isUpdating Then Return
         Dim picker As DateTimePicker = TryCast(sender, DateTimePicker)
         Dim rowIndex As Integer = CInt(picker.Tag)
-        Dim entry As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries(rowIndex)
+        Dim entry As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments(rowIndex)
         entry.Date = picker.Value
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Entries(rowIndex) = entry
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments(rowIndex) = entry
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
     End Sub
@@ -204,11 +204,11 @@ Partial Class frmEditLease
     Private Sub EqualToLeaseTermChanged(sender As Object, e As EventArgs) Handles chkEqualToLeaseTerm.CheckedChanged
         Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
         If chkEqualToLeaseTerm.Checked Then
-            ' Tying the useful life to the lease term copies the lease end date into LastPosted.
-            account.IsOpen = True
-            account.LastPosted = account.EndDate
+            ' Tying the useful life to the lease term copies the lease end date into UsefulLifeEndDate.
+            account.UsefulLifeIsLeaseTerm = True
+            account.UsefulLifeEndDate = account.EndDate
         Else
-            account.IsOpen = False
+            account.UsefulLifeIsLeaseTerm = False
         End If
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
         ScheduleModule.MarkCurrentModified()
@@ -277,24 +277,24 @@ Partial Class frmEditLease
         _isUpdating = True
         Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
         If chkTerminateLease.Checked Then
-            account.IsFrozen = True
+            account.IsTerminated = True
             ' When the account is not open, the termination window ends at whichever is later,
-            ' EndDate or LastPosted. When it is open, only EndDate counts.
+            ' EndDate or UsefulLifeEndDate. When it is open, only EndDate counts.
             Dim lastDate As DateTime = account.EndDate
-            If Not account.IsOpen Then
-                If DateTime.Compare(lastDate, account.LastPosted) < 0 Then
-                    lastDate = account.LastPosted
+            If Not account.UsefulLifeIsLeaseTerm Then
+                If DateTime.Compare(lastDate, account.UsefulLifeEndDate) < 0 Then
+                    lastDate = account.UsefulLifeEndDate
                 End If
             End If
             ' Today is used only when it falls strictly between the start and that last date.
             ' Otherwise, including on either boundary, the report date is the last date itself.
             If DateTime.Compare(DateTime.Today, account.StartDate) > 0 And DateTime.Compare(DateTime.Today, lastDate) < 0 Then
-                account.ReportDate = DateTime.Today
+                account.TerminationDate = DateTime.Today
             Else
-                account.ReportDate = lastDate
+                account.TerminationDate = lastDate
             End If
         Else
-            account.IsFrozen = False
+            account.IsTerminated = False
         End If
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
         _isUpdating = False

@@ -34,7 +34,7 @@ Partial Public Class frmEditLease
         ' The entry is changed and then stored back. If LedgerAccount is a structure, the local is
         ' a copy and the change would be lost without the store.
         Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
-        account.ReportDate = dtpTerminationDate.Value
+        account.TerminationDate = dtpTerminationDate.Value
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
         RefreshView(True)
 
@@ -101,10 +101,10 @@ Partial Public Class frmEditLease
 
         ' Double and String are compared by implicit conversion. An unchanged amount only redraws
         ' and does not mark the entry modified.
-        If Convert.ToDouble(account.OpeningBalance) = txtConsideration.Text Then
+        If Convert.ToDouble(account.Consideration) = txtConsideration.Text Then
             RefreshView(False)
         Else
-            account.OpeningBalance = txtConsideration.Text
+            account.Consideration = txtConsideration.Text
             ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
             ScheduleModule.MarkCurrentModified()
             RefreshView(True)
