@@ -9,7 +9,7 @@ Public Class DisclosureTests
 
     Public Sub New()
         Dim page = NewPortfolio()
-        page.FiscalYearStartMonth = 3
+        page.FiscalYearEndMonth = 3
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
         AddWorkedLease()
         AddLease(ScheduleModule.AccountCategory.Operating, #2/29/2024#, #5/31/2024#, 0.12D, #3/31/2024#, 3, 1010D)
@@ -21,8 +21,8 @@ Public Class DisclosureTests
     ''' </summary>
     Private Shared Function Disclose(year As Integer, yearEndMonth As Integer) As IXLWorksheet
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        page.Year = year
-        page.FiscalYearStartMonth = yearEndMonth
+        page.DisclosureYear = year
+        page.FiscalYearEndMonth = yearEndMonth
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
         page.ProcessSchedules(-1)
         Dim saved = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")

@@ -21,7 +21,7 @@ Public Class EditLeaseTests
     End Sub
 
     Private Function Current() As ScheduleModule.LedgerAccount
-        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
+        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
     End Function
 
     Private Function Term() As String()
@@ -83,9 +83,9 @@ Public Class EditLeaseTests
         NewPortfolio()
         AddWorkedLease()
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        Dim lease = page.Accounts(0)
+        Dim lease = page.Leases(0)
         lease.AssetClass = "Vehicles"
-        page.Accounts(0) = lease
+        page.Leases(0) = lease
         Edit()
 
         _dialog.txtLeaseName.Text = " Office "
@@ -175,7 +175,7 @@ Public Class EditLeaseTests
         ' The same dialog loaded with a lease of its own useful life clears the box.
         Dim lease = Current()
         lease.UsefulLifeIsLeaseTerm = False
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = lease
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = lease
         _dialog.RefreshView(False)
         Assert.False(_dialog.chkEqualToLeaseTerm.Checked)
         Assert.True(_dialog.txtUsefulLifeYears.Enabled)
@@ -294,7 +294,7 @@ Public Class EditLeaseTests
             PaintSchedule()
             heights.Add(_dialog.pbLeaseAmort.Height)
         Next
-        Assert.Equal(ScheduleModule.AdjustmentRule.Yearly, ScheduleModule.Pages(ScheduleModule.CurrentIndex).EndRule)
+        Assert.Equal(ScheduleModule.AdjustmentRule.Yearly, ScheduleModule.Pages(ScheduleModule.CurrentIndex).LeaseLevel)
         Assert.True(heights(0) > heights(1) AndAlso heights(1) > heights(2))
 
         Raise(_dialog, "LeaseAmortMouseMove", New MouseEventArgs(MouseButtons.None, 0, 5, CInt(DateRangeHelper.CellSize.Height * 7.5), 0))

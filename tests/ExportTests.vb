@@ -74,7 +74,7 @@ Public Class ExportTests
             ' The year row follows the detail rows.
             Assert.Equal("2024", Text(sheet, 9 + lease.Schedule.Count, 1))
             ' The consolidated sheet carries the merged schedule at Detail.
-            Dim section = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Section
+            Dim section = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Consolidated
             Assert.Equal(CStr(section.Schedule.Last().Date), Text(book.Worksheet("0"), 8 + section.Schedule.Count, 1))
         End Using
     End Sub

@@ -31,8 +31,8 @@ Public Class MainFormTests
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         page.Name = name
         ' Save As lets go of a file already held before it saves under the new name.
-        If page.IsDirty Then page.FileHandle.Close()
-        page.IsDirty = False
+        If page.IsFileOpen Then page.FileHandle.Close()
+        page.IsFileOpen = False
         Dim saved = NewFile()
         Assert.True(ProjectFile.Save(page, saved))
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
@@ -48,7 +48,7 @@ Public Class MainFormTests
         Using picture As New Bitmap(2000, 2000), canvas = Graphics.FromImage(picture)
             DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen
             DateRangeHelper.Options.Canvas = canvas
-            DateRangeHelper.ExportSchedule(Current().Section)
+            DateRangeHelper.ExportSchedule(Current().Consolidated)
         End Using
     End Sub
 
@@ -73,11 +73,11 @@ Public Class MainFormTests
         Assert.Equal(1, ScheduleModule.CurrentIndex)
         Assert.Equal("Second", _form.txtPortfolioName.Text)
         Assert.Contains(second, _form.Text)
-        Assert.Equal(2970.4D, Current().Accounts(0).DiscountedValue)
+        Assert.Equal(2970.4D, Current().Leases(0).DiscountedValue)
         ' One row per lease, its columns filled from the lease.
         Assert.Equal(2, _form.grdLeases.Rows.Count)
         For index As Integer = 0 To 1
-            Dim lease = saved.Accounts(index)
+            Dim lease = saved.Leases(index)
             Dim cells = _form.grdLeases.Rows(index).Cells.Cast(Of DataGridViewCell)().Select(Function(c) CStr(c.Value)).ToArray()
             Assert.Equal({lease.LeaseName, lease.AssetClass, lease.LeaseType.ToString(), lease.DiscountRate.ToString(), CStr(lease.StartDate), CStr(lease.EndDate),
                           DateRangeHelper.DescribePeriod(lease.StartDate, lease.EndDate).Description}, cells.Take(7).ToArray())
@@ -129,7 +129,7 @@ Public Class MainFormTests
         page.IsModified = False
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
         _form.cmbFYEMonth.SelectedIndex = 1
-        Assert.Equal(2, Current().FiscalYearStartMonth)
+        Assert.Equal(2, Current().FiscalYearEndMonth)
         Assert.True(Current().IsModified)
         Assert.Equal(979.6D, TestSupport.Lease(0).Schedule(2).Totals.AmortizationExpenseYearToDate)
         Assert.Equal({2024, 2025}, _form.cmbDisclosureYear.Items.Cast(Of Integer)().ToArray())
@@ -138,7 +138,7 @@ Public Class MainFormTests
         page.IsModified = False
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
         _form.cmbDisclosureYear.SelectedIndex = 0
-        Assert.Equal(2024, Current().Year)
+        Assert.Equal(2024, Current().DisclosureYear)
         Assert.True(Current().IsModified)
     End Sub
 
@@ -156,7 +156,7 @@ Public Class MainFormTests
         Assert.Equal({False, True, True}, buttons())
 
         Raise(_form, "btnCopy_Click")
-        Dim leases = Current().Accounts
+        Dim leases = Current().Leases
         Assert.Equal(4, leases.Count)
         Assert.True(Current().IsModified)
         Assert.Equal(4, _form.grdLeases.Rows.Count)
@@ -178,8 +178,8 @@ Public Class MainFormTests
         Assert.False(MadeVisible(_form.pnlLeases))
         Assert.Equal(Color.LightGray, _form.btnConsolidated.BackColor)
         ' The portfolio is merged, one entry per date.
-        Dim dates = Current().Accounts.SelectMany(Function(a) a.Schedule).Select(Function(e) e.Date).Distinct().OrderBy(Function(d) d)
-        Assert.Equal(dates, Current().Section.Schedule.Select(Function(e) e.Date))
+        Dim dates = Current().Leases.SelectMany(Function(a) a.Schedule).Select(Function(e) e.Date).Distinct().OrderBy(Function(d) d)
+        Assert.Equal(dates, Current().Consolidated.Schedule.Select(Function(e) e.Date))
 
         ' Detail, Monthly, Annually: each level is kept on the portfolio and draws fewer rows.
         Dim heights As New List(Of Integer)
@@ -188,7 +188,7 @@ Public Class MainFormTests
             PaintConsolidated()
             heights.Add(_form.pbCombinedAmort.Height)
         Next
-        Assert.Equal(ScheduleModule.AdjustmentRule.Yearly, Current().StartRule)
+        Assert.Equal(ScheduleModule.AdjustmentRule.Yearly, Current().ConsolidatedLevel)
         Assert.True(heights(0) > heights(1) AndAlso heights(1) > heights(2))
         ' The hovered row is shaded from its top.
         Raise(_form, "PbCombinedAmort_MouseMove", New MouseEventArgs(MouseButtons.None, 0, 5, CInt(DateRangeHelper.CellSize.Height * 3.5), 0))
@@ -220,7 +220,7 @@ Public Class MainFormTests
     Public Sub Disclosures_DrawnForTheChosenYearAndSizedToTheirRows()
         AddWorkedLease()
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        page.Year = 2024
+        page.DisclosureYear = 2024
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
         Dim first = PaintDisclosures()
         ' Eight columns of the measured cell, centred or kept 12 pixels in from the panel edge.
@@ -229,7 +229,7 @@ Public Class MainFormTests
         Assert.True(_form.pbDisclosures.Left >= 0)
 
         ' Choosing the next year draws other figures.
-        page.Year = 2025
+        page.DisclosureYear = 2025
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
         Dim second = PaintDisclosures()
         Dim differ = Enumerable.Range(0, _form.pbDisclosures.Height).Any(Function(y) Enumerable.Range(0, _form.pbDisclosures.Width).Any(Function(x) first.GetPixel(x, y) <> second.GetPixel(x, y)))
@@ -241,7 +241,7 @@ Public Class MainFormTests
         ScheduleModule.Pages.Clear()
         Raise(_form, "btnNewPortfolio_Click")
         Assert.Equal(1, ScheduleModule.Pages.Count)
-        Assert.Equal(12, ScheduleModule.Pages(0).FiscalYearStartMonth)
+        Assert.Equal(12, ScheduleModule.Pages(0).FiscalYearEndMonth)
         Assert.True(_form.btnListOfLeases.Enabled)
         Assert.False(_form.btnDisclosures.Enabled)
         Assert.False(_form.btnConsolidated.Enabled)

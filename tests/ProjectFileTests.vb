@@ -18,7 +18,7 @@ Public Class ProjectFileTests
         AddWorkedLease()
         AddLease(ScheduleModule.AccountCategory.Operating, #2/15/2024#, #5/14/2024#, 0.08D, #2/15/2024#, 3, 1000D)
         Dim page = ScheduleModule.Pages(0)
-        Dim lease = page.Accounts(1)
+        Dim lease = page.Leases(1)
         lease.IsTerminated = True
         lease.TerminationDate = #3/20/2024#
         lease.Consideration = 250D
@@ -27,19 +27,19 @@ Public Class ProjectFileTests
         lease.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly
         lease.AssetClass = "Vehicles"
         lease.Payments.Add(New ScheduleModule.EntryLine With {.Date = #6/1/2024#, .Amount = 50D, .Repeats = 4, .Frequency = ScheduleModule.Frequency.Weekly})
-        page.Accounts(1) = lease
+        page.Leases(1) = lease
         page.Name = "Saved"
-        page.Year = 2025
-        page.FiscalYearStartMonth = 6
-        page.Frequency = ScheduleModule.Frequency2.On
-        page.StartRule = ScheduleModule.AdjustmentRule.Monthly
-        page.EndRule = ScheduleModule.AdjustmentRule.Yearly
+        page.DisclosureYear = 2025
+        page.FiscalYearEndMonth = 6
+        page.AccountingStandard = ScheduleModule.Frequency2.On
+        page.ConsolidatedLevel = ScheduleModule.AdjustmentRule.Monthly
+        page.LeaseLevel = ScheduleModule.AdjustmentRule.Yearly
         page.ProcessSchedules(-1)
         ScheduleModule.Pages(0) = page
 
         Assert.True(ProjectFile.Save(page, _file))
         ' The saved file stays held, and a second save reuses the handle.
-        Assert.True(page.IsDirty)
+        Assert.True(page.IsFileOpen)
         Assert.True(ProjectFile.Save(page, _file))
         ' Saved under another name, the data goes there and the old file is let go.
         Dim other = Path.ChangeExtension(_file, ".2.lpf")
@@ -57,11 +57,11 @@ Public Class ProjectFileTests
         ' Opening computes the schedules, as the main window does.
         My.MyProject.Forms.MainForm.SelectLease(-1, False)
         Dim opened = ScheduleModule.Pages(1)
-        Assert.Equal({"Saved", "2025", "6", "On", "Monthly", "Yearly"}, {opened.Name, CStr(opened.Year), CStr(opened.FiscalYearStartMonth), opened.Frequency.ToString(), opened.StartRule.ToString(), opened.EndRule.ToString()})
+        Assert.Equal({"Saved", "2025", "6", "On", "Monthly", "Yearly"}, {opened.Name, CStr(opened.DisclosureYear), CStr(opened.FiscalYearEndMonth), opened.AccountingStandard.ToString(), opened.ConsolidatedLevel.ToString(), opened.LeaseLevel.ToString()})
         Assert.Equal(Path.GetFileNameWithoutExtension(_file), opened.BaseName)
-        Assert.Equal(2, opened.Accounts.Count)
+        Assert.Equal(2, opened.Leases.Count)
         For index As Integer = 0 To 1
-            Assert.True(ScheduleModule.AreEntriesEqual(page.Accounts(index), opened.Accounts(index)))
+            Assert.True(ScheduleModule.AreEntriesEqual(page.Leases(index), opened.Leases(index)))
         Next
         opened.FileHandle.Dispose()
     End Sub
@@ -102,11 +102,11 @@ Public Class ProjectFileTests
         ProjectFile.Open(_file)
         Dim opened = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         Assert.Equal("Old", opened.Name)
-        Assert.Equal(ScheduleModule.Frequency2.On, opened.Frequency)
-        Assert.Equal(3, opened.FiscalYearStartMonth)
+        Assert.Equal(ScheduleModule.Frequency2.On, opened.AccountingStandard)
+        Assert.Equal(3, opened.FiscalYearEndMonth)
         ' The stored paths give way to where the file was opened from.
         Assert.Equal(_file, opened.FilePath)
-        Dim lease = opened.Accounts.Single()
+        Dim lease = opened.Leases.Single()
         Assert.Equal({"Lease A", "Buildings", "Yearly", "Operating"}, {lease.LeaseName, lease.AssetClass, lease.CompoundingPeriod.ToString(), lease.LeaseType.ToString()})
         Assert.True(lease.UsefulLifeIsLeaseTerm)
         Assert.Equal(#4/30/2024#, lease.UsefulLifeEndDate)
@@ -134,15 +134,15 @@ Public Class ProjectFileTests
         AddWorkedLease()
         AddWorkedLease()
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        Assert.Equal(3, page.Accounts.Select(Function(a) a.LeaseName).Distinct().Count())
+        Assert.Equal(3, page.Leases.Select(Function(a) a.LeaseName).Distinct().Count())
 
         ' Lines in another order are another schedule.
-        Dim reordered = ScheduleModule.CloneEntry(page.Accounts(0))
-        Assert.True(ScheduleModule.AreEntriesEqual(page.Accounts(0), reordered))
+        Dim reordered = ScheduleModule.CloneEntry(page.Leases(0))
+        Assert.True(ScheduleModule.AreEntriesEqual(page.Leases(0), reordered))
         reordered.Payments.Insert(0, New ScheduleModule.EntryLine With {.Date = #1/31/2024#, .Amount = 5D, .Repeats = 1})
-        page.Accounts(0).Payments.Add(reordered.Payments(0))
+        page.Leases(0).Payments.Add(reordered.Payments(0))
         reordered.Payments.RemoveAt(reordered.Payments.Count - 1)
-        Assert.False(ScheduleModule.AreEntriesEqual(page.Accounts(0), reordered))
+        Assert.False(ScheduleModule.AreEntriesEqual(page.Leases(0), reordered))
 
         ' Removing a lease moves the selection only when it would point past the end.
         Assert.Equal(2, ScheduleModule.GetCurrentEntryIndex())

@@ -48,11 +48,11 @@ Public Class ScheduleEngineTests
     <Fact>
     Public Sub ProcessSchedules_TerminationProratesToTheMarkerAndBooksTheGainOrLoss()
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        Dim lease = page.Accounts(0)
+        Dim lease = page.Leases(0)
         lease.IsTerminated = True
         lease.TerminationDate = #3/15/2024#
         lease.Consideration = 500D
-        page.Accounts(0) = lease
+        page.Leases(0) = lease
         page.ProcessSchedules(0)
         lease = TestSupport.Lease(0)
 
@@ -74,7 +74,7 @@ Public Class ScheduleEngineTests
         AddLease(ScheduleModule.AccountCategory.Operating, #2/29/2024#, #5/31/2024#, 0.12D, #3/31/2024#, 3, 1010D)
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         page.MergeSections()
-        Dim section = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Section
+        Dim section = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Consolidated
         Dim first = TestSupport.Lease(0), second = TestSupport.Lease(1)
 
         Assert.Equal(#1/31/2024#, section.StartDate)
@@ -90,7 +90,7 @@ Public Class ScheduleEngineTests
         Assert.Equal(allEntries.Where(Function(e) e.Date <= #2/29/2024#).Sum(Function(e) e.Totals.RightOfUseAsset), section.Schedule(1).Totals.RightOfUseAssetBalance)
         ' Merging again starts over.
         page.MergeSections()
-        Assert.Equal(first.DiscountedValue + second.DiscountedValue, ScheduleModule.Pages(ScheduleModule.CurrentIndex).Section.DiscountedValue)
+        Assert.Equal(first.DiscountedValue + second.DiscountedValue, ScheduleModule.Pages(ScheduleModule.CurrentIndex).Consolidated.DiscountedValue)
     End Sub
 
     <Fact>

@@ -25,19 +25,19 @@ Friend Module TestSupport
         Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         page.AddEntry()
         page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        Dim lease = page.Accounts.Last()
+        Dim lease = page.Leases.Last()
         lease.LeaseType = category
         lease.StartDate = startDate
         lease.EndDate = endDate
         lease.UsefulLifeEndDate = endDate
         lease.DiscountRate = rate
         lease.Payments(0) = New ScheduleModule.EntryLine With {.Date = firstPayment, .Repeats = repeats, .Amount = amount, .Frequency = ScheduleModule.Frequency.Monthly}
-        page.Accounts(page.Accounts.Count - 1) = lease
-        page.ProcessSchedules(page.Accounts.Count - 1)
+        page.Leases(page.Leases.Count - 1) = lease
+        page.ProcessSchedules(page.Leases.Count - 1)
     End Sub
 
     Friend Function Lease(index As Integer) As ScheduleModule.LedgerAccount
-        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(index)
+        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(index)
     End Function
 
     ''' <summary>

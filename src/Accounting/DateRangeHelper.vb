@@ -9,27 +9,27 @@ Partial Module DateRangeHelper
     Friend Sub ExportSchedule(ByRef clAccount As ScheduleModule.LedgerAccount)
         Dim adjustRule As ScheduleModule.AdjustmentRule
         Dim cIsConsolidated As Boolean = False
-        ' Accounts whose code equals the 7341 string take the start rule and the combined report
-        ' view. All other accounts take the end rule and the lease view.
+        ' Accounts whose code equals the 7341 string take the consolidated level and the combined report
+        ' view. All other accounts take the lease level and the lease view.
         If clAccount.LeaseName = StringTable.ReadString(7341) Then
             cIsConsolidated = True
 
             ' In spreadsheet mode the rule comes from the settings dialog, so that dialog must
             ' hold the rule before export. Otherwise the rule comes from the current page.
             ' ScheduleModule.CurrentIndex must point at a valid page in every mode, since the loop
-            ' reads the fiscal start month from it.
+            ' reads the fiscal year-end month from it.
             If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then
                 adjustRule = My.Forms.frmExportToExcel._selectedConsolidatedLevel
             Else
                 Dim clPage = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-                adjustRule = clPage.StartRule
+                adjustRule = clPage.ConsolidatedLevel
             End If
         Else
             If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then
                 adjustRule = My.Forms.frmExportToExcel._selectedLeaseLevel
             Else
                 Dim clPage = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-                adjustRule = clPage.EndRule
+                adjustRule = clPage.LeaseLevel
             End If
         End If
 
@@ -248,9 +248,9 @@ Partial Module DateRangeHelper
                 cEndsYear = True
             Else
                 ' A year also closes at a sequence break, but only when the breaking entry falls
-                ' in the fiscal start month. A break in any other month does not end the year. The
+                ' in the fiscal year-end month. A break in any other month does not end the year. The
                 ' last entry always closes it.
-                If clAccount.IsSequenceBreak(cEntryIndex) And clPayment.Date.Month = ScheduleModule.Pages(ScheduleModule.CurrentIndex).FiscalYearStartMonth Then cEndsYear = True
+                If clAccount.IsSequenceBreak(cEntryIndex) And clPayment.Date.Month = ScheduleModule.Pages(ScheduleModule.CurrentIndex).FiscalYearEndMonth Then cEndsYear = True
             End If
             If cEndsYear Then
                 ' cRow already points at the next free row, so cRow - 1 is the last
@@ -264,10 +264,10 @@ Partial Module DateRangeHelper
                 Dim cYear As Integer = clPayment.Date.Year
                 Dim clPage = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
                 ' The label is the entry's calendar year, plus one when its month is later than
-                ' the fiscal start month. Example with start month 7: an entry in month 9 of year
+                ' the fiscal year-end month. Example with year-end month 7: an entry in month 9 of year
                 ' Y gets Y+1. Month 7 of Y stays Y, because the test is strictly less. Month 3 of
                 ' Y also stays Y.
-                If clPage.FiscalYearStartMonth < clPayment.Date.Month Then cYear += 1
+                If clPage.FiscalYearEndMonth < clPayment.Date.Month Then cYear += 1
                 ' Literal year values are written on screen, and in both modes for the Yearly
                 ' rule. The Yearly rule writes no detail rows, so there is no range a formula
                 ' could cover. Only this branch clears the year sums. The year balances need no

@@ -58,12 +58,12 @@ Module ProjectFile
 
                 'open file stream
                 Try
-                    If batch.IsDirty AndAlso filePath <> batch.FilePath Then batch.FileHandle.Close() : batch.IsDirty = False
-                    If batch.IsDirty = False Then                 'file may already be open, do not open it again
+                    If batch.IsFileOpen AndAlso filePath <> batch.FilePath Then batch.FileHandle.Close() : batch.IsFileOpen = False
+                    If batch.IsFileOpen = False Then                 'file may already be open, do not open it again
                         ' FileShare.None keeps the file locked for as long as the batch holds this
                         ' handle. OpenOrCreate lets a save to a new path create the file.
                         batch.FileHandle = New IO.FileStream(filePath, IO.FileMode.OpenOrCreate, IO.FileAccess.ReadWrite, IO.FileShare.None)
-                        batch.IsDirty = True
+                        batch.IsFileOpen = True
                     End If
                 Catch ex As Exception
                     diskOk = False
@@ -119,7 +119,7 @@ Module ProjectFile
             Dim fullPath As String = filePath
             ' True means the batch holds an open file handle, which tells a later save not to open
             ' the file again.
-            Dim isDirty As Boolean = True
+            Dim isFileOpen As Boolean = True
             Dim fileHandle As IO.FileStream = Nothing
             Dim isModified As Boolean = False
             Dim openedOk As Boolean = True                 'indicates opened file stream successfully
@@ -211,7 +211,7 @@ Module ProjectFile
                             batch.BaseName = baseName
                             batch.FolderPath = folderPath
                             batch.FilePath = fullPath
-                            batch.IsDirty = isDirty
+                            batch.IsFileOpen = isFileOpen
                             batch.FileHandle = fileHandle
                             batch.IsModified = isModified
                         End If
@@ -264,47 +264,47 @@ Module ProjectFile
         Dim batch As New ScheduleModule.ExportBatch
         If isWriting Then
             'writing file
-            writer.Write(source.Rate)
+            writer.Write(source.FileVersion)
             writer.Write(source.Name)
             ' Enums are stored as Int32 and cast back with CType, so renumbering an enum changes
             ' the meaning of files already saved.
-            writer.Write(CInt(source.Frequency))
+            writer.Write(CInt(source.AccountingStandard))
 
             ' The accounts are written in place at this point in the stream, between the frequency
             ' and the year.
-            Dim accounts As List(Of ScheduleModule.LedgerAccount) = TransferPages(source.Accounts)
-            writer.Write(source.Year)
-            writer.Write(source.FiscalYearStartMonth)
-            writer.Write(CInt(source.StartRule))
-            writer.Write(CInt(source.EndRule))
+            Dim accounts As List(Of ScheduleModule.LedgerAccount) = TransferPages(source.Leases)
+            writer.Write(source.DisclosureYear)
+            writer.Write(source.FiscalYearEndMonth)
+            writer.Write(CInt(source.ConsolidatedLevel))
+            writer.Write(CInt(source.LeaseLevel))
 
             Return Nothing
         Else
             'reading file
 
-            batch.Section = New ScheduleModule.LedgerAccount                         ' blank row
-            batch.Section.Schedule = New List(Of ScheduleModule.DailyEntry)
+            batch.Consolidated = New ScheduleModule.LedgerAccount                         ' blank row
+            batch.Consolidated.Schedule = New List(Of ScheduleModule.DailyEntry)
 
             'read version
             fileVersion = reader.ReadSingle
 
             ' Rate is not taken from the file. It always comes from DateRangeHelper.ZoomFactor.
-            batch.Rate = DateRangeHelper.ZoomFactor
+            batch.FileVersion = DateRangeHelper.ZoomFactor
 
             'read file 
             '=====================
             Select Case fileVersion
                 Case 1.0
 
-                    batch.SelectedEntryIndex = reader.ReadInt32
+                    batch.SelectedLeaseIndex = reader.ReadInt32
                     batch.Name = reader.ReadString
-                    batch.Accounts = TransferPages(Nothing)
+                    batch.Leases = TransferPages(Nothing)
 
-                    batch.Year = reader.ReadInt32
-                    batch.FiscalYearStartMonth = reader.ReadInt32
+                    batch.DisclosureYear = reader.ReadInt32
+                    batch.FiscalYearEndMonth = reader.ReadInt32
 
                     ' Version 1 stored the frequency as a Boolean: True maps to On, False to Off.
-                    If reader.ReadBoolean Then batch.Frequency = ScheduleModule.Frequency2.[On] Else batch.Frequency = ScheduleModule.Frequency2.Off
+                    If reader.ReadBoolean Then batch.AccountingStandard = ScheduleModule.Frequency2.[On] Else batch.AccountingStandard = ScheduleModule.Frequency2.Off
 
                     batch.BaseName = reader.ReadString
                     batch.FolderPath = reader.ReadString                 ' folder path
@@ -315,21 +315,21 @@ Module ProjectFile
                 Case 2.0
 
                     batch.Name = reader.ReadString
-                    batch.Frequency = CType(reader.ReadInt32, ScheduleModule.Frequency2)
-                    batch.Accounts = TransferPages(Nothing)
+                    batch.AccountingStandard = CType(reader.ReadInt32, ScheduleModule.Frequency2)
+                    batch.Leases = TransferPages(Nothing)
 
-                    batch.Year = reader.ReadInt32
-                    batch.FiscalYearStartMonth = reader.ReadInt32
+                    batch.DisclosureYear = reader.ReadInt32
+                    batch.FiscalYearEndMonth = reader.ReadInt32
 
-                    batch.StartRule = CType(reader.ReadInt32, ScheduleModule.AdjustmentRule)
-                    batch.EndRule = CType(reader.ReadInt32, ScheduleModule.AdjustmentRule)
+                    batch.ConsolidatedLevel = CType(reader.ReadInt32, ScheduleModule.AdjustmentRule)
+                    batch.LeaseLevel = CType(reader.ReadInt32, ScheduleModule.AdjustmentRule)
 
                 Case Else
                     Throw New IO.InvalidDataException()
 
             End Select
 
-            batch.Rate = DateRangeHelper.ZoomFactor
+            batch.FileVersion = DateRangeHelper.ZoomFactor
 
             Return batch
 

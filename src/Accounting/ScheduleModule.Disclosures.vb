@@ -6,14 +6,14 @@ Partial Module ScheduleModule
         ExportBatch
 
         ''' <summary>
-        ''' Finance thresholds go to Finance and Operating thresholds to Operating. Accounts in any other
+        ''' Finance discounted values go to Finance and Operating ones to Operating. Accounts in any other
         ''' category are ignored.
         ''' </summary>
         Friend Function TotalByCategory() As AmountTotals
 
             Dim totals As AmountTotals
 
-            For Each account As LedgerAccount In Accounts
+            For Each account As LedgerAccount In Leases
 
                 Select Case account.LeaseType
 
@@ -80,7 +80,7 @@ Partial Module ScheduleModule
 
 
             For Each account As LedgerAccount _
-                In Accounts
+                In Leases
 
                 Dim rowIndex As Integer
 
@@ -273,7 +273,7 @@ Partial Module ScheduleModule
             Dim summary As MonthlySummary
 
             For Each account As LedgerAccount _
-                In Accounts
+                In Leases
 
                 Dim included As Boolean
 
@@ -365,7 +365,7 @@ Partial Module ScheduleModule
                         ' creditsNextYear is added to before the break check, so the entry that ends the scan
                         ' also counts when it is negative and in fiscal year year + 1.
                         If GetFiscalYear(entry.Date, _
-                            FiscalYearStartMonth) = year + 1 Then
+                            FiscalYearEndMonth) = year + 1 Then
 
                             If entry.Amount < 0 Then
 
@@ -465,7 +465,7 @@ Partial Module ScheduleModule
             startYear = year
 
             ' The body runs before the test, so the loop always steps back at least one month. It
-            ' ends only if Pages(CurrentIndex).FiscalYearStartMonth is between 1 and 12.
+            ' ends only if Pages(CurrentIndex).FiscalYearEndMonth is between 1 and 12.
             Do
 
                 startMonth -= 1
@@ -477,7 +477,7 @@ Partial Module ScheduleModule
 
                 End If
 
-            Loop Until startMonth = Pages(CurrentIndex).FiscalYearStartMonth
+            Loop Until startMonth = Pages(CurrentIndex).FiscalYearEndMonth
 
 
             Dim startKey As Integer,
@@ -490,7 +490,7 @@ Partial Module ScheduleModule
             endKey = year * 100 +
                 month
 
-            For Each account As LedgerAccount In Accounts
+            For Each account As LedgerAccount In Leases
 
                 For Each entry As DailyEntry In account.Schedule
 
@@ -499,7 +499,7 @@ Partial Module ScheduleModule
                     entryKey = entry.Date.Year * 100 +
                         entry.Date.Month
 
-                    ' The lower bound is exclusive. For month 3 of 2024 with start month 4, startKey is
+                    ' The lower bound is exclusive. For month 3 of 2024 with year-end month 4, startKey is
                     ' 202304, so entries from May 2023 through March 2024 are summed.
                     If entryKey > startKey And entryKey <= endKey Then
 
@@ -559,7 +559,7 @@ Partial Module ScheduleModule
                 operatingTermSum As Single
 
 
-            For Each account As LedgerAccount In Accounts
+            For Each account As LedgerAccount In Leases
 
                 For index As Integer = 0 To account.Schedule.Count - 1
 

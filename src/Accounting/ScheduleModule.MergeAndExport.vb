@@ -14,7 +14,7 @@ Partial Module ScheduleModule
             ' ExportBatch is a structure, so page is a copy; the merged section reaches Pages only
             ' through the write-back at the end of this method.
             Dim page As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-            Dim combined As ScheduleModule.LedgerAccount = page.Section
+            Dim combined As ScheduleModule.LedgerAccount = page.Consolidated
 
             ' Resets the combined section. StartDate starts at Date.MaxValue and the later dates
             ' at midnight of the earliest Date, so the first account always replaces them.
@@ -35,8 +35,8 @@ Partial Module ScheduleModule
             ' Each account's entries are merged into combined.Schedule, which stays sorted by date with
             ' one entry per date. For example, if it holds Jan 1 and Jan 3, an entry dated Jan 2
             ' is inserted at index 1 and an entry dated Jan 3 adds into the existing row.
-            For index As Integer = 0 To Accounts.Count - 1
-                With Accounts(index)
+            For index As Integer = 0 To Leases.Count - 1
+                With Leases(index)
                     combined.DiscountedValue += .DiscountedValue
 
                     If .StartDate < combined.StartDate Then
@@ -131,8 +131,8 @@ Partial Module ScheduleModule
                 ' The first entry has no predecessor to compare with, so it starts the first
                 ' fiscal year.
                 If i <> 0 Then
-                    If GetFiscalYear(combined.Schedule(i).Date, FiscalYearStartMonth) <> _
-                        GetFiscalYear(combined.Schedule(i - 1).Date, FiscalYearStartMonth) Then
+                    If GetFiscalYear(combined.Schedule(i).Date, FiscalYearEndMonth) <> _
+                        GetFiscalYear(combined.Schedule(i - 1).Date, FiscalYearEndMonth) Then
 
                         amortizationExpenseYtd = 0
                         interestExpenseYtd = 0
@@ -168,7 +168,7 @@ Partial Module ScheduleModule
             Next
 
             With Me
-                page.Section = combined
+                page.Consolidated = combined
                 ' Without this write-back the merged combined would be lost, because page is a copy.
                 Pages(CurrentIndex) = page
             End With
@@ -190,17 +190,17 @@ Partial Module ScheduleModule
             My.Forms.frmExportStatus.Refresh()
 
             '1) create the summary schedule
-            WriteSectionSheet(0, Me.Section)
+            WriteSectionSheet(0, Me.Consolidated)
 
             '2) create the detail schedules
             Dim sheetNumber As Integer = 0   'created detail schedule count number
-            For Each account As ScheduleModule.LedgerAccount In Me.Accounts
+            For Each account As ScheduleModule.LedgerAccount In Me.Leases
 
                 My.Forms.frmExportStatus.pgbExportStatus.Value = 0
                 My.Forms.frmExportStatus.pgbExportStatus.Refresh()
 
                 My.Forms.frmExportStatus.lblExportStatus.Text = StringTable.ReadString(16279) & _
-                    sheetNumber + 1 & StringTable.ReadString(16296) & Me.Accounts.Count & StringTable.ReadString(12962) & account.LeaseName
+                    sheetNumber + 1 & StringTable.ReadString(16296) & Me.Leases.Count & StringTable.ReadString(12962) & account.LeaseName
 
                 My.Forms.frmExportStatus.Refresh()
 

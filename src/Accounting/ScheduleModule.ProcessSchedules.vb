@@ -18,7 +18,7 @@ Namespace Accounting
                 ' counter.
                 If accountIndex < 0 Then
                     i = 0
-                    z = Accounts.Count - 1
+                    z = Leases.Count - 1
                 Else
                     i = accountIndex
                     z = accountIndex
@@ -26,7 +26,7 @@ Namespace Accounting
 
                 For i = i To z
 
-                    Dim account As LedgerAccount = Accounts(i)
+                    Dim account As LedgerAccount = Leases(i)
 
                     With account
 
@@ -717,8 +717,8 @@ Namespace Accounting
                             End If
 
                             ' Year-to-date figures are cleared only after the totals are stored on the entry,
-                            ' and only at a sequence break in the fiscal-year start month.
-                            If .IsSequenceBreak(j) = True And entry.Date.Month = FiscalYearStartMonth Then
+                            ' and only at a sequence break in the fiscal year-end month.
+                            If .IsSequenceBreak(j) = True And entry.Date.Month = FiscalYearEndMonth Then
                                 batchTotals.ClearYearToDate()
                             End If
 
@@ -727,7 +727,7 @@ Namespace Accounting
                     End With
 
                     ' Stores the edited account back at index i.
-                    Accounts(i) = account
+                    Leases(i) = account
                 Next i
 
 

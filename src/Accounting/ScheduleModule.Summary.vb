@@ -11,7 +11,7 @@ Partial Module ScheduleModule
         ''' </summary>
         Friend Function BuildSummary() As DateRangeHelper.SampleStatistics
 
-            'FiscalYearStartMonth = month, Year = year, Accounts = list of codes that make the JEs
+            'FiscalYearEndMonth = month, DisclosureYear = year, Leases = list of codes that make the JEs
 
             Dim stats As New DateRangeHelper.SampleStatistics
             stats.FinancePayments = New List(Of Decimal)
@@ -39,12 +39,12 @@ Partial Module ScheduleModule
             stats.FinanceInterest = 0
             stats.OperatingInterest = 0
 
-            For Each account In Accounts
+            For Each account In Leases
 
-                ' The cutoff is the last day of FiscalYearStartMonth in Year, e.g. 30 June 2024
+                ' The cutoff is the last day of FiscalYearEndMonth in DisclosureYear, e.g. 30 June 2024
                 ' for month 6 and Year 2024. Accounts starting on that day are kept and later ones
                 ' skipped.
-                If Date.Compare(account.StartDate, New DateTime(Year, FiscalYearStartMonth, Date.DaysInMonth(Year, FiscalYearStartMonth))) > 0 Then Continue For
+                If Date.Compare(account.StartDate, New DateTime(DisclosureYear, FiscalYearEndMonth, Date.DaysInMonth(DisclosureYear, FiscalYearEndMonth))) > 0 Then Continue For
 
                 Dim paidAmount As Decimal = 0
                 Dim accruedAmount As Decimal = 0
@@ -61,56 +61,56 @@ Partial Module ScheduleModule
 
                         If account.IsSequenceBreak(i) Then
                             ' Amounts keep accumulating across sequence breaks in other months
-                            ' until one falls in FiscalYearStartMonth or on the last entry.
-                            If entry.Date.Month = FiscalYearStartMonth Or i = account.Schedule.Count - 1 Then
+                            ' until one falls in FiscalYearEndMonth or on the last entry.
+                            If entry.Date.Month = FiscalYearEndMonth Or i = account.Schedule.Count - 1 Then
                                 'here we know that we're at the last entry for the month
 
                                 If account.LeaseType = AccountCategory.Finance Then
                                     'here we add the amount allocated but only for finance
 
-                                    Select Case GetFiscalYear(entry.Date, FiscalYearStartMonth)
-                                        Case Year + 1
+                                    Select Case GetFiscalYear(entry.Date, FiscalYearEndMonth)
+                                        Case DisclosureYear + 1
                                             stats.FinancePayments(0) += paidAmount
-                                        Case Year + 2
+                                        Case DisclosureYear + 2
                                             stats.FinancePayments(1) += paidAmount
-                                        Case Year + 3
+                                        Case DisclosureYear + 3
                                             stats.FinancePayments(2) += paidAmount
-                                        Case Year + 4
+                                        Case DisclosureYear + 4
                                             stats.FinancePayments(3) += paidAmount
-                                        Case Year + 5
+                                        Case DisclosureYear + 5
                                             stats.FinancePayments(4) += paidAmount
                                         ' Index 5 collects every fiscal year past Year+5 in one
                                         ' slot, unlike the second pass, which opens a slot per
                                         ' five years.
-                                        Case Is > Year + 5
+                                        Case Is > DisclosureYear + 5
                                             stats.FinancePayments(5) += paidAmount
                                     End Select
 
                                     ' Accrued amounts go into FinanceInterest for every fiscal year from
                                     ' Year+1 on, with no split by year.
-                                    If Not GetFiscalYear(entry.Date, FiscalYearStartMonth) < Year + 1 Then
+                                    If Not GetFiscalYear(entry.Date, FiscalYearEndMonth) < DisclosureYear + 1 Then
                                         stats.FinanceInterest += accruedAmount
                                     End If
 
                                 Else
 
                                     ' Any schedule other than Finance lands here.
-                                    Select Case GetFiscalYear(entry.Date, FiscalYearStartMonth)
-                                        Case Year + 1
+                                    Select Case GetFiscalYear(entry.Date, FiscalYearEndMonth)
+                                        Case DisclosureYear + 1
                                             stats.OperatingPayments(0) += paidAmount
-                                        Case Year + 2
+                                        Case DisclosureYear + 2
                                             stats.OperatingPayments(1) += paidAmount
-                                        Case Year + 3
+                                        Case DisclosureYear + 3
                                             stats.OperatingPayments(2) += paidAmount
-                                        Case Year + 4
+                                        Case DisclosureYear + 4
                                             stats.OperatingPayments(3) += paidAmount
-                                        Case Year + 5
+                                        Case DisclosureYear + 5
                                             stats.OperatingPayments(4) += paidAmount
-                                        Case Is > Year + 5
+                                        Case Is > DisclosureYear + 5
                                             stats.OperatingPayments(5) += paidAmount
                                     End Select
 
-                                    If Not GetFiscalYear(entry.Date, FiscalYearStartMonth) < Year + 1 Then
+                                    If Not GetFiscalYear(entry.Date, FiscalYearEndMonth) < DisclosureYear + 1 Then
                                         stats.OperatingInterest += accruedAmount
                                     End If
                                 End If
@@ -126,7 +126,7 @@ Partial Module ScheduleModule
                         'here we build the expense side of the cashflow, and pull out the money we need
                         If entry.IsWeekend Then
                             'here we only want to add the expected to Current.Projections
-                            If Not GetFiscalYear(entry.Date, FiscalYearStartMonth) < Year + 1 Then
+                            If Not GetFiscalYear(entry.Date, FiscalYearEndMonth) < DisclosureYear + 1 Then
                                 ' Only Finance and Operating are totalled, so other schedules add
                                 ' nothing to Minimum, Maximum or Variance.
                                 Select Case account.LeaseType 'observe which section we're adding to for the total
@@ -169,9 +169,9 @@ Partial Module ScheduleModule
 
             ' The four by-year lists start with five slots for Year+1 to Year+5,
             ' and this pass appends one slot per further five-year window.
-            For Each account In Accounts
+            For Each account In Leases
 
-                If Date.Compare(account.StartDate, New DateTime(Year, FiscalYearStartMonth, Date.DaysInMonth(Year, FiscalYearStartMonth))) > 0 Then Continue For
+                If Date.Compare(account.StartDate, New DateTime(DisclosureYear, FiscalYearEndMonth, Date.DaysInMonth(DisclosureYear, FiscalYearEndMonth))) > 0 Then Continue For
 
                 'For the latest date, build the full amortization schedule, and also the cash interest paid
                 Dim paidAmount As Decimal = 0
@@ -179,7 +179,7 @@ Partial Module ScheduleModule
                 Dim accumulatedInterest As Decimal = 0
 
                 'build amortisation amounts here
-                Dim bucketYear As Integer = Year + 1
+                Dim bucketYear As Integer = DisclosureYear + 1
                 ' bucketYear and bucketOffset belong to one account and only move forward, so this
                 ' pass needs the account's entries in ascending date order. An earlier fiscal year
                 ' met after a later one would land in the later five-year slot.
@@ -209,13 +209,13 @@ Partial Module ScheduleModule
                     Else
                         ' Zero or negative amounts never reduce accumulatedInterest, and only
                         ' those dated after the cutoff day reach Range.
-                        If entry.Date > New DateTime(Year, FiscalYearStartMonth, Date.DaysInMonth(Year, FiscalYearStartMonth)) Then 'if paid is negative (interest income?), and the payment date is after the date we're looking at, then show the extra  (negative) interest as cash generated in this month
+                        If entry.Date > New DateTime(DisclosureYear, FiscalYearEndMonth, Date.DaysInMonth(DisclosureYear, FiscalYearEndMonth)) Then 'if paid is negative (interest income?), and the payment date is after the date we're looking at, then show the extra  (negative) interest as cash generated in this month
                             stats.Range += entry.Amount
                         End If
                     End If
 
                     'here we check we're doing the last date of the month, and if we are allocate unpaid interest based as cash
-                    If entry.Date = New DateTime(Year, FiscalYearStartMonth, Date.DaysInMonth(Year, FiscalYearStartMonth)) Then
+                    If entry.Date = New DateTime(DisclosureYear, FiscalYearEndMonth, Date.DaysInMonth(DisclosureYear, FiscalYearEndMonth)) Then
                         ' Only an entry dated exactly the cutoff day at midnight gets here, so
                         ' UnpaidInterest sums, over accounts, the interest still unpaid at the cutoff.
                         If account.IsSequenceBreak(i) Then
@@ -230,41 +230,41 @@ Partial Module ScheduleModule
 
                     'here we check we're doing the last date of the month, and if we are show opening captialised interest not paid
                     If account.IsSequenceBreak(i) Then 'we only show accumulated interest when 
-                        If entry.Date.Month = FiscalYearStartMonth Or i = account.Schedule.Count - 1 Then 'we rolls in a new year, we reset the accumulated
+                        If entry.Date.Month = FiscalYearEndMonth Or i = account.Schedule.Count - 1 Then 'we rolls in a new year, we reset the accumulated
                             Select Case account.LeaseType
                                 Case AccountCategory.Finance
 
-                                    Select Case GetFiscalYear(entry.Date, FiscalYearStartMonth)
-                                        Case Year + 1
+                                    Select Case GetFiscalYear(entry.Date, FiscalYearEndMonth)
+                                        Case DisclosureYear + 1
                                             stats.FinancePrincipalByYear(0) += paidAmount - settledInterest
                                             stats.FinanceInterestByYear(0) += settledInterest
 
-                                        Case Year + 2
+                                        Case DisclosureYear + 2
                                             stats.FinancePrincipalByYear(1) += paidAmount - settledInterest
                                             stats.FinanceInterestByYear(1) += settledInterest
 
-                                        Case Year + 3
+                                        Case DisclosureYear + 3
                                             stats.FinancePrincipalByYear(2) += paidAmount - settledInterest
                                             stats.FinanceInterestByYear(2) += settledInterest
 
-                                        Case Year + 4
+                                        Case DisclosureYear + 4
                                             stats.FinancePrincipalByYear(3) += paidAmount - settledInterest
                                             stats.FinanceInterestByYear(3) += settledInterest
 
-                                        Case Year + 5
+                                        Case DisclosureYear + 5
                                             stats.FinancePrincipalByYear(4) += paidAmount - settledInterest
                                             stats.FinanceInterestByYear(4) += settledInterest
 
-                                        Case Is > Year + 5
+                                        Case Is > DisclosureYear + 5
 
-                                            If Not GetFiscalYear(entry.Date, FiscalYearStartMonth) < bucketYear + 5 Then
+                                            If Not GetFiscalYear(entry.Date, FiscalYearEndMonth) < bucketYear + 5 Then
 
                                                 ' Each pass moves the window on five fiscal years.
                                                 ' Index 5 then holds Year+6 to Year+10 and index 6
                                                 ' holds Year+11 to Year+15. For example, with Year
                                                 ' 2024, fiscal year 2035 steps bucketYear from 2025
                                                 ' to 2030 to 2035 and lands at index 6.
-                                                Do Until GetFiscalYear(entry.Date, FiscalYearStartMonth) < bucketYear + 5
+                                                Do Until GetFiscalYear(entry.Date, FiscalYearEndMonth) < bucketYear + 5
                                                     bucketYear += 5
                                                     bucketOffset += 1
 
@@ -285,41 +285,41 @@ Partial Module ScheduleModule
                                                 ' LastFiscalYear ends up as the latest fiscal year past
                                                 ' Year+5 across all accounts, or 0 if none, not a
                                                 ' number of items.
-                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearStartMonth))
+                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearEndMonth))
                                             Else 'here we end up with any periods proceeding the next 5 periods following the budget+5
                                                 ' Reached when the fiscal year is still inside the
                                                 ' five-year window already opened for this account,
                                                 ' so the current slot is reused.
                                                 stats.FinancePrincipalByYear(4 + bucketOffset) += paidAmount - settledInterest
                                                 stats.FinanceInterestByYear(4 + bucketOffset) += settledInterest
-                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearStartMonth))
+                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearEndMonth))
                                             End If
 
                                     End Select
 
                                 Case AccountCategory.Operating
 
-                                    Select Case GetFiscalYear(entry.Date, FiscalYearStartMonth)
-                                        Case Year + 1
+                                    Select Case GetFiscalYear(entry.Date, FiscalYearEndMonth)
+                                        Case DisclosureYear + 1
                                             stats.OperatingPrincipalByYear(0) += paidAmount - settledInterest
                                             stats.OperatingInterestByYear(0) += settledInterest
-                                        Case Year + 2
+                                        Case DisclosureYear + 2
                                             stats.OperatingPrincipalByYear(1) += paidAmount - settledInterest
                                             stats.OperatingInterestByYear(1) += settledInterest
-                                        Case Year + 3
+                                        Case DisclosureYear + 3
                                             stats.OperatingPrincipalByYear(2) += paidAmount - settledInterest
                                             stats.OperatingInterestByYear(2) += settledInterest
-                                        Case Year + 4
+                                        Case DisclosureYear + 4
                                             stats.OperatingPrincipalByYear(3) += paidAmount - settledInterest
                                             stats.OperatingInterestByYear(3) += settledInterest
-                                        Case Year + 5
+                                        Case DisclosureYear + 5
                                             stats.OperatingPrincipalByYear(4) += paidAmount - settledInterest
                                             stats.OperatingInterestByYear(4) += settledInterest
-                                        Case Is > Year + 5
+                                        Case Is > DisclosureYear + 5
 
-                                            If Not GetFiscalYear(entry.Date, FiscalYearStartMonth) < bucketYear + 5 Then
+                                            If Not GetFiscalYear(entry.Date, FiscalYearEndMonth) < bucketYear + 5 Then
 
-                                                Do Until GetFiscalYear(entry.Date, FiscalYearStartMonth) < bucketYear + 5
+                                                Do Until GetFiscalYear(entry.Date, FiscalYearEndMonth) < bucketYear + 5
                                                     bucketYear += 5
                                                     bucketOffset += 1
 
@@ -332,11 +332,11 @@ Partial Module ScheduleModule
                                                 stats.OperatingPrincipalByYear(4 + bucketOffset) += paidAmount - settledInterest
                                                 stats.OperatingInterestByYear(4 + bucketOffset) += settledInterest
 
-                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearStartMonth))
+                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearEndMonth))
                                             Else 'here we end up with any periods proceeding the next 5 periods following the budget+5
                                                 stats.OperatingPrincipalByYear(4 + bucketOffset) += paidAmount - settledInterest
                                                 stats.OperatingInterestByYear(4 + bucketOffset) += settledInterest
-                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearStartMonth))
+                                                stats.LastFiscalYear = Math.Max(stats.LastFiscalYear, GetFiscalYear(entry.Date, FiscalYearEndMonth))
 
                                             End If
 

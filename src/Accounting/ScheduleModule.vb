@@ -25,17 +25,17 @@ Partial Module ScheduleModule
     Friend PendingPages As New List(Of ExportBatch)
 
     Partial Friend Structure ExportBatch
-        Friend Rate As Single
+        Friend FileVersion As Single
         Friend Name As String
-        Friend Accounts As List(Of LedgerAccount)
-        Friend Year As Int32
-        Friend FiscalYearStartMonth As Int32
-        Friend StartRule As AdjustmentRule
-        Friend EndRule As AdjustmentRule
-        Friend Frequency As Frequency2
-        Friend SelectedEntryIndex As Int32
-        Friend Section As LedgerAccount
-        Friend IsDirty As Boolean
+        Friend Leases As List(Of LedgerAccount)
+        Friend DisclosureYear As Int32
+        Friend FiscalYearEndMonth As Int32
+        Friend ConsolidatedLevel As AdjustmentRule
+        Friend LeaseLevel As AdjustmentRule
+        Friend AccountingStandard As Frequency2
+        Friend SelectedLeaseIndex As Int32
+        Friend Consolidated As LedgerAccount
+        Friend IsFileOpen As Boolean
         Friend BaseName As String
         Friend FolderPath As String
         Friend FilePath As String
@@ -44,15 +44,15 @@ Partial Module ScheduleModule
 
         ''' <summary>
         ''' The selection is moved to the last account only when it now points past the end. When
-        ''' the list becomes empty, SelectedEntryIndex is left as it was.
+        ''' the list becomes empty, SelectedLeaseIndex is left as it was.
         ''' </summary>
         Friend Sub RemoveEntryAt(ByVal index As Int32)
-            Accounts.RemoveAt(index)
-            If Accounts.Count > 0 Then
-                If SelectedEntryIndex <= Accounts.Count - 1 Then
+            Leases.RemoveAt(index)
+            If Leases.Count > 0 Then
+                If SelectedLeaseIndex <= Leases.Count - 1 Then
                 Else
                     SetCurrentEntryIndex(
-                        Accounts.Count - 1 _
+                        Leases.Count - 1 _
                         )
                 End If
             End If
@@ -95,12 +95,12 @@ Partial Module ScheduleModule
 
             Dim found As Boolean
 
-            ' A full pass over Accounts is repeated until it finds no match. A code raised partway
+            ' A full pass over Leases is repeated until it finds no match. A code raised partway
             ' through a pass may equal one already passed, so one pass is not enough.
             Do
                 found = False
 
-                For Each existing As LedgerAccount In Accounts
+                For Each existing As LedgerAccount In Leases
                     If (existing.LeaseName = code) Then
                         found = True
                         number += 1
@@ -117,12 +117,12 @@ Partial Module ScheduleModule
             Loop Until found = False
 
             account.LeaseName = code
-            Accounts.Add(account)
+            Leases.Add(account)
 
             ' SetCurrentEntryIndex writes to Pages(CurrentIndex), so the selection lands on the
             ' current page.
             SetCurrentEntryIndex(
-                Accounts.Count - 1)
+                Leases.Count - 1)
         End Sub
     End Structure
 
@@ -167,15 +167,15 @@ Partial Module ScheduleModule
         End If
 
         Dim newPage As New ExportBatch
-        newPage.Rate = DateRangeHelper.ZoomFactor
-        newPage.Year = Today.Year
+        newPage.FileVersion = DateRangeHelper.ZoomFactor
+        newPage.DisclosureYear = Today.Year
         ' GetFiscalYear puts months up to and including this value in the date's own year. With
         ' 12, every date maps to its calendar year.
-        newPage.FiscalYearStartMonth = 12
-        newPage.Frequency = Frequency2.Off
-        newPage.Accounts = New List(Of LedgerAccount)
-        newPage.Section = New LedgerAccount
-        newPage.Section.Schedule = New List(Of DailyEntry)
+        newPage.FiscalYearEndMonth = 12
+        newPage.AccountingStandard = Frequency2.Off
+        newPage.Leases = New List(Of LedgerAccount)
+        newPage.Consolidated = New LedgerAccount
+        newPage.Consolidated.Schedule = New List(Of DailyEntry)
         newPage.Name = pageName
         newPage.BaseName = pageName
         newPage.FilePath =
@@ -194,17 +194,17 @@ Partial Module ScheduleModule
         ' accounts, nothing changes.
         If (index >= 0 And
             index <=
-            Pages(CurrentIndex).Accounts.Count - 1) Then
+            Pages(CurrentIndex).Leases.Count - 1) Then
             Dim page As ExportBatch
 
             page = Pages(CurrentIndex)
-            page.SelectedEntryIndex = index
+            page.SelectedLeaseIndex = index
             Pages(CurrentIndex) = page
         End If
     End Sub
 
     Friend Function GetCurrentEntryIndex() As Int32
-        Return Pages(CurrentIndex).SelectedEntryIndex
+        Return Pages(CurrentIndex).SelectedLeaseIndex
     End Function
 
     ''' <summary>
@@ -407,12 +407,12 @@ Partial Module ScheduleModule
     End Function
 
     ''' <summary>
-    ''' Months after fiscalYearStartMonth belong to the next fiscal year. With 6, a July date in
+    ''' Months after fiscalYearEndMonth belong to the next fiscal year. With 6, a July date in
     ''' year Y gives Y+1 and a June date gives Y.
     ''' </summary>
     Friend Function GetFiscalYear(ByVal value As Date,
-                                  ByVal fiscalYearStartMonth As Int32) As Int32
-        If value.Month <= fiscalYearStartMonth Then
+                                  ByVal fiscalYearEndMonth As Int32) As Int32
+        If value.Month <= fiscalYearEndMonth Then
             Return value.Year
         Else
             Return value.Year + 1

@@ -13,8 +13,8 @@ Partial Public Class MainForm
     Friend Sub PopulateDisclosures()
         If ScheduleModule.Pages.Count = 0 Then Exit Sub
         Dim page As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        Dim year As Integer = page.Year
-        Dim month As Integer = page.FiscalYearStartMonth
+        Dim year As Integer = page.DisclosureYear
+        Dim month As Integer = page.FiscalYearEndMonth
         Dim row As Integer = 1
 
         If DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen Then

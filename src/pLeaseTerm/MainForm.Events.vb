@@ -23,25 +23,25 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub rbtCombinedReportOptions_CheckedChanged(sender As Object, e As EventArgs) Handles rbtCombinedDetail.CheckedChanged, rbtCombinedAnnually.CheckedChanged, rbtCombinedMonthly.CheckedChanged
-        ' SuppressEvents lets code set the radio buttons without rewriting StartRule.
+        ' SuppressEvents lets code set the radio buttons without rewriting ConsolidatedLevel.
         If SuppressEvents Then
         Else
             ' This skips the change when no page is open or the current page has no leases. The
             ' picture is still refreshed below.
-            If (ScheduleModule.Pages.Count > 0 AndAlso ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts.Count > 0) Then
+            If (ScheduleModule.Pages.Count > 0 AndAlso ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Count > 0) Then
                 If (rbtCombinedDetail.Checked) Then
                     ' The batch is read out, changed and written back into Pages, so the change is
                     ' stored even if ExportBatch is a structure.
                     Dim detailBatch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-                    detailBatch.StartRule = ScheduleModule.AdjustmentRule.None
+                    detailBatch.ConsolidatedLevel = ScheduleModule.AdjustmentRule.None
                     ScheduleModule.Pages(ScheduleModule.CurrentIndex) = detailBatch
                 ElseIf (rbtCombinedMonthly.Checked) Then
                     Dim monthlyBatch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-                    monthlyBatch.StartRule = ScheduleModule.AdjustmentRule.Monthly
+                    monthlyBatch.ConsolidatedLevel = ScheduleModule.AdjustmentRule.Monthly
                     ScheduleModule.Pages(ScheduleModule.CurrentIndex) = monthlyBatch
                 Else
                     Dim yearlyBatch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-                    yearlyBatch.StartRule = ScheduleModule.AdjustmentRule.Yearly
+                    yearlyBatch.ConsolidatedLevel = ScheduleModule.AdjustmentRule.Yearly
                     ScheduleModule.Pages(ScheduleModule.CurrentIndex) = yearlyBatch
                 End If
             End If
@@ -114,7 +114,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub btnEdit_Click(sender As Object, e As EventArgs) Handles btnEdit.Click
-        ' Each row's Tag holds its lease's index in Accounts. Only the first selected row is
+        ' Each row's Tag holds its lease's index in Leases. Only the first selected row is
         ' edited.
         EditLease(CInt(grdLeases.Rows(grdLeases.SelectedRows(0).Index).Tag), False)
     End Sub
@@ -130,7 +130,7 @@ Partial Public Class MainForm
         ScheduleModule.SetCurrentEntryIndex(leaseTag)
 
         ' The dialog gets a clone, taken before it opens, of the current lease.
-        My.Forms.frmEditLease._lease = ScheduleModule.CloneEntry(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()))
+        My.Forms.frmEditLease._lease = ScheduleModule.CloneEntry(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()))
 
         ShadeForm(True)
         If (My.Forms.frmEditLease.ShowDialog() = DialogResult.Cancel) Then
@@ -141,7 +141,7 @@ Partial Public Class MainForm
                 RefreshLayout()
             Else
                 ' Cancel on an existing lease writes the dialog's _lease back over the entry.
-                ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = My.Forms.frmEditLease._lease
+                ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = My.Forms.frmEditLease._lease
                 RefreshLayout()
             End If
         Else
@@ -206,7 +206,7 @@ Partial Public Class MainForm
         Dim selectedLease As Integer
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).AddEntry()
         ' AddEntry appends, so the new lease is the last index.
-        selectedLease = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts.Count - 1
+        selectedLease = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Count - 1
         ' Passing True means Cancel in the dialog removes the empty new lease.
         EditLease(selectedLease, True)
     End Sub
@@ -315,13 +315,13 @@ Partial Public Class MainForm
         End If
         ' This lists the code of every selected lease in the confirmation text.
         For currentIndex As Integer = grdLeases.SelectedRows.Count - 1 To 0 Step -1
-            textMsg += StringTable.ReadString(8043) + ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)).LeaseName + StringTable.ReadString(12962)
+            textMsg += StringTable.ReadString(8043) + ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)).LeaseName + StringTable.ReadString(12962)
         Next
         If MsgBox(textMsg, vbYesNo) = vbYes Then
             ' Indexes are walked from highest to lowest, so each removal does not shift the lower
             ' indexes still to be matched. The grid is not refreshed until all removals are done,
             ' so the row Tags still hold the old indexes.
-            For leaseIndex As Integer = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts.Count - 1 To 0 Step -1
+            For leaseIndex As Integer = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Count - 1 To 0 Step -1
                 Dim numRows As Integer = grdLeases.Rows.Count - 1
                 For currentIndex As Integer = 0 To numRows
                     If (grdLeases.Rows(currentIndex).Tag = leaseIndex) Then
@@ -339,12 +339,12 @@ Partial Public Class MainForm
 
     Private Sub btnCopy_Click(sender As Object, e As EventArgs) Handles btnCopy.Click
         For currentIndex As Integer = grdLeases.SelectedRows.Count - 1 To 0 Step -1
-            Dim copiedLease As ScheduleModule.LedgerAccount = ScheduleModule.CloneEntry(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)))
+            Dim copiedLease As ScheduleModule.LedgerAccount = ScheduleModule.CloneEntry(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)))
             ' The copy gets a prefix on its LeaseName so it can be told apart from its source.
             copiedLease.LeaseName = StringTable.ReadString(12967) + copiedLease.LeaseName
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts.Add(copiedLease)
+            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Add(copiedLease)
             ' Each copy is appended, so its index is the last one.
-            SelectLease(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts.Count - 1, False)
+            SelectLease(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Count - 1, False)
         Next
         ScheduleModule.MarkCurrentModified()
         RefreshLayout()

@@ -68,19 +68,19 @@ Partial Public Class MainForm
             txtPortfolioName.Text = lease.Name
             Me.Text = StringTable.ReadString(9502) & lease.FilePath & StringTable.ReadString(9537) & Me.ProductVersion & StringTable.ReadString(9594) & DateRangeHelper.Caption & StringTable.ReadString(9617)
 
-            ' FiscalYearStartMonth runs 1 to 12 and maps to combo indexes 0 to 11. A value outside
+            ' FiscalYearEndMonth runs 1 to 12 and maps to combo indexes 0 to 11. A value outside
             ' that range throws.
-            cmbFYEMonth.SelectedIndex = lease.FiscalYearStartMonth - 1
+            cmbFYEMonth.SelectedIndex = lease.FiscalYearEndMonth - 1
 
-            ' Frequency values other than Off and On leave the previous selection in place.
-            Select Case lease.Frequency
+            ' AccountingStandard values other than Off and On leave the previous selection in place.
+            Select Case lease.AccountingStandard
                 Case ScheduleModule.Frequency2.Off
                     cmbAccountingStandard.SelectedIndex = 0
                 Case ScheduleModule.Frequency2.On
                     cmbAccountingStandard.SelectedIndex = 1
             End Select
 
-            If ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Accounts.Count = 0 Then
+            If ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Leases.Count = 0 Then
                 'there are no leases loaded
                 btnListOfLeases.Enabled = True
                 btnConsolidated.Enabled = False
@@ -100,7 +100,7 @@ Partial Public Class MainForm
                 Dim maxDate As Date = Date.MinValue
 
                 'get min start and max end date in the leases loaded into the portfolio
-                For Each lse As ScheduleModule.LedgerAccount In ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Accounts
+                For Each lse As ScheduleModule.LedgerAccount In ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Leases
                     If lse.StartDate < minDate Then
                         minDate = lse.StartDate
                     End If
@@ -122,10 +122,10 @@ Partial Public Class MainForm
 
                 Dim startYear As Date = minDate
 
-                Dim firstDay As Integer = ScheduleModule.GetFiscalYear(startYear, ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).FiscalYearStartMonth)
-                Dim lastDay As Integer = ScheduleModule.GetFiscalYear(maxDate, ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).FiscalYearStartMonth)
+                Dim firstDay As Integer = ScheduleModule.GetFiscalYear(startYear, ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).FiscalYearEndMonth)
+                Dim lastDay As Integer = ScheduleModule.GetFiscalYear(maxDate, ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).FiscalYearEndMonth)
 
-                Dim activeYear As Integer = lease.Year
+                Dim activeYear As Integer = lease.DisclosureYear
 
                 cmbDisclosureYear.Items.Clear()
                 ' There is one item per fiscal year from the earliest to the latest date. For
@@ -148,7 +148,7 @@ Partial Public Class MainForm
                     End If
                 End If
 
-                Select Case ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).StartRule
+                Select Case ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).ConsolidatedLevel
                     Case ScheduleModule.AdjustmentRule.None
                         rbtCombinedDetail.Checked = True
                     Case ScheduleModule.AdjustmentRule.Monthly
@@ -167,7 +167,7 @@ Partial Public Class MainForm
     Friend Sub RefreshLeaseGrid()
         'update the grid with the lease information.
         Dim selrows As New List(Of Integer)
-        If ScheduleModule.Pages.Count = 0 OrElse ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Accounts.Count = 0 Then
+        If ScheduleModule.Pages.Count = 0 OrElse ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Leases.Count = 0 Then
             grdLeases.Rows.Clear()
             Exit Sub
         Else
@@ -178,8 +178,8 @@ Partial Public Class MainForm
                 If grdLeases.Rows.Item(i).Selected = True Then selrows.Add(grdLeases.Rows.Item(i).Tag)
             Next
             grdLeases.Rows.Clear()
-            For i = 0 To ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Accounts.Count - 1
-                Dim l As ScheduleModule.LedgerAccount = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Accounts.Item(i)
+            For i = 0 To ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Leases.Count - 1
+                Dim l As ScheduleModule.LedgerAccount = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Leases.Item(i)
                 Dim ld As DateRangeHelper.PeriodResult = DateRangeHelper.DescribePeriod(l.StartDate, l.EndDate)
                 Dim periodMonth As String = ld.Description
                 Dim element As String = ""
@@ -190,7 +190,7 @@ Partial Public Class MainForm
 
                 Dim index As Integer = grdLeases.Rows.Add(New String() {l.LeaseName, l.AssetClass, l.LeaseType.ToString, l.DiscountRate.ToString(StringTable.ReadString(9622)), l.StartDate, l.EndDate, periodMonth, element, StringTable.ReadString(9641)})
                 ' Row i is tagged with account index i before any sort, so the Tag maps a row back
-                ' to Accounts after sorting.
+                ' to Leases after sorting.
                 grdLeases.Rows.Item(grdLeases.Rows.Count - 1).Tag = i
                 If selrows.Contains(i) Then
                     grdLeases.CurrentCell = grdLeases(0, i)
@@ -324,13 +324,13 @@ Partial Public Class MainForm
 
         Dim leasePortfolio As ScheduleModule.ExportBatch = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex)
 
-        ' Only a portfolio with IsDirty True and a writable FileHandle is saved straight to
+        ' Only a portfolio with IsFileOpen True and a writable FileHandle is saved straight to
         ' FilePath. A read-only handle turns the save into Save As.
-        If leasePortfolio.IsDirty AndAlso Not leasePortfolio.FileHandle.CanWrite Then
+        If leasePortfolio.IsFileOpen AndAlso Not leasePortfolio.FileHandle.CanWrite Then
             SaveAs = True  'the file is locked so always force a save as here
         End If
-        ' The dialog is shown whenever Save As was asked for or IsDirty is False.
-        If SaveAs Or Not leasePortfolio.IsDirty Then
+        ' The dialog is shown whenever Save As was asked for or IsFileOpen is False.
+        If SaveAs Or Not leasePortfolio.IsFileOpen Then
 
             frmFileSave.Filter = StringTable.ReadString(9731)
             frmFileSave.FileName = leasePortfolio.BaseName
@@ -339,11 +339,11 @@ Partial Public Class MainForm
             Dim DlgResult As DialogResult = frmFileSave.ShowDialog()
 
             If DlgResult = DialogResult.OK Then
-                ' Saving under a different path releases the old FileHandle and clears IsDirty.
+                ' Saving under a different path releases the old FileHandle and clears IsFileOpen.
                 If frmFileSave.FileName <> leasePortfolio.FilePath Then
                     'the file has been renamed, so we need to close the old one
-                    If leasePortfolio.IsDirty Then leasePortfolio.FileHandle.Close()
-                    leasePortfolio.IsDirty = False
+                    If leasePortfolio.IsFileOpen Then leasePortfolio.FileHandle.Close()
+                    leasePortfolio.IsFileOpen = False
                 End If
 
                 ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = leasePortfolio
@@ -393,9 +393,9 @@ Partial Public Class MainForm
             Dim Result As DialogResult = MsgBox(s & leasePortfolio2.BaseName & StringTable.ReadString(9827), MsgBoxStyle.YesNoCancel, StringTable.ReadString(4315))
             If Result = DialogResult.Yes Then
                 Dim leasePortfolio3 As ScheduleModule.ExportBatch = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex)
-                ' SaveAs is passed as Not IsDirty, so a portfolio without IsDirty is always saved
+                ' SaveAs is passed as Not IsFileOpen, so a portfolio without IsFileOpen is always saved
                 ' through the dialog.
-                Result = SavePortfolio(Not leasePortfolio3.IsDirty)
+                Result = SavePortfolio(Not leasePortfolio3.IsFileOpen)
                 If Result = DialogResult.Cancel Then okayToClose = False
             ElseIf Result = DialogResult.Cancel Then
                 okayToClose = False
@@ -403,7 +403,7 @@ Partial Public Class MainForm
         End If
 
         If okayToClose Then
-            If ScheduleModule.Pages(ScheduleModule.CurrentIndex).IsDirty Then
+            If ScheduleModule.Pages(ScheduleModule.CurrentIndex).IsFileOpen Then
                 Dim leasePortfolio2 As ScheduleModule.ExportBatch = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex)
                 leasePortfolio2.FileHandle.Dispose()
 
@@ -438,9 +438,9 @@ Partial Public Class MainForm
 
         If ScheduleModule.Pages.Count = 1 Then
             Dim l = ScheduleModule.Pages.Item(0)
-            ' Only a portfolio with IsModified and IsDirty both False is closed, so ClosePortfolio
+            ' Only a portfolio with IsModified and IsFileOpen both False is closed, so ClosePortfolio
             ' shows no save prompt. True means it was closed.
-            If Not l.IsModified AndAlso Not l.IsDirty Then
+            If Not l.IsModified AndAlso Not l.IsFileOpen Then
                 ClosePortfolio()
                 response = True
             End If

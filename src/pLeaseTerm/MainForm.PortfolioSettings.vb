@@ -48,9 +48,9 @@ Partial Public Class MainForm
         Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         With batch
             ' SelectedIndex is zero-based and months run 1 to 12, e.g. index 5 is stored as 6.
-            If .FiscalYearStartMonth = cmbFYEMonth.SelectedIndex + 1 Then
+            If .FiscalYearEndMonth = cmbFYEMonth.SelectedIndex + 1 Then
             Else
-                .FiscalYearStartMonth = cmbFYEMonth.SelectedIndex + 1
+                .FiscalYearEndMonth = cmbFYEMonth.SelectedIndex + 1
                 ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = batch
                 ScheduleModule.MarkCurrentModified()
                 SelectLease(-1, True)
@@ -77,8 +77,8 @@ Partial Public Class MainForm
 
         Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         With batch
-            If .Year <> cmbDisclosureYear.SelectedItem Then
-                .Year = cmbDisclosureYear.SelectedItem
+            If .DisclosureYear <> cmbDisclosureYear.SelectedItem Then
+                .DisclosureYear = cmbDisclosureYear.SelectedItem
                 ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = batch
                 ScheduleModule.MarkCurrentModified()
                 RefreshLayout()
@@ -105,17 +105,17 @@ Partial Public Class MainForm
         Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
         With batch
             If cmbAccountingStandard.Text = StringTable.ReadString(636) Then
-                If .Frequency = ScheduleModule.Frequency2.On Then
-                    .Frequency = ScheduleModule.Frequency2.Off
+                If .AccountingStandard = ScheduleModule.Frequency2.On Then
+                    .AccountingStandard = ScheduleModule.Frequency2.Off
                     ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
                     ScheduleModule.MarkCurrentModified()
                     SelectLease(-1, True)
                 End If
             ElseIf cmbAccountingStandard.Text = StringTable.ReadString(647) Then
                 Dim blnProceed As Boolean = False
-                If .Frequency = ScheduleModule.Frequency2.Off Then
+                If .AccountingStandard = ScheduleModule.Frequency2.Off Then
                     Dim iCountOperatingLeases As Integer = 0
-                    For Each leaseitem In .Accounts
+                    For Each leaseitem In .Leases
                         If leaseitem.LeaseType = ScheduleModule.AccountCategory.Operating Then
                             iCountOperatingLeases = iCountOperatingLeases + 1
                         End If
@@ -132,17 +132,17 @@ Partial Public Class MainForm
                     End If
 
                     If blnProceed = True Then
-                        .Frequency = ScheduleModule.Frequency2.On
+                        .AccountingStandard = ScheduleModule.Frequency2.On
                         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
                         ' Each account is read by index, changed and stored back at the same index
                         ' so the list holds the new LeaseType.
-                        For i As Integer = 0 To .Accounts.Count - 1
-                            Dim listleases As ScheduleModule.LedgerAccount = .Accounts.Item(i)
+                        For i As Integer = 0 To .Leases.Count - 1
+                            Dim listleases As ScheduleModule.LedgerAccount = .Leases.Item(i)
                             If listleases.LeaseType = ScheduleModule.AccountCategory.Operating Then
                                 ' Only Operating accounts become Finance; nothing in this handler
                                 ' turns them back when the other standard is chosen later.
                                 listleases.LeaseType = ScheduleModule.AccountCategory.Finance
-                                .Accounts.Item(i) = listleases
+                                .Leases.Item(i) = listleases
                             End If
                         Next
                         ScheduleModule.MarkCurrentModified()
@@ -198,8 +198,8 @@ Partial Public Class MainForm
             ' has no accounts.
             If ScheduleModule.Pages.Count > 0 Then
                 With ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-                    If .Accounts.Count > 0 Then
-                        DateRangeHelper.ExportSchedule(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Section)
+                    If .Leases.Count > 0 Then
+                        DateRangeHelper.ExportSchedule(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Consolidated)
                     End If
                 End With
             End If

@@ -10,12 +10,12 @@ Partial Public Class frmEditLease
     ''' </summary>
     Private Sub LoadLeaseDetails()
         Dim lease As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        Dim lease_item As ScheduleModule.LedgerAccount = lease.Accounts(lease.SelectedEntryIndex)
+        Dim lease_item As ScheduleModule.LedgerAccount = lease.Leases(lease.SelectedLeaseIndex)
 
         txtLeaseName.Text = lease_item.LeaseName
 
-        ' The lease type combo can only be edited while the page's frequency is Off.
-        Select Case lease.Frequency
+        ' The lease type combo can only be edited while the page's AccountingStandard is Off.
+        Select Case lease.AccountingStandard
             Case ScheduleModule.Frequency2.Off
                 cmbLeaseType.Enabled = True
             Case ScheduleModule.Frequency2.[On]
@@ -108,7 +108,7 @@ Partial Public Class frmEditLease
 
         ' This reads the same page as lease above.
         Dim temp As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        Select Case temp.EndRule
+        Select Case temp.LeaseLevel
             Case ScheduleModule.AdjustmentRule.None
                 rbtLeaseDetail.Checked = True
             Case ScheduleModule.AdjustmentRule.Monthly

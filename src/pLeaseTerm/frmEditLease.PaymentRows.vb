@@ -27,7 +27,7 @@ Partial Public Class frmEditLease
         Dim Result As Integer = MsgBox(StringTable.ReadString(6110), MsgBoxStyle.YesNo, StringTable.ReadString(6173))
         If Result = MsgBoxResult.Yes Then
             Dim LeaseItem As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-            Dim UnitItem As ScheduleModule.LedgerAccount = LeaseItem.Accounts(ScheduleModule.GetCurrentEntryIndex())
+            Dim UnitItem As ScheduleModule.LedgerAccount = LeaseItem.Leases(ScheduleModule.GetCurrentEntryIndex())
             ' Later entries shift down by one, so other rows' Tags no longer match their entries
             ' until the view is redrawn.
             UnitItem.Payments.RemoveAt(O)
@@ -151,7 +151,7 @@ Partial Public Class frmEditLease
             _amountTextBox.Text = CStr(_defaultValues(Tag).SelectedIndex)
         End If
 
-        Dim CurrentUnitChargeProperty As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments(Tag)
+        Dim CurrentUnitChargeProperty As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments(Tag)
         ' The model is written back and refreshed only when the count really changed, which avoids
         ' redrawing on every focus change.
         If CurrentUnitChargeProperty.Repeats <> CDbl(_amountTextBox.Text) Then
@@ -159,7 +159,7 @@ Partial Public Class frmEditLease
             CurrentUnitChargeProperty.Repeats = CInt(_amountTextBox.Text)
 
             Dim LeaseInfo As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-            Dim UnitInfo As ScheduleModule.LedgerAccount = LeaseInfo.Accounts(ScheduleModule.GetCurrentEntryIndex())
+            Dim UnitInfo As ScheduleModule.LedgerAccount = LeaseInfo.Leases(ScheduleModule.GetCurrentEntryIndex())
             UnitInfo.Payments(Tag) = CurrentUnitChargeProperty
 
             ScheduleModule.MarkCurrentModified()
@@ -190,13 +190,13 @@ Partial Public Class frmEditLease
         End Select
 
         Dim Lease As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        Dim UnitInfo As ScheduleModule.LedgerAccount = Lease.Accounts(ScheduleModule.GetCurrentEntryIndex())
+        Dim UnitInfo As ScheduleModule.LedgerAccount = Lease.Leases(ScheduleModule.GetCurrentEntryIndex())
         Dim ChargeInfo As ScheduleModule.EntryLine = UnitInfo.Payments(Tag)
         If ChargeInfo.Frequency = result Then
             'nothing has changed, return
         Else
             ChargeInfo.Frequency = result
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()).Payments(Tag) = ChargeInfo
+            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments(Tag) = ChargeInfo
             ScheduleModule.MarkCurrentModified()
             'update totals when property has changed
             RefreshView(True)

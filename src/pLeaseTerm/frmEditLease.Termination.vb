@@ -33,9 +33,9 @@ Partial Public Class frmEditLease
 
         ' The entry is changed and then stored back. If LedgerAccount is a structure, the local is
         ' a copy and the change would be lost without the store.
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
         account.TerminationDate = dtpTerminationDate.Value
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
+        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
         RefreshView(True)
 
     End Sub
@@ -97,7 +97,7 @@ Partial Public Class frmEditLease
             txtConsideration.Select()
         End If
 
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
 
         ' Double and String are compared by implicit conversion. An unchanged amount only redraws
         ' and does not mark the entry modified.
@@ -105,7 +105,7 @@ Partial Public Class frmEditLease
             RefreshView(False)
         Else
             account.Consideration = txtConsideration.Text
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Accounts(ScheduleModule.GetCurrentEntryIndex()) = account
+            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
             ScheduleModule.MarkCurrentModified()
             RefreshView(True)
         End If

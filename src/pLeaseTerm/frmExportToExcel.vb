@@ -59,7 +59,7 @@ Public Class frmExportToExcel
         My.Forms.frmExportStatus.Location = New Point(CInt(Me.Location.X + (Me.Width - My.Forms.frmExportStatus.Width) / 2), CInt(Me.Location.Y + (Me.Height - My.Forms.frmExportStatus.Height) / 2))
         ScheduleModule.Pages(ScheduleModule.CurrentIndex).MergeSections()
         Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        batch.Year = disclosureYear
+        batch.DisclosureYear = disclosureYear
         ' The changed batch is stored back into Pages so the current page holds the chosen year
         ' before export.
         ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
