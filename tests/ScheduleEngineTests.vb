@@ -18,7 +18,7 @@ Public Class ScheduleEngineTests
         Assert.Equal(3030D, lease.TotalPayments)
         Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#}, lease.Schedule.Select(Function(e) e.Date).ToArray())
         ' Interest: 2970.40 x 1% = 29.70, then 1990.10 x 1% = 19.90, then 10.00.
-        Assert.Equal({0D, 29.7D, 19.9D, 10D}, lease.Schedule.Select(Function(e) e.Debit).ToArray())
+        Assert.Equal({0D, 29.7D, 19.9D, 10D}, lease.Schedule.Select(Function(e) e.AccruedInterest).ToArray())
 
         Dim opening = lease.Schedule(0).Totals
         Assert.Equal(2970.4D, opening.RightOfUseAssetBalance)           ' right-of-use asset

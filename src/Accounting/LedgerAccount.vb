@@ -125,7 +125,7 @@ Partial Module ScheduleModule
 
                 ' Invalid entries are skipped without closing the run. The next valid entry is
                 ' compared with the last valid date, so a gap normally ends a daily run.
-                If mergedEntries(index).IsValid Then
+                If mergedEntries(index).IsPayment Then
                     entryDate = mergedEntries(index).Date
                     entryAmount = mergedEntries(index).Amount
 

@@ -393,8 +393,8 @@ Module ProjectFile
                         ' Monthly.
                         If reader.ReadBoolean Then account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly Else account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Monthly
                         account.LeaseType = CType(reader.ReadInt32, ScheduleModule.AccountCategory)
-                        ' Version 1 files lack these fields, so they get defaults: open, last
-                        ' posted equal to the end date, not frozen, and a report date of today.
+                        ' Version 1 files lack these fields, so they get defaults: a useful life equal
+                        ' to the lease term, not terminated, and a termination date of today.
                         account.UsefulLifeIsLeaseTerm = True
                         account.UsefulLifeEndDate = account.EndDate
                         account.IsTerminated = False

@@ -233,7 +233,7 @@ Partial Module ScheduleModule
             totalRow = rows(rows.Count - 1)
 
             ' The last row is the grand total and is left out of its own sum. Every other row's
-            ' Credit, Debit, Tax and Balance is added onto it.
+            ' four amounts are added onto it.
             For index As Integer = 0 To rows.Count - 2
 
 

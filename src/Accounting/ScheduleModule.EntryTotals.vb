@@ -1,19 +1,19 @@
 Namespace Accounting
 Partial Module ScheduleModule
     Friend Structure DailyEntry
-        Friend IsValid As Boolean
-        Friend IsClosed As Boolean
-        Friend IsHoliday As Boolean
-        Friend IsWeekend As Boolean
+        Friend IsPayment As Boolean
+        Friend IsPeriodEnd As Boolean
+        Friend IsAccrual As Boolean
+        Friend IsTermination As Boolean
         Friend [Date] As Date
         Friend Amount As Decimal
-        Friend Credit As Decimal
-        Friend Debit As Decimal
-        Friend Balance As Decimal
-        Friend Fee As Decimal
-        Friend Sequence As Integer
-        Friend IsPosted As Boolean
-        Friend IsReversed As Boolean
+        Friend PeriodInterest As Decimal
+        Friend AccruedInterest As Decimal
+        Friend UnpaidInterest As Decimal
+        Friend Amortization As Decimal
+        Friend DaysInPeriod As Integer
+        Friend IsMonthlyPeriod As Boolean
+        Friend IsAnnualPeriod As Boolean
         Friend Totals As PeriodTotals
 
         ''' <summary>

@@ -79,7 +79,7 @@ Namespace Accounting
 
                             ElseIf priorDate < .Schedule(j).Date Then
                                 Dim newEntry As New DailyEntry
-                                newEntry.IsClosed = True
+                                newEntry.IsPeriodEnd = True
                                 newEntry.Date = priorDate
                                 newEntry.Amount = 0
                                 .Schedule.Insert(j, newEntry)
@@ -115,9 +115,9 @@ Namespace Accounting
                         For j = 1 To .Schedule.Count - 1
                             Dim current As DailyEntry = .Schedule(j)
                             Dim previous As DailyEntry = .Schedule(j - 1)
-                            ' Sequence is the gap in days from the previous entry; for example, 15
+                            ' DaysInPeriod is the gap in days from the previous entry; for example, 15
                             ' Jan to 15 Feb gives 31.
-                            current.Sequence = current.Date.Subtract(previous.Date).Days
+                            current.DaysInPeriod = current.Date.Subtract(previous.Date).Days
 
                             bIsLeapYear = False
                             Dim leapDate As Date = previous.Date
@@ -135,27 +135,27 @@ Namespace Accounting
                                 leapDate = leapDate.AddDays(1)
                             Loop While leapDate < nextDate
 
-                            ' The period counts as annual (IsReversed) when the gap is a full
+                            ' The period counts as annual (IsAnnualPeriod) when the gap is a full
                             ' year: 365 days, or 366 if a 29 Feb falls inside. A period starting
                             ' on the 1st counts as annual one day sooner, e.g. 1 Jan 2023 to 31
                             ' Dec 2023 is 364 days.
-                            If (current.Sequence = 365 And bIsLeapYear = False) Or (current.Sequence = 366 And bIsLeapYear = True) Or
-                                (previous.Date.Day = 1 And current.Sequence = 364 And bIsLeapYear = False) Or
-                                (previous.Date.Day = 1 And current.Sequence = 365 And bIsLeapYear = True) Then
-                                current.IsPosted = False 'annual
-                                current.IsReversed = True
+                            If (current.DaysInPeriod = 365 And bIsLeapYear = False) Or (current.DaysInPeriod = 366 And bIsLeapYear = True) Or
+                                (previous.Date.Day = 1 And current.DaysInPeriod = 364 And bIsLeapYear = False) Or
+                                (previous.Date.Day = 1 And current.DaysInPeriod = 365 And bIsLeapYear = True) Then
+                                current.IsMonthlyPeriod = False 'annual
+                                current.IsAnnualPeriod = True
                             Else
-                                current.IsReversed = False
+                                current.IsAnnualPeriod = False
                                 Dim dayAfter As Date
                                 dayAfter = previous.Date.AddDays(1)
-                                ' Otherwise the period is monthly (IsPosted) when the gap equals
+                                ' Otherwise the period is monthly (IsMonthlyPeriod) when the gap equals
                                 ' the length of the month in which the period begins. For example,
                                 ' 31 Jan to 29 Feb 2024 begins on 1 Feb, which has 29 days, and
                                 ' the gap is 29. Any other gap is discounted by its actual days.
-                                If DateTime.DaysInMonth(dayAfter.Year, dayAfter.Month) = current.Sequence Then
-                                    current.IsPosted = True 'monthly
+                                If DateTime.DaysInMonth(dayAfter.Year, dayAfter.Month) = current.DaysInPeriod Then
+                                    current.IsMonthlyPeriod = True 'monthly
                                 Else
-                                    current.IsPosted = False
+                                    current.IsMonthlyPeriod = False
                                 End If
                             End If
 
@@ -173,23 +173,23 @@ Namespace Accounting
                             Dim laterEntry As DailyEntry = .Schedule(j + 1)
                             Dim earlierEntry As DailyEntry = .Schedule(j)
 
-                            If laterEntry.IsPosted = True Then
+                            If laterEntry.IsMonthlyPeriod = True Then
                                 ' Monthly periods use rate/12, annual periods use the full rate,
                                 ' and all other periods use rate × days/365. For example, with
                                 ' rate 0.12, a monthly payment of 1010.00 and nothing carried,
                                 ' 1010 / 1.01 = 1000.00.
                                 baseRent = (carried + laterEntry.Amount) / (1 + (rate / 12))
-                            ElseIf laterEntry.IsReversed = True Then
+                            ElseIf laterEntry.IsAnnualPeriod = True Then
                                 baseRent = (carried + laterEntry.Amount) / (1 + rate)
                             Else 'less than month day
-                                baseRent = (carried + laterEntry.Amount) / (1 + ((rate * laterEntry.Sequence) / 365))
+                                baseRent = (carried + laterEntry.Amount) / (1 + ((rate * laterEntry.DaysInPeriod) / 365))
                             End If
 
                             baseRent = Math.Round(baseRent, 2)
-                            ' Credit is the interest part of this step. In the example above it is
+                            ' PeriodInterest is the interest part of this step. In the example above it is
                             ' -1000.00 + 1010.00 + 0 = 10.00. Each step is rounded to cents before
                             ' its value is carried back.
-                            laterEntry.Credit = Math.Round(((baseRent * -1) + laterEntry.Amount + carried), 2)
+                            laterEntry.PeriodInterest = Math.Round(((baseRent * -1) + laterEntry.Amount + carried), 2)
                             carried = baseRent
                             .Schedule(j) = earlierEntry
                             .Schedule(j + 1) = laterEntry
@@ -223,7 +223,7 @@ Namespace Accounting
                         Dim firstDate As Date = firstEntry.Date
                         ' Month-end marker entries are inserted starting from the end of the first
                         ' entry's month. Markers that fall before a payment dated after StartDate
-                        ' are flagged IsHoliday and later carry retro amounts.
+                        ' are flagged IsAccrual and later carry retro amounts.
                         Dim monthEnd As Date = New Date(firstDate.Year, firstDate.Month,
                                                         DateTime.DaysInMonth(firstDate.Year, firstDate.Month)) 'first pmt
 
@@ -235,7 +235,7 @@ Namespace Accounting
                                 'month end comes before this payment
                                 Dim monthEndEntry As New DailyEntry
                                 If .Schedule(j).Date > .StartDate Then
-                                    monthEndEntry.IsHoliday = True
+                                    monthEndEntry.IsAccrual = True
                                 End If
 
                                 monthEndEntry.Date = monthEnd
@@ -257,7 +257,7 @@ Namespace Accounting
                         ' appended when the last entry is not one.
                         If Not lastEntry.IsMonthEnd() Then
                             Dim closingEntry As New DailyEntry
-                            closingEntry.IsHoliday = False
+                            closingEntry.IsAccrual = False
                             closingEntry.Date = New Date(lastEntry.Date.Year, lastEntry.Date.Month,
                                                          DateTime.DaysInMonth(lastEntry.Date.Year, lastEntry.Date.Month))
                             closingEntry.Amount = 0
@@ -269,7 +269,7 @@ Namespace Accounting
                         'while lease trmn > last computed date, add another entry
                         While .UsefulLifeEndDate > lastDate
                             Dim extraEntry As New DailyEntry
-                            extraEntry.IsHoliday = False
+                            extraEntry.IsAccrual = False
                             extraEntry.Date = AddMonthsClamped(lastDate, 0)
                             extraEntry.Amount = 0
                             .Schedule.Add(extraEntry)
@@ -281,55 +281,55 @@ Namespace Accounting
                         Dim retroStart As Date = .StartDate
                         Dim retroApplied As Decimal
                         Dim runningBalance As Decimal
-                        ' The loop starts at 1, so entry 0 never receives a retro debit or a
+                        ' The loop starts at 1, so entry 0 never receives accrued interest or a
                         ' balance.
                         For j = 1 To .Schedule.Count - 1
                             Dim entry As DailyEntry = .Schedule(j)
-                            If entry.IsHoliday = True Then
-                                Dim holidayDate As Date = entry.Date
+                            If entry.IsAccrual = True Then
+                                Dim accrualDate As Date = entry.Date
                                 Dim found As Boolean
                                 Dim retroEndDate As Date
-                                Dim retroCredit As Decimal
-                                ' Each month end is measured against the next valid or closed
-                                ' entry and that entry's Credit.
+                                Dim retroInterest As Decimal
+                                ' Each month end is measured against the next payment or period-end
+                                ' entry and that entry's PeriodInterest.
                                 For k As Integer = j + 1 To .Schedule.Count - 1
-                                    found = .Schedule(k).IsValid Or
-                                        .Schedule(k).IsClosed
+                                    found = .Schedule(k).IsPayment Or
+                                        .Schedule(k).IsPeriodEnd
                                     If found = True Then
                                         retroEndDate = .Schedule(k).Date
-                                        retroCredit = .Schedule(k).Credit
+                                        retroInterest = .Schedule(k).PeriodInterest
                                         Exit For
                                     End If
                                 Next k
 
                                 Dim daysInPeriod As Integer = retroEndDate.Subtract(retroStart).Days
-                                Dim daysToHoliday As Integer = holidayDate.Subtract(retroStart).Days
+                                Dim daysToAccrual As Integer = accrualDate.Subtract(retroStart).Days
 
-                                Dim proratedCredit As Decimal
-                                ' The prorated credit is cumulative from retroStart, and only the
+                                Dim proratedInterest As Decimal
+                                ' The prorated interest is cumulative from retroStart, and only the
                                 ' increment over what earlier month ends already took is posted.
-                                ' For a Credit of 30.00 over a 30-day period, day 10 gives 10.00
+                                ' For a PeriodInterest of 30.00 over a 30-day period, day 10 gives 10.00
                                 ' and day 20 gives 20.00 - 10.00 = 10.00.
-                                proratedCredit = System.Math.Round((retroCredit * daysToHoliday) / daysInPeriod, 2)
-                                Dim retroAmount As Decimal = System.Math.Round(proratedCredit - retroApplied, 2)
+                                proratedInterest = System.Math.Round((retroInterest * daysToAccrual) / daysInPeriod, 2)
+                                Dim retroAmount As Decimal = System.Math.Round(proratedInterest - retroApplied, 2)
 
                                 retroApplied += retroAmount
                                 'this is last months retro
 
-                                entry.Debit = retroAmount
+                                entry.AccruedInterest = retroAmount
                             Else
-                                If entry.IsValid = True Or entry.IsClosed = True Then
-                                    ' The valid or closed entry takes the rest of its own Credit
+                                If entry.IsPayment = True Or entry.IsPeriodEnd = True Then
+                                    ' The payment or period-end entry takes the rest of its own PeriodInterest
                                     ' (30.00 - 20.00 = 10.00 in the example above), so its
-                                    ' month-end parts and this entry sum to the Credit. The next
+                                    ' month-end parts and this entry sum to the PeriodInterest. The next
                                     ' period then starts from this date.
-                                    entry.Debit = entry.Credit - retroApplied
+                                    entry.AccruedInterest = entry.PeriodInterest - retroApplied
                                     retroApplied = 0
                                     retroStart = entry.Date
                                 End If
                             End If
 
-                            runningBalance = runningBalance + entry.Debit
+                            runningBalance = runningBalance + entry.AccruedInterest
                             ' Positive amounts pay down the running balance, which never drops
                             ' below zero. An overpayment is not carried forward as credit to later
                             ' entries.
@@ -340,7 +340,7 @@ Namespace Accounting
                                     runningBalance = runningBalance - entry.Amount
                                 End If
                             End If
-                            entry.Balance = runningBalance
+                            entry.UnpaidInterest = runningBalance
                             .Schedule(j) = entry
                         Next j
 
@@ -383,17 +383,17 @@ Namespace Accounting
                         Dim monthlyBase As Decimal = Math.Round(baseRentTotal / CDec(totalMonths), 2)
                         Dim monthlyMax As Decimal = Math.Round(.TotalPayments / CDec(totalMonths), 2)
                         Dim maxAllocated As Decimal = 0
-                        Dim feeTotal As Decimal = 0
+                        Dim amortizationTotal As Decimal = 0
                         Dim baseRemaining As Decimal = baseRentTotal
                         Dim maxRemaining As Decimal = .TotalPayments
 
                         Dim termEndMonth As New Date(.UsefulLifeEndDate.Year, .UsefulLifeEndDate.Month,
                                                      DateTime.DaysInMonth(.UsefulLifeEndDate.Year, .UsefulLifeEndDate.Month))
 
-                        Dim accumulatedDebit As Decimal
+                        Dim accumulatedInterest As Decimal
                         For j = 0 To .Schedule.Count - 1
                             Dim entry As DailyEntry = .Schedule(j)
-                            accumulatedDebit += entry.Debit
+                            accumulatedInterest += entry.AccruedInterest
                             'just incs retro hist exp
 
                             If .IsSequenceBreak(j) = True Then
@@ -405,19 +405,19 @@ Namespace Accounting
                                         'base month
                                         Dim monthShare As Decimal = Math.Round(monthlyMax * CDec(firstMonthFraction), 2)
                                         ' The start month gets only its fraction of the monthly
-                                        ' share. Finance accounts take the fee straight from
+                                        ' share. Finance accounts take the amortisation straight from
                                         ' monthlyBase. Other accounts take the share less the
                                         ' debits accumulated since the previous break.
                                         maxAllocated = maxAllocated + monthShare
                                         maxRemaining = maxRemaining - monthShare
                                         If .LeaseType = AccountCategory.Finance Then
-                                            entry.Fee = Math.Round(monthlyBase * CDec(firstMonthFraction), 2)
-                                            feeTotal += entry.Fee
-                                            baseRemaining -= entry.Fee
+                                            entry.Amortization = Math.Round(monthlyBase * CDec(firstMonthFraction), 2)
+                                            amortizationTotal += entry.Amortization
+                                            baseRemaining -= entry.Amortization
                                         Else
-                                            entry.Fee = Math.Round(monthShare - accumulatedDebit, 2)
-                                            feeTotal += entry.Fee
-                                            baseRemaining -= entry.Fee
+                                            entry.Amortization = Math.Round(monthShare - accumulatedInterest, 2)
+                                            amortizationTotal += entry.Amortization
+                                            baseRemaining -= entry.Amortization
                                         End If
                                     Else
                                         ' The termination month takes whatever is left of
@@ -429,29 +429,29 @@ Namespace Accounting
                                             Dim monthShare As Decimal = Math.Round(maxRemaining, 2)
                                             maxAllocated = maxAllocated + monthShare
                                             maxRemaining = maxRemaining - monthShare
-                                            entry.Fee = baseRemaining
-                                            feeTotal += entry.Fee
-                                            baseRemaining -= entry.Fee
+                                            entry.Amortization = baseRemaining
+                                            amortizationTotal += entry.Amortization
+                                            baseRemaining -= entry.Amortization
                                         Else
                                             'not base or trmn month
                                             Dim monthShare As Decimal = Math.Round(monthlyMax, 2)
                                             maxAllocated = maxAllocated + monthShare
                                             maxRemaining = maxRemaining - monthShare
                                             If .LeaseType = AccountCategory.Finance Then
-                                                entry.Fee = Math.Round(monthlyBase, 2)
-                                                feeTotal += entry.Fee
-                                                baseRemaining -= entry.Fee
+                                                entry.Amortization = Math.Round(monthlyBase, 2)
+                                                amortizationTotal += entry.Amortization
+                                                baseRemaining -= entry.Amortization
                                             Else
-                                                entry.Fee = Math.Round(monthShare - accumulatedDebit, 2)
-                                                feeTotal += entry.Fee
-                                                baseRemaining -= entry.Fee
+                                                entry.Amortization = Math.Round(monthShare - accumulatedInterest, 2)
+                                                amortizationTotal += entry.Amortization
+                                                baseRemaining -= entry.Amortization
                                             End If
                                         End If
                                     End If
                                 End If
-                                ' accumulatedDebit restarts at every sequence break, whether or
+                                ' accumulatedInterest restarts at every sequence break, whether or
                                 ' not the break is inside the term.
-                                accumulatedDebit = 0
+                                accumulatedInterest = 0
                             End If
                             .Schedule(j) = entry
                         Next j
@@ -470,14 +470,14 @@ Namespace Accounting
                             Next j 'insert bstrmn in
                             If insertAt = -1 Then insertAt = .Schedule.Count
                             'following pmt was after
-                            Dim frozenEntry As New DailyEntry
-                            frozenEntry.Date = .TerminationDate
-                            frozenEntry.IsWeekend = True
+                            Dim terminationEntry As New DailyEntry
+                            terminationEntry.Date = .TerminationDate
+                            terminationEntry.IsTermination = True
                             ' At least one entry must come before the insertion point, because
                             ' index insertAt - 1 is read.
-                            frozenEntry.Balance = .Schedule(insertAt - 1).Balance
+                            terminationEntry.UnpaidInterest = .Schedule(insertAt - 1).UnpaidInterest
 
-                            .Schedule.Insert(insertAt, frozenEntry)
+                            .Schedule.Insert(insertAt, terminationEntry)
                             'add it before next pmt & copy balance going fwd
                         End If
                         Dim cIsBasePeriodOrPriorToBase As Boolean = False
@@ -489,7 +489,7 @@ Namespace Accounting
                             Dim entry As DailyEntry = .Schedule(j)
                             If entry.Date < .StartDate Then
                                 'pmt is before lease trmn
-                                If entry.IsValid = True Then
+                                If entry.IsPayment = True Then
                                     If entry.Amount < 0 Then
                                         'credit
                                         batchTotals.AddBatch(2, -entry.Amount, entry.Amount,
@@ -529,20 +529,20 @@ Namespace Accounting
                                     End If
 
                                 Else
-                                    ' At the frozen marker, the next debit and the next fee are
+                                    ' At the termination marker, the next accrued interest and the next amortisation are
                                     ' prorated up to the marker, counting both end days. For a
-                                    ' period starting 1 Mar, a next debit of 31.00 on 31 Mar and a
+                                    ' period starting 1 Mar, next accrued interest of 31.00 on 31 Mar and a
                                     ' marker on 10 Mar, that is 10 of 31 days, or 10.00.
-                                    If .IsTerminated = True AndAlso entry.IsWeekend = True Then 'IS LAST PER IN AN AMENDMENT AT STRT BSTRMN
+                                    If .IsTerminated = True AndAlso entry.IsTermination = True Then 'IS LAST PER IN AN AMENDMENT AT STRT BSTRMN
 
-                                        Dim nextDebit As Decimal = 0
-                                        Dim proratedDebit As Decimal = 0
+                                        Dim nextInterest As Decimal = 0
+                                        Dim proratedInterest As Decimal = 0
                                         Dim periodStart As Date
                                         ' The period starts at the nearest earlier entry that has
-                                        ' a debit, or else at StartDate.
+                                        ' accrued interest, or else at StartDate.
                                         For p = j - 1 To 0 Step -1
                                             'go back to the trmn before bstrmn
-                                            If .Schedule(p).Debit <> 0 Or .Schedule(p).Date = .StartDate Then
+                                            If .Schedule(p).AccruedInterest <> 0 Or .Schedule(p).Date = .StartDate Then
                                                 periodStart = .Schedule(p).Date
                                                 Exit For
                                             End If
@@ -553,36 +553,36 @@ Namespace Accounting
                                         If periodStart = entry.Date Then
                                             'do nothing
                                         Else
-                                            Dim nextDebitDate As Date
+                                            Dim nextInterestDate As Date
                                             For k As Integer = j + 1 To .Schedule.Count - 1
-                                                If .Schedule(k).Debit <> 0 Then
-                                                    nextDebitDate = .Schedule(k).Date
-                                                    nextDebit = .Schedule(k).Debit
+                                                If .Schedule(k).AccruedInterest <> 0 Then
+                                                    nextInterestDate = .Schedule(k).Date
+                                                    nextInterest = .Schedule(k).AccruedInterest
                                                     Exit For
                                                 End If
                                             Next k
                                             'days in period working back
-                                            Dim periodDays As Integer = nextDebitDate.Subtract(periodStart).Days + 1
+                                            Dim periodDays As Integer = nextInterestDate.Subtract(periodStart).Days + 1
                                             Dim daysIn As Integer = entry.Date.Subtract(periodStart).Days + 1
-                                            proratedDebit = Math.Round((nextDebit * daysIn) / periodDays, 2)
-                                            entry.Balance = entry.Balance + proratedDebit
-                                            entry.Debit = proratedDebit
+                                            proratedInterest = Math.Round((nextInterest * daysIn) / periodDays, 2)
+                                            entry.UnpaidInterest = entry.UnpaidInterest + proratedInterest
+                                            entry.AccruedInterest = proratedInterest
 
-                                            If proratedDebit <> 0 Then
+                                            If proratedInterest <> 0 Then
                                                 If .LeaseType = AccountCategory.Finance Then
-                                                    batchTotals.AddBatch(16, 0, 0, 0, -proratedDebit, 0,
-                                                                         proratedDebit, 0)
+                                                    batchTotals.AddBatch(16, 0, 0, 0, -proratedInterest, 0,
+                                                                         proratedInterest, 0)
                                                 Else
-                                                    batchTotals.AddBatch(16, 0, 0, 0, -proratedDebit, 0,
-                                                                         0, proratedDebit)
+                                                    batchTotals.AddBatch(16, 0, 0, 0, -proratedInterest, 0,
+                                                                         0, proratedInterest)
                                                 End If
                                             End If
                                         End If
 
-                                        Dim nextFee As Decimal = 0
-                                        Dim proratedFee As Decimal = 0
+                                        Dim nextAmortization As Decimal = 0
+                                        Dim proratedAmortization As Decimal = 0
                                         For p = j - 1 To 0 Step -1
-                                            If .Schedule(p).Fee <> 0 Or .Schedule(p).Date = .StartDate Then
+                                            If .Schedule(p).Amortization <> 0 Or .Schedule(p).Date = .StartDate Then
                                                 periodStart = .Schedule(p).Date
                                                 'is that the pmt before
                                                 Exit For
@@ -592,29 +592,29 @@ Namespace Accounting
                                         If periodStart = entry.Date Then
                                             'if this trmn is bstrmn then nothing to prorate
                                         Else
-                                            Dim nextFeeDate As Date
+                                            Dim nextAmortizationDate As Date
                                             For k As Integer = j + 1 To .Schedule.Count - 1
                                                 'next past pmt till now
-                                                If .Schedule(k).Fee <> 0 Then
-                                                    nextFeeDate = .Schedule(k).Date
-                                                    nextFee = .Schedule(k).Fee
+                                                If .Schedule(k).Amortization <> 0 Then
+                                                    nextAmortizationDate = .Schedule(k).Date
+                                                    nextAmortization = .Schedule(k).Amortization
                                                     Exit For
                                                 End If
                                             Next k
-                                            Dim feePeriodDays As Integer = nextFeeDate.Subtract(periodStart).Days + 1
+                                            Dim amortizationPeriodDays As Integer = nextAmortizationDate.Subtract(periodStart).Days + 1
                                             'days in period working back
-                                            Dim feeDaysIn As Integer = entry.Date.Subtract(periodStart).Days + 1
-                                            proratedFee = Math.Round((nextFee * feeDaysIn) / feePeriodDays, 2)
+                                            Dim amortizationDaysIn As Integer = entry.Date.Subtract(periodStart).Days + 1
+                                            proratedAmortization = Math.Round((nextAmortization * amortizationDaysIn) / amortizationPeriodDays, 2)
                                         End If
 
-                                        If proratedFee <> 0 Then
+                                        If proratedAmortization <> 0 Then
                                             'only add a tran line if unaccounted
                                             If .LeaseType = AccountCategory.Finance Then
-                                                batchTotals.AddBatch(128, 0, 0, -proratedFee, 0,
-                                                                     proratedFee, 0, 0)
+                                                batchTotals.AddBatch(128, 0, 0, -proratedAmortization, 0,
+                                                                     proratedAmortization, 0, 0)
                                             Else
-                                                batchTotals.AddBatch(128, 0, 0, -proratedFee, 0,
-                                                                     0, 0, proratedFee)
+                                                batchTotals.AddBatch(128, 0, 0, -proratedAmortization, 0,
+                                                                     0, 0, proratedAmortization)
                                             End If
                                         End If
 
@@ -629,14 +629,14 @@ Namespace Accounting
                                         cIsBasePeriodOrPriorToBase = True
 
                                     Else
-                                        If entry.IsValid = True Or entry.IsClosed = True Then
-                                            If entry.IsClosed = True Then
+                                        If entry.IsPayment = True Or entry.IsPeriodEnd = True Then
+                                            If entry.IsPeriodEnd = True Then
                                                 If .LeaseType = AccountCategory.Finance Then
-                                                    batchTotals.AddBatch(32, 0, 0, 0, -entry.Debit, 0,
-                                                        entry.Debit, 0)
+                                                    batchTotals.AddBatch(32, 0, 0, 0, -entry.AccruedInterest, 0,
+                                                        entry.AccruedInterest, 0)
                                                 Else
-                                                    batchTotals.AddBatch(32, 0, 0, 0, -entry.Debit,
-                                                             0, 0, entry.Debit)
+                                                    batchTotals.AddBatch(32, 0, 0, 0, -entry.AccruedInterest,
+                                                             0, 0, entry.AccruedInterest)
                                                 End If
                                             Else
                                                 Dim batchKind As Integer = 0
@@ -646,60 +646,60 @@ Namespace Accounting
                                                     batchKind = 8
                                                 End If
 
-                                                ' A nonzero debit adds 16 to the credit or debit
+                                                ' Nonzero accrued interest adds 16 to the credit or debit
                                                 ' code, so both are recorded in one batch.
-                                                If entry.Debit <> 0 Then batchKind += 16
+                                                If entry.AccruedInterest <> 0 Then batchKind += 16
 
-                                                ' Throughout this loop, Finance accounts put a debit
-                                                ' in the sixth amount argument and a fee in the
+                                                ' Throughout this loop, Finance accounts put accrued interest
+                                                ' in the sixth amount argument and amortisation in the
                                                 ' fifth. Other accounts put both in the seventh.
                                                 If .LeaseType = AccountCategory.Finance Then
                                                     batchTotals.AddBatch(batchKind, -entry.Amount,
-                                                        0, 0, entry.Amount - entry.Debit, 0, entry.Debit, 0)
+                                                        0, 0, entry.Amount - entry.AccruedInterest, 0, entry.AccruedInterest, 0)
                                                 Else
                                                     batchTotals.AddBatch(batchKind, -entry.Amount,
-                                                        0, 0, entry.Amount - entry.Debit, 0, 0, entry.Debit)
+                                                        0, 0, entry.Amount - entry.AccruedInterest, 0, 0, entry.AccruedInterest)
                                                 End If
                                             End If
 
-                                            If .IsSequenceBreak(j) AndAlso entry.Fee <> 0 Then
+                                            If .IsSequenceBreak(j) AndAlso entry.Amortization <> 0 Then
                                                 If .LeaseType = AccountCategory.Finance Then
-                                                    batchTotals.AddBatch(128, 0, 0, -entry.Fee,
-                                                        0, entry.Fee, 0, 0)
+                                                    batchTotals.AddBatch(128, 0, 0, -entry.Amortization,
+                                                        0, entry.Amortization, 0, 0)
                                                 Else
-                                                    batchTotals.AddBatch(128, 0, 0, -entry.Fee, 0,
-                                                        0, 0, entry.Fee)
+                                                    batchTotals.AddBatch(128, 0, 0, -entry.Amortization, 0,
+                                                        0, 0, entry.Amortization)
                                                 End If
                                             End If
 
                                         Else
-                                            If entry.IsHoliday = True Then
-                                                If entry.Debit <> 0 Then
+                                            If entry.IsAccrual = True Then
+                                                If entry.AccruedInterest <> 0 Then
                                                     If .LeaseType = AccountCategory.Finance Then
-                                                        batchTotals.AddBatch(16, 0, 0, 0, -entry.Debit, 0,
-                                                            entry.Debit, 0)
+                                                        batchTotals.AddBatch(16, 0, 0, 0, -entry.AccruedInterest, 0,
+                                                            entry.AccruedInterest, 0)
                                                     Else
-                                                        batchTotals.AddBatch(16, 0, 0, 0, -entry.Debit, 0,
-                                                             0, entry.Debit)
+                                                        batchTotals.AddBatch(16, 0, 0, 0, -entry.AccruedInterest, 0,
+                                                             0, entry.AccruedInterest)
                                                     End If
                                                 End If
 
-                                                If .IsSequenceBreak(j) AndAlso entry.Fee <> 0 Then
+                                                If .IsSequenceBreak(j) AndAlso entry.Amortization <> 0 Then
                                                     If .LeaseType = AccountCategory.Finance Then
-                                                        batchTotals.AddBatch(128, 0, 0, -entry.Fee,
-                                                         0, entry.Fee, 0, 0)
+                                                        batchTotals.AddBatch(128, 0, 0, -entry.Amortization,
+                                                         0, entry.Amortization, 0, 0)
                                                     Else
-                                                        batchTotals.AddBatch(128, 0, 0, -entry.Fee, 0,
-                                                         0, 0, entry.Fee)
+                                                        batchTotals.AddBatch(128, 0, 0, -entry.Amortization, 0,
+                                                         0, 0, entry.Amortization)
                                                     End If
                                                 End If
-                                            ElseIf .IsSequenceBreak(j) AndAlso Not entry.Fee = 0 Then
+                                            ElseIf .IsSequenceBreak(j) AndAlso Not entry.Amortization = 0 Then
                                                 If .LeaseType = AccountCategory.Finance Then
-                                                    batchTotals.AddBatch(128, 0, 0, -entry.Fee, 0,
-                                                     entry.Fee, 0, 0)
+                                                    batchTotals.AddBatch(128, 0, 0, -entry.Amortization, 0,
+                                                     entry.Amortization, 0, 0)
                                                 Else
-                                                    batchTotals.AddBatch(128, 0, 0, -entry.Fee,
-                                                        0, 0, 0, entry.Fee)
+                                                    batchTotals.AddBatch(128, 0, 0, -entry.Amortization,
+                                                        0, 0, 0, entry.Amortization)
                                                 End If
                                             End If
                                         End If

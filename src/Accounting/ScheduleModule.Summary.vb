@@ -4,10 +4,10 @@ Partial Module ScheduleModule
     Partial Structure ExportBatch
 
         ''' <summary>
-        ''' There are two passes over the same accounts. The first fills FinancePayments,
-        ''' OperatingPayments, FinanceInterest, OperatingInterest and the weekend totals from entries after each StartDate. The second splits
-        ''' payments into interest and principal by fiscal year, growing the later-year slots as
-        ''' needed.
+        ''' There are two passes over the same leases. The first fills FinancePayments,
+        ''' OperatingPayments, FinanceInterest, OperatingInterest and the termination totals from
+        ''' entries after each StartDate. The second splits payments into interest and principal
+        ''' by fiscal year, growing the later-year slots as needed.
         ''' </summary>
         Friend Function BuildSummary() As DateRangeHelper.SampleStatistics
 
@@ -53,10 +53,10 @@ Partial Module ScheduleModule
                     Dim entry = account.Schedule(i)
 
                     ' Entries on or before StartDate are left out of both the yearly buckets and
-                    ' the weekend totals below.
+                    ' the termination totals below.
                     If Date.Compare(entry.Date, account.StartDate) > 0 Then
 
-                        accruedAmount += entry.Debit
+                        accruedAmount += entry.AccruedInterest
                         paidAmount += entry.Amount
 
                         If account.IsSequenceBreak(i) Then
@@ -124,7 +124,7 @@ Partial Module ScheduleModule
 
                         '---------------------------------------------------------------------------------
                         'here we build the expense side of the cashflow, and pull out the money we need
-                        If entry.IsWeekend Then
+                        If entry.IsTermination Then
                             'here we only want to add the expected to Current.Projections
                             If Not GetFiscalYear(entry.Date, FiscalYearEndMonth) < DisclosureYear + 1 Then
                                 ' Only Finance and Operating are totalled, so other schedules add
@@ -132,10 +132,10 @@ Partial Module ScheduleModule
                                 Select Case account.LeaseType 'observe which section we're adding to for the total
                                     Case AccountCategory.Finance
                                         stats.Minimum += entry.Totals.LeaseLiability + entry.Totals.InterestExpense
-                                        stats.Variance += entry.Balance
+                                        stats.Variance += entry.UnpaidInterest
                                     Case AccountCategory.Operating
                                         stats.Maximum += entry.Totals.LeaseLiability + entry.Totals.InterestExpense
-                                        stats.Variance += entry.Balance
+                                        stats.Variance += entry.UnpaidInterest
                                 End Select
                             End If
                         End If
@@ -189,7 +189,7 @@ Partial Module ScheduleModule
                     Dim entry = account.Schedule(i)
                     ' Unlike the first pass, every entry counts here, including those on or before
                     ' the account's StartDate.
-                    accumulatedInterest += entry.Debit
+                    accumulatedInterest += entry.AccruedInterest
 
                     If entry.Amount > 0 Then 'if the amount is positive, meaning paid, increase the cash interest amount
                         paidAmount += entry.Amount
@@ -222,7 +222,7 @@ Partial Module ScheduleModule
                             stats.UnpaidInterest += accumulatedInterest
                             ' The warning appears once per mismatching account and does not stop
                             ' the totals.
-                            If entry.Balance <> accumulatedInterest Then
+                            If entry.UnpaidInterest <> accumulatedInterest Then
                                 MsgBox(StringTable.ReadString(16621))
                             End If
                         End If

@@ -25,7 +25,7 @@ Partial Module ScheduleModule
                     Dim entry As New DailyEntry
                     entry.Date = nextDate
                     entry.Amount = line.Amount
-                    entry.IsValid = True
+                    entry.IsPayment = True
                     result.Add(entry)
                     ' Unspecified or unlisted frequencies leave nextDate unchanged, so every
                     ' repeat gets the source date.

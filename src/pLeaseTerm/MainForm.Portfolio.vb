@@ -183,7 +183,7 @@ Partial Public Class MainForm
                 Dim ld As DateRangeHelper.PeriodResult = DateRangeHelper.DescribePeriod(l.StartDate, l.EndDate)
                 Dim periodMonth As String = ld.Description
                 Dim element As String = ""
-                ' The report date column is filled only for frozen accounts.
+                ' The termination date column is filled only for terminated leases.
                 If l.IsTerminated Then
                     element = l.TerminationDate
                 End If

@@ -84,7 +84,7 @@ Partial Public Class frmEditLease
             usefulLifeDate = usefulLifeDate.AddDays(-1)
             account.UsefulLifeEndDate = usefulLifeDate
         End If
-        ' A frozen account keeps its report date at least one day after the start.
+        ' A terminated lease keeps its termination date at least one day after the start.
         If account.IsTerminated Then
             If account.TerminationDate <= account.StartDate Then
                 account.TerminationDate = account.StartDate.AddDays(1)
@@ -122,7 +122,7 @@ Partial Public Class frmEditLease
             usefulLifeDate = usefulLifeDate.AddDays(-1)
             account.UsefulLifeEndDate = usefulLifeDate
         End If
-        ' A frozen account keeps its report date at least one day before the end.
+        ' A terminated lease keeps its termination date at least one day before the end.
         If account.IsTerminated Then
             If account.TerminationDate >= account.EndDate Then
                 account.TerminationDate = account.EndDate.AddDays(-1)
