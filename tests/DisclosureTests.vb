@@ -10,7 +10,7 @@ Public Class DisclosureTests
     Public Sub New()
         Dim page = NewPortfolio()
         page.FiscalYearEndMonth = 3
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = page
         AddWorkedLease()
         AddLease(ScheduleModule.AccountCategory.Operating, #2/29/2024#, #5/31/2024#, 0.12D, #3/31/2024#, 3, 1010D)
     End Sub
@@ -20,10 +20,10 @@ Public Class DisclosureTests
     ''' summary sheet does, and reads the sheet back.
     ''' </summary>
     Private Shared Function Disclose(year As Integer, yearEndMonth As Integer) As IXLWorksheet
-        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         page.DisclosureYear = year
         page.FiscalYearEndMonth = yearEndMonth
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = page
         page.ProcessSchedules(-1)
         Dim saved = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".xlsx")
         DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Spreadsheet

@@ -15,13 +15,13 @@ Public Class EditLeaseTests
     Private Sub Edit()
         My.MyProject.Forms.frmEditLease = Nothing
         _dialog = My.MyProject.Forms.frmEditLease
-        _dialog._lease = ScheduleModule.CloneEntry(Current())
+        _dialog._lease = ScheduleModule.CloneLease(Current())
         Assert.NotEqual(IntPtr.Zero, _dialog.Handle)
         _dialog.CompleteLoad()
     End Sub
 
     Private Function Current() As ScheduleModule.LedgerAccount
-        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Return ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
     End Function
 
     Private Function Term() As String()
@@ -29,7 +29,7 @@ Public Class EditLeaseTests
     End Function
 
     Private Function Modified() As Boolean
-        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex).IsModified
+        Return ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).IsModified
     End Function
 
     ''' <summary>A control of one payment row, by its field name in the dialog's row list.</summary>
@@ -57,7 +57,7 @@ Public Class EditLeaseTests
     <Fact>
     Public Sub NewLease_ShowsItsDefaultsTotalsAndSchedule()
         NewPortfolio()
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).AddEntry()
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).AddLease()
         Edit()
         Dim lease = Current()
         Assert.Equal(lease.LeaseName, _dialog.txtLeaseName.Text)
@@ -82,7 +82,7 @@ Public Class EditLeaseTests
     Public Sub LeaseDetails_NameAssetClassAndRateAreKept()
         NewPortfolio()
         AddWorkedLease()
-        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         Dim lease = page.Leases(0)
         lease.AssetClass = "Vehicles"
         page.Leases(0) = lease
@@ -175,7 +175,7 @@ Public Class EditLeaseTests
         ' The same dialog loaded with a lease of its own useful life clears the box.
         Dim lease = Current()
         lease.UsefulLifeIsLeaseTerm = False
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = lease
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = lease
         _dialog.RefreshView(False)
         Assert.False(_dialog.chkEqualToLeaseTerm.Checked)
         Assert.True(_dialog.txtUsefulLifeYears.Enabled)
@@ -294,11 +294,11 @@ Public Class EditLeaseTests
             PaintSchedule()
             heights.Add(_dialog.pbLeaseAmort.Height)
         Next
-        Assert.Equal(ScheduleModule.AdjustmentRule.Yearly, ScheduleModule.Pages(ScheduleModule.CurrentIndex).LeaseLevel)
+        Assert.Equal(ScheduleModule.AdjustmentRule.Yearly, ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).LeaseLevel)
         Assert.True(heights(0) > heights(1) AndAlso heights(1) > heights(2))
 
         Raise(_dialog, "LeaseAmortMouseMove", New MouseEventArgs(MouseButtons.None, 0, 5, CInt(DateRangeHelper.CellSize.Height * 7.5), 0))
-        Assert.Equal(DateRangeHelper.CellSize.Height * 7, DateRangeHelper.PageIndex)
+        Assert.Equal(DateRangeHelper.CellSize.Height * 7, DateRangeHelper.HoverRowTop)
         Dim shaded = PaintSchedule()
         Raise(_dialog, "LeaseAmortMouseLeave")
         Dim plain = PaintSchedule()

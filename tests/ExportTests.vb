@@ -15,10 +15,10 @@ Public Class ExportTests
         AddWorkedLease()
         ' Payments on the 15th, so each month also gets a month-end entry.
         AddLease(ScheduleModule.AccountCategory.Operating, #2/15/2024#, #5/14/2024#, 0.12D, #2/15/2024#, 3, 1000D)
-        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         page.FolderPath = _folder
         page.BaseName = "Portfolio"
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = page
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -74,7 +74,7 @@ Public Class ExportTests
             ' The year row follows the detail rows.
             Assert.Equal("2024", Text(sheet, 9 + lease.Schedule.Count, 1))
             ' The consolidated sheet carries the merged schedule at Detail.
-            Dim section = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Consolidated
+            Dim section = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Consolidated
             Assert.Equal(CStr(section.Schedule.Last().Date), Text(book.Worksheet("0"), 8 + section.Schedule.Count, 1))
         End Using
     End Sub

@@ -28,19 +28,19 @@ Public Class MainFormTests
 
     ''' <summary>Saves the current portfolio under a name, as Save As does once its dialog is answered.</summary>
     Private Function SaveCurrent(name As String) As String
-        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         page.Name = name
         ' Save As lets go of a file already held before it saves under the new name.
         If page.IsFileOpen Then page.FileHandle.Close()
         page.IsFileOpen = False
         Dim saved = NewFile()
         Assert.True(ProjectFile.Save(page, saved))
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = page
         Return saved
     End Function
 
     Private Function Current() As ScheduleModule.ExportBatch
-        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Return ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
     End Function
 
     ''' <summary>Draws the consolidated schedule, as the Consolidated panel's Paint handler does once shown.</summary>
@@ -60,7 +60,7 @@ Public Class MainFormTests
         Dim second = SaveCurrent("Second")
         Dim saved = Current()
         NewPortfolio()
-        ScheduleModule.Pages.Clear()
+        ScheduleModule.Portfolios.Clear()
 
         ' As the start opens the files named on its command line, and Open its chosen file.
         For Each name In {first, second}
@@ -69,8 +69,8 @@ Public Class MainFormTests
         Next
         RunMethod(_form, "RefreshLayout")
 
-        Assert.Equal(2, ScheduleModule.Pages.Count)
-        Assert.Equal(1, ScheduleModule.CurrentIndex)
+        Assert.Equal(2, ScheduleModule.Portfolios.Count)
+        Assert.Equal(1, ScheduleModule.CurrentPortfolioIndex)
         Assert.Equal("Second", _form.txtPortfolioName.Text)
         Assert.Contains(second, _form.Text)
         Assert.Equal(2970.4D, Current().Leases(0).DiscountedValue)
@@ -82,7 +82,7 @@ Public Class MainFormTests
             Assert.Equal({lease.LeaseName, lease.AssetClass, lease.LeaseType.ToString(), lease.DiscountRate.ToString(), CStr(lease.StartDate), CStr(lease.EndDate),
                           DateRangeHelper.DescribePeriod(lease.StartDate, lease.EndDate).Description}, cells.Take(7).ToArray())
         Next
-        For Each page In ScheduleModule.Pages
+        For Each page In ScheduleModule.Portfolios
             page.FileHandle.Dispose()
         Next
     End Sub
@@ -104,11 +104,11 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub Close_AnUnmodifiedPortfolioClosesAndReleasesItsFile()
-        ScheduleModule.AddPage()
+        ScheduleModule.AddPortfolio()
         Dim saved = SaveCurrent("Held")
         Raise(_form, "btnClosePortfolio_Click")
-        Assert.Equal(1, ScheduleModule.Pages.Count)
-        Assert.Equal(0, ScheduleModule.CurrentIndex)
+        Assert.Equal(1, ScheduleModule.Portfolios.Count)
+        Assert.Equal(0, ScheduleModule.CurrentPortfolioIndex)
         ' Nothing holds the file any more, so it opens for sole use.
         Using New FileStream(saved, FileMode.Open, FileAccess.ReadWrite, FileShare.None)
         End Using
@@ -127,7 +127,7 @@ Public Class MainFormTests
         Assert.Equal(1959.2D, TestSupport.Lease(0).Schedule(2).Totals.AmortizationExpenseYearToDate)
         Dim page = Current()
         page.IsModified = False
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = page
         _form.cmbFYEMonth.SelectedIndex = 1
         Assert.Equal(2, Current().FiscalYearEndMonth)
         Assert.True(Current().IsModified)
@@ -136,7 +136,7 @@ Public Class MainFormTests
 
         page = Current()
         page.IsModified = False
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = page
         _form.cmbDisclosureYear.SelectedIndex = 0
         Assert.Equal(2024, Current().DisclosureYear)
         Assert.True(Current().IsModified)
@@ -162,7 +162,7 @@ Public Class MainFormTests
         Assert.Equal(4, _form.grdLeases.Rows.Count)
         ' Each copy has its source's terms and its own computed schedule.
         For Each copy In leases.Skip(2)
-            Assert.Single(leases.Take(2), Function(source) ScheduleModule.AreEntriesEqual(source, copy))
+            Assert.Single(leases.Take(2), Function(source) ScheduleModule.AreLeasesEqual(source, copy))
             Assert.NotEmpty(copy.Schedule)
         Next
         Assert.NotEqual(leases(2).DiscountedValue, leases(3).DiscountedValue)
@@ -192,9 +192,9 @@ Public Class MainFormTests
         Assert.True(heights(0) > heights(1) AndAlso heights(1) > heights(2))
         ' The hovered row is shaded from its top.
         Raise(_form, "PbCombinedAmort_MouseMove", New MouseEventArgs(MouseButtons.None, 0, 5, CInt(DateRangeHelper.CellSize.Height * 3.5), 0))
-        Assert.Equal(DateRangeHelper.CellSize.Height * 3, DateRangeHelper.PageIndex)
+        Assert.Equal(DateRangeHelper.CellSize.Height * 3, DateRangeHelper.HoverRowTop)
         Raise(_form, "PbCombinedAmort_MouseLeave")
-        Assert.Equal(-100, DateRangeHelper.PageIndex)
+        Assert.Equal(-100, DateRangeHelper.HoverRowTop)
 
         Raise(_form, "NavButton_Click", sender:=_form.btnDisclosures)
         Assert.True(MadeVisible(_form.pnlDisplayDisclosures))
@@ -204,7 +204,7 @@ Public Class MainFormTests
         Assert.False(MadeVisible(_form.pnlDisplayDisclosures))
 
         ' With no portfolio open the views and view buttons are hidden and its controls disabled.
-        ScheduleModule.Pages.Clear()
+        ScheduleModule.Portfolios.Clear()
         RunMethod(_form, "RefreshLayout")
         Assert.False(MadeVisible(_form.pnlLeases))
         Assert.False(MadeVisible(_form.btnConsolidated))
@@ -219,9 +219,9 @@ Public Class MainFormTests
     <Fact>
     Public Sub Disclosures_DrawnForTheChosenYearAndSizedToTheirRows()
         AddWorkedLease()
-        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         page.DisclosureYear = 2024
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = page
         Dim first = PaintDisclosures()
         ' Eight columns of the measured cell, centred or kept 12 pixels in from the panel edge.
         Assert.Equal(CInt(DateRangeHelper.CellSize.Width * 8), _form.pbDisclosures.Width)
@@ -230,7 +230,7 @@ Public Class MainFormTests
 
         ' Choosing the next year draws other figures.
         page.DisclosureYear = 2025
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = page
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = page
         Dim second = PaintDisclosures()
         Dim differ = Enumerable.Range(0, _form.pbDisclosures.Height).Any(Function(y) Enumerable.Range(0, _form.pbDisclosures.Width).Any(Function(x) first.GetPixel(x, y) <> second.GetPixel(x, y)))
         Assert.True(differ)
@@ -238,10 +238,10 @@ Public Class MainFormTests
 
     <Fact>
     Public Sub NewPortfolio_WithoutLeasesDisablesTheViews()
-        ScheduleModule.Pages.Clear()
+        ScheduleModule.Portfolios.Clear()
         Raise(_form, "btnNewPortfolio_Click")
-        Assert.Equal(1, ScheduleModule.Pages.Count)
-        Assert.Equal(12, ScheduleModule.Pages(0).FiscalYearEndMonth)
+        Assert.Equal(1, ScheduleModule.Portfolios.Count)
+        Assert.Equal(12, ScheduleModule.Portfolios(0).FiscalYearEndMonth)
         Assert.True(_form.btnListOfLeases.Enabled)
         Assert.False(_form.btnDisclosures.Enabled)
         Assert.False(_form.btnConsolidated.Enabled)
@@ -251,7 +251,7 @@ Public Class MainFormTests
     <Fact>
     Public Sub PortfolioMenu_SwitchesPortfoliosAndKeepsItsOwnItems()
         Raise(_form, "btnNewPortfolio_Click")
-        Assert.Equal(1, ScheduleModule.CurrentIndex)
+        Assert.Equal(1, ScheduleModule.CurrentPortfolioIndex)
         Dim items = _form.menuItemPortfolio.DropDownItems
         Assert.Contains(_form.menuItemFileExit, items.Cast(Of ToolStripItem)())
         ' The heading and one item per portfolio follow the menu's own items.
@@ -259,19 +259,19 @@ Public Class MainFormTests
         ' The menu's own items carry the tag CompleteLoad gives them, which the handler skips.
         _form.menuItemFileNew.Tag = My.Resources.LeaseAccStandardIFRS16
         Raise(_form, "OnPortfolioMenuItemClick", New ToolStripItemClickedEventArgs(_form.menuItemFileNew))
-        Assert.Equal(1, ScheduleModule.CurrentIndex)
+        Assert.Equal(1, ScheduleModule.CurrentPortfolioIndex)
         Raise(_form, "OnPortfolioMenuItemClick", New ToolStripItemClickedEventArgs(items(8)))
-        Assert.Equal(0, ScheduleModule.CurrentIndex)
+        Assert.Equal(0, ScheduleModule.CurrentPortfolioIndex)
     End Sub
 
     <Fact>
     Public Sub FileExit_ClosesEveryUnmodifiedPortfolio()
-        ScheduleModule.AddPage()
-        Assert.Equal(2, ScheduleModule.Pages.Count)
+        ScheduleModule.AddPortfolio()
+        Assert.Equal(2, ScheduleModule.Portfolios.Count)
         ' A window, not shown (showing it would run the expiry check).
         Assert.NotEqual(IntPtr.Zero, _form.Handle)
         Raise(_form, "OnExitClick")
-        Assert.Equal(0, ScheduleModule.Pages.Count)
+        Assert.Equal(0, ScheduleModule.Portfolios.Count)
     End Sub
 
 End Class

@@ -17,7 +17,7 @@ Public Class ProjectFileTests
         NewPortfolio()
         AddWorkedLease()
         AddLease(ScheduleModule.AccountCategory.Operating, #2/15/2024#, #5/14/2024#, 0.08D, #2/15/2024#, 3, 1000D)
-        Dim page = ScheduleModule.Pages(0)
+        Dim page = ScheduleModule.Portfolios(0)
         Dim lease = page.Leases(1)
         lease.IsTerminated = True
         lease.TerminationDate = #3/20/2024#
@@ -35,7 +35,7 @@ Public Class ProjectFileTests
         page.ConsolidatedLevel = ScheduleModule.AdjustmentRule.Monthly
         page.LeaseLevel = ScheduleModule.AdjustmentRule.Yearly
         page.ProcessSchedules(-1)
-        ScheduleModule.Pages(0) = page
+        ScheduleModule.Portfolios(0) = page
 
         Assert.True(ProjectFile.Save(page, _file))
         ' The saved file stays held, and a second save reuses the handle.
@@ -53,15 +53,15 @@ Public Class ProjectFileTests
         File.Move(other, _file)
 
         ProjectFile.Open(_file)
-        Assert.Equal(1, ScheduleModule.CurrentIndex)
+        Assert.Equal(1, ScheduleModule.CurrentPortfolioIndex)
         ' Opening computes the schedules, as the main window does.
         My.MyProject.Forms.MainForm.SelectLease(-1, False)
-        Dim opened = ScheduleModule.Pages(1)
+        Dim opened = ScheduleModule.Portfolios(1)
         Assert.Equal({"Saved", "2025", "6", "On", "Monthly", "Yearly"}, {opened.Name, CStr(opened.DisclosureYear), CStr(opened.FiscalYearEndMonth), opened.AccountingStandard.ToString(), opened.ConsolidatedLevel.ToString(), opened.LeaseLevel.ToString()})
         Assert.Equal(Path.GetFileNameWithoutExtension(_file), opened.BaseName)
         Assert.Equal(2, opened.Leases.Count)
         For index As Integer = 0 To 1
-            Assert.True(ScheduleModule.AreEntriesEqual(page.Leases(index), opened.Leases(index)))
+            Assert.True(ScheduleModule.AreLeasesEqual(page.Leases(index), opened.Leases(index)))
         Next
         opened.FileHandle.Dispose()
     End Sub
@@ -100,7 +100,7 @@ Public Class ProjectFileTests
         End Using
         NewPortfolio()
         ProjectFile.Open(_file)
-        Dim opened = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim opened = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         Assert.Equal("Old", opened.Name)
         Assert.Equal(ScheduleModule.Frequency2.On, opened.AccountingStandard)
         Assert.Equal(3, opened.FiscalYearEndMonth)
@@ -127,30 +127,30 @@ Public Class ProjectFileTests
     Public Sub PageAndLeaseRules()
         NewPortfolio()
         ' Names stay unique even where the hidden base names read as empty text.
-        ScheduleModule.AddPage()
-        ScheduleModule.AddPage()
-        Assert.Equal(3, ScheduleModule.Pages.Select(Function(p) p.Name).Distinct().Count())
+        ScheduleModule.AddPortfolio()
+        ScheduleModule.AddPortfolio()
+        Assert.Equal(3, ScheduleModule.Portfolios.Select(Function(p) p.Name).Distinct().Count())
         AddWorkedLease()
         AddWorkedLease()
         AddWorkedLease()
-        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         Assert.Equal(3, page.Leases.Select(Function(a) a.LeaseName).Distinct().Count())
 
         ' Lines in another order are another schedule.
-        Dim reordered = ScheduleModule.CloneEntry(page.Leases(0))
-        Assert.True(ScheduleModule.AreEntriesEqual(page.Leases(0), reordered))
+        Dim reordered = ScheduleModule.CloneLease(page.Leases(0))
+        Assert.True(ScheduleModule.AreLeasesEqual(page.Leases(0), reordered))
         reordered.Payments.Insert(0, New ScheduleModule.EntryLine With {.Date = #1/31/2024#, .Amount = 5D, .Repeats = 1})
         page.Leases(0).Payments.Add(reordered.Payments(0))
         reordered.Payments.RemoveAt(reordered.Payments.Count - 1)
-        Assert.False(ScheduleModule.AreEntriesEqual(page.Leases(0), reordered))
+        Assert.False(ScheduleModule.AreLeasesEqual(page.Leases(0), reordered))
 
         ' Removing a lease moves the selection only when it would point past the end.
-        Assert.Equal(2, ScheduleModule.GetCurrentEntryIndex())
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).RemoveEntryAt(0)
-        Assert.Equal(1, ScheduleModule.GetCurrentEntryIndex())
-        ScheduleModule.SetCurrentEntryIndex(0)
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).RemoveEntryAt(1)
-        Assert.Equal(0, ScheduleModule.GetCurrentEntryIndex())
+        Assert.Equal(2, ScheduleModule.GetCurrentLeaseIndex())
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).RemoveLeaseAt(0)
+        Assert.Equal(1, ScheduleModule.GetCurrentLeaseIndex())
+        ScheduleModule.SetCurrentLeaseIndex(0)
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).RemoveLeaseAt(1)
+        Assert.Equal(0, ScheduleModule.GetCurrentLeaseIndex())
     End Sub
 
 End Class

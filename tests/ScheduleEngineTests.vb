@@ -47,7 +47,7 @@ Public Class ScheduleEngineTests
 
     <Fact>
     Public Sub ProcessSchedules_TerminationProratesToTheMarkerAndBooksTheGainOrLoss()
-        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         Dim lease = page.Leases(0)
         lease.IsTerminated = True
         lease.TerminationDate = #3/15/2024#
@@ -72,9 +72,9 @@ Public Class ScheduleEngineTests
     <Fact>
     Public Sub MergeSections_AddsTheLeasesDateByDate()
         AddLease(ScheduleModule.AccountCategory.Operating, #2/29/2024#, #5/31/2024#, 0.12D, #3/31/2024#, 3, 1010D)
-        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        page.MergeSections()
-        Dim section = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Consolidated
+        Dim page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+        page.ConsolidateLeases()
+        Dim section = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Consolidated
         Dim first = TestSupport.Lease(0), second = TestSupport.Lease(1)
 
         Assert.Equal(#1/31/2024#, section.StartDate)
@@ -89,8 +89,8 @@ Public Class ScheduleEngineTests
         Assert.Equal(allEntries.Sum(Function(e) e.Totals.LeaseLiability), section.Schedule.Last().Totals.LeaseLiabilityBalance)
         Assert.Equal(allEntries.Where(Function(e) e.Date <= #2/29/2024#).Sum(Function(e) e.Totals.RightOfUseAsset), section.Schedule(1).Totals.RightOfUseAssetBalance)
         ' Merging again starts over.
-        page.MergeSections()
-        Assert.Equal(first.DiscountedValue + second.DiscountedValue, ScheduleModule.Pages(ScheduleModule.CurrentIndex).Consolidated.DiscountedValue)
+        page.ConsolidateLeases()
+        Assert.Equal(first.DiscountedValue + second.DiscountedValue, ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Consolidated.DiscountedValue)
     End Sub
 
     <Fact>

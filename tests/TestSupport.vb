@@ -8,23 +8,23 @@ Friend Module TestSupport
 
     ''' <summary>Closes every portfolio and opens one new, empty one.</summary>
     Friend Function NewPortfolio() As ScheduleModule.ExportBatch
-        For Each page In ScheduleModule.Pages
+        For Each page In ScheduleModule.Portfolios
             If page.FileHandle IsNot Nothing Then page.FileHandle.Dispose()
         Next
-        ScheduleModule.Pages.Clear()
+        ScheduleModule.Portfolios.Clear()
         If My.MySettings.Default.LastFileOpenFolder = "" Then My.MySettings.Default.LastFileOpenFolder = Path.GetTempPath()
-        ScheduleModule.AddPage()
-        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        ScheduleModule.AddPortfolio()
+        Return ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
     End Function
 
     ''' <summary>
-    ''' Adds a lease through AddEntry, then sets its dates, rate and one payment line.
+    ''' Adds a lease through AddLease, then sets its dates, rate and one payment line.
     ''' </summary>
     Friend Sub AddLease(category As ScheduleModule.AccountCategory, startDate As Date, endDate As Date, rate As Decimal,
                         firstPayment As Date, repeats As Integer, amount As Decimal)
-        Dim page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        page.AddEntry()
-        page = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+        page.AddLease()
+        page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         Dim lease = page.Leases.Last()
         lease.LeaseType = category
         lease.StartDate = startDate
@@ -37,7 +37,7 @@ Friend Module TestSupport
     End Sub
 
     Friend Function Lease(index As Integer) As ScheduleModule.LedgerAccount
-        Return ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(index)
+        Return ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(index)
     End Function
 
     ''' <summary>

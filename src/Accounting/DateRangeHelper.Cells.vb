@@ -8,10 +8,10 @@ Partial Module DateRangeHelper
     Friend BaseFont As New Font("Segoe UI", 9)
     Friend DefaultFormatCode As String = "#,##0.00;(#,##0.00)"
     ''' <summary>The portfolio file version that ProjectFile writes and reads back.</summary>
-    Friend Const ZoomFactor As Single = 2
+    Friend Const CurrentFileVersion As Single = 2
     Friend Const Caption As String = "Lease Accounting"
     ''' <summary>Top of the hovered schedule row; -100 means none.</summary>
-    Friend PageIndex As Single = -100
+    Friend HoverRowTop As Single = -100
     Friend CellSize As SizeF
 
 #If Not ver = "0" Then

@@ -16,19 +16,19 @@ Partial Module DateRangeHelper
 
             ' In spreadsheet mode the rule comes from the settings dialog, so that dialog must
             ' hold the rule before export. Otherwise the rule comes from the current page.
-            ' ScheduleModule.CurrentIndex must point at a valid page in every mode, since the loop
+            ' ScheduleModule.CurrentPortfolioIndex must point at a valid page in every mode, since the loop
             ' reads the fiscal year-end month from it.
             If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then
                 adjustRule = My.Forms.frmExportToExcel._selectedConsolidatedLevel
             Else
-                Dim clPage = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                Dim clPage = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                 adjustRule = clPage.ConsolidatedLevel
             End If
         Else
             If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then
                 adjustRule = My.Forms.frmExportToExcel._selectedLeaseLevel
             Else
-                Dim clPage = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                Dim clPage = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                 adjustRule = clPage.LeaseLevel
             End If
         End If
@@ -250,7 +250,7 @@ Partial Module DateRangeHelper
                 ' A year also closes at a sequence break, but only when the breaking entry falls
                 ' in the fiscal year-end month. A break in any other month does not end the year. The
                 ' last entry always closes it.
-                If clAccount.IsSequenceBreak(cEntryIndex) And clPayment.Date.Month = ScheduleModule.Pages(ScheduleModule.CurrentIndex).FiscalYearEndMonth Then cEndsYear = True
+                If clAccount.IsSequenceBreak(cEntryIndex) And clPayment.Date.Month = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).FiscalYearEndMonth Then cEndsYear = True
             End If
             If cEndsYear Then
                 ' cRow already points at the next free row, so cRow - 1 is the last
@@ -262,7 +262,7 @@ Partial Module DateRangeHelper
                     Next
                 End If
                 Dim cYear As Integer = clPayment.Date.Year
-                Dim clPage = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                Dim clPage = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                 ' The label is the entry's calendar year, plus one when its month is later than
                 ' the fiscal year-end month. Example with year-end month 7: an entry in month 9 of year
                 ' Y gets Y+1. Month 7 of Y stays Y, because the test is strictly less. Month 3 of
@@ -397,12 +397,12 @@ Partial Module DateRangeHelper
         DrawCellBorders(1, 1, 5, cRow, True)
         DrawCellBorders(9, 9, 5, cRow, True)
 
-        ' The band is 20 cells wide. It starts 8% of a row above PageIndex and is 1.2 rows tall,
+        ' The band is 20 cells wide. It starts 8% of a row above HoverRowTop and is 1.2 rows tall,
         ' so it overhangs by 0.08 of a row above and 0.12 below. An alpha of 35 out of 255 lets
         ' the text under it show.
         If Options.Mode = DateRangeHelper.OutputMode.Screen Then
             Dim clRect As New Rectangle
-            clRect.Y = CInt(PageIndex - CellSize.Height * 0.08)
+            clRect.Y = CInt(HoverRowTop - CellSize.Height * 0.08)
             clRect.Height = CInt(CellSize.Height * 1.2)
             clRect.X = 0
             clRect.Width = CInt(CellSize.Width * 20)

@@ -18,8 +18,8 @@ Module ProjectFile
         Dim batch As ScheduleModule.ExportBatch
 
         If TransferFile(batch, filePath, False) Then
-            ScheduleModule.Pages.Add(batch)                'add to list of open files
-            ScheduleModule.CurrentIndex = ScheduleModule.Pages.Count - 1
+            ScheduleModule.Portfolios.Add(batch)                'add to list of open files
+            ScheduleModule.CurrentPortfolioIndex = ScheduleModule.Portfolios.Count - 1
         End If
     End Sub
 
@@ -288,8 +288,8 @@ Module ProjectFile
             'read version
             fileVersion = reader.ReadSingle
 
-            ' Rate is not taken from the file. It always comes from DateRangeHelper.ZoomFactor.
-            batch.FileVersion = DateRangeHelper.ZoomFactor
+            ' FileVersion is not taken from the file. It always comes from DateRangeHelper.CurrentFileVersion.
+            batch.FileVersion = DateRangeHelper.CurrentFileVersion
 
             'read file 
             '=====================
@@ -329,7 +329,7 @@ Module ProjectFile
 
             End Select
 
-            batch.FileVersion = DateRangeHelper.ZoomFactor
+            batch.FileVersion = DateRangeHelper.CurrentFileVersion
 
             Return batch
 

@@ -465,7 +465,7 @@ Partial Module ScheduleModule
             startYear = year
 
             ' The body runs before the test, so the loop always steps back at least one month. It
-            ' ends only if Pages(CurrentIndex).FiscalYearEndMonth is between 1 and 12.
+            ' ends only if Portfolios(CurrentPortfolioIndex).FiscalYearEndMonth is between 1 and 12.
             Do
 
                 startMonth -= 1
@@ -477,7 +477,7 @@ Partial Module ScheduleModule
 
                 End If
 
-            Loop Until startMonth = Pages(CurrentIndex).FiscalYearEndMonth
+            Loop Until startMonth = Portfolios(CurrentPortfolioIndex).FiscalYearEndMonth
 
 
             Dim startKey As Integer,

@@ -9,11 +9,11 @@ Partial Module ScheduleModule
 
     Partial Friend Structure ExportBatch
 
-        Sub MergeSections()
+        Sub ConsolidateLeases()
 
-            ' ExportBatch is a structure, so page is a copy; the merged section reaches Pages only
+            ' ExportBatch is a structure, so page is a copy; the merged section reaches Portfolios only
             ' through the write-back at the end of this method.
-            Dim page As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+            Dim page As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
             Dim combined As ScheduleModule.LedgerAccount = page.Consolidated
 
             ' Resets the combined section. StartDate starts at Date.MaxValue and the later dates
@@ -170,7 +170,7 @@ Partial Module ScheduleModule
             With Me
                 page.Consolidated = combined
                 ' Without this write-back the merged combined would be lost, because page is a copy.
-                Pages(CurrentIndex) = page
+                Portfolios(CurrentPortfolioIndex) = page
             End With
 
         End Sub
@@ -222,14 +222,14 @@ Partial Module ScheduleModule
             ' a worksheet.
             DateRangeHelper.Options.Workbook.DeleteWorksheet(StringTable.ReadString(16383))
 
-            Dim baseName As String = Pages(CurrentIndex).BaseName
-            Dim fileName As String = IO.Path.Combine(Pages(CurrentIndex).FolderPath, _
+            Dim baseName As String = Portfolios(CurrentPortfolioIndex).BaseName
+            Dim fileName As String = IO.Path.Combine(Portfolios(CurrentPortfolioIndex).FolderPath, _
                                                baseName + ".xlsx")
             ' Finds an unused name by trying BaseName.xlsx, then BaseName(1).xlsx,
             ' BaseName(2).xlsx and so on.
             Dim copyNumber As Integer = 1
             While IO.File.Exists(fileName)
-                fileName = IO.Path.Combine(Pages(CurrentIndex).FolderPath, _
+                fileName = IO.Path.Combine(Portfolios(CurrentPortfolioIndex).FolderPath, _
                                                baseName + "(" + copyNumber.ToString() + ").xlsx")
                 copyNumber += 1
             End While

@@ -11,17 +11,17 @@ Partial Module ScheduleModule
 #Region "Objects to save"
 
     ''' <summary>
-    ''' Index into Pages of the page that the Friend helpers below read and write. It must point at
+    ''' Index into Portfolios of the page that the Friend helpers below read and write. It must point at
     ''' an existing page before any of them runs.
     ''' </summary>
-    Friend CurrentIndex As Int32
+    Friend CurrentPortfolioIndex As Int32
 
     ''' <summary>
-    ''' ExportBatch is a structure, so Pages(i) hands back a copy. A change to a page sticks only
-    ''' once that copy is stored back into Pages, as MarkCurrentModified and SetCurrentEntryIndex
+    ''' ExportBatch is a structure, so Portfolios(i) hands back a copy. A change to a page sticks only
+    ''' once that copy is stored back into Portfolios, as MarkCurrentModified and SetCurrentLeaseIndex
     ''' do.
     ''' </summary>
-    Friend Pages As New List(Of ExportBatch)
+    Friend Portfolios As New List(Of ExportBatch)
     Friend PendingPages As New List(Of ExportBatch)
 
     Partial Friend Structure ExportBatch
@@ -46,19 +46,19 @@ Partial Module ScheduleModule
         ''' The selection is moved to the last account only when it now points past the end. When
         ''' the list becomes empty, SelectedLeaseIndex is left as it was.
         ''' </summary>
-        Friend Sub RemoveEntryAt(ByVal index As Int32)
+        Friend Sub RemoveLeaseAt(ByVal index As Int32)
             Leases.RemoveAt(index)
             If Leases.Count > 0 Then
                 If SelectedLeaseIndex <= Leases.Count - 1 Then
                 Else
-                    SetCurrentEntryIndex(
+                    SetCurrentLeaseIndex(
                         Leases.Count - 1 _
                         )
                 End If
             End If
         End Sub
 
-        Friend Sub AddEntry()
+        Friend Sub AddLease()
             Dim account As LedgerAccount
 
             account = New LedgerAccount
@@ -119,9 +119,9 @@ Partial Module ScheduleModule
             account.LeaseName = code
             Leases.Add(account)
 
-            ' SetCurrentEntryIndex writes to Pages(CurrentIndex), so the selection lands on the
+            ' SetCurrentLeaseIndex writes to Portfolios(CurrentPortfolioIndex), so the selection lands on the
             ' current page.
-            SetCurrentEntryIndex(
+            SetCurrentLeaseIndex(
                 Leases.Count - 1)
         End Sub
     End Structure
@@ -129,28 +129,28 @@ Partial Module ScheduleModule
     Friend Sub MarkCurrentModified()
         Dim page As ExportBatch
 
-        ' Read, change, write back. Setting the field on Pages(CurrentIndex) directly would only
+        ' Read, change, write back. Setting the field on Portfolios(CurrentPortfolioIndex) directly would only
         ' change a temporary copy.
-        page = Pages(CurrentIndex)
+        page = Portfolios(CurrentPortfolioIndex)
         page.IsModified = True
-        Pages(CurrentIndex) = page
+        Portfolios(CurrentPortfolioIndex) = page
     End Sub
 
-    Friend Sub AddPage()
+    Friend Sub AddPortfolio()
         Dim counter As Integer = 1
         Dim pageName As String
         pageName = StringTable.ReadString(15862)
         ' With no pages the base name is used as is. Otherwise the scan restarts after each
         ' collision until no page has the candidate name.
-        If (Pages.Count > 0) Then
+        If (Portfolios.Count > 0) Then
             Dim unique As Boolean
 
             Do
                 unique = True
 
-                For i As Int32 = 0 To Pages.Count - 1
+                For i As Int32 = 0 To Portfolios.Count - 1
                     Dim existing As ExportBatch =
-                            Pages(i)
+                            Portfolios(i)
                     If existing.Name = pageName Then
                         counter += 1
                         ' The counter starts at 1, so the first collision yields the name built
@@ -167,7 +167,7 @@ Partial Module ScheduleModule
         End If
 
         Dim newPage As New ExportBatch
-        newPage.FileVersion = DateRangeHelper.ZoomFactor
+        newPage.FileVersion = DateRangeHelper.CurrentFileVersion
         newPage.DisclosureYear = Today.Year
         ' GetFiscalYear puts months up to and including this value in the date's own year. With
         ' 12, every date maps to its calendar year.
@@ -184,34 +184,34 @@ Partial Module ScheduleModule
         newPage.FolderPath = My.Settings.LastFileOpenFolder
         newPage.IsModified = False
 
-        Pages.Add(newPage)
+        Portfolios.Add(newPage)
         ' The new page becomes the current page.
-        CurrentIndex = Pages.Count - 1
+        CurrentPortfolioIndex = Portfolios.Count - 1
     End Sub
 
-    Friend Sub SetCurrentEntryIndex(ByVal index As Int32)
+    Friend Sub SetCurrentLeaseIndex(ByVal index As Int32)
         ' An index outside the current page's accounts is ignored without an error. With no
         ' accounts, nothing changes.
         If (index >= 0 And
             index <=
-            Pages(CurrentIndex).Leases.Count - 1) Then
+            Portfolios(CurrentPortfolioIndex).Leases.Count - 1) Then
             Dim page As ExportBatch
 
-            page = Pages(CurrentIndex)
+            page = Portfolios(CurrentPortfolioIndex)
             page.SelectedLeaseIndex = index
-            Pages(CurrentIndex) = page
+            Portfolios(CurrentPortfolioIndex) = page
         End If
     End Sub
 
-    Friend Function GetCurrentEntryIndex() As Int32
-        Return Pages(CurrentIndex).SelectedLeaseIndex
+    Friend Function GetCurrentLeaseIndex() As Int32
+        Return Portfolios(CurrentPortfolioIndex).SelectedLeaseIndex
     End Function
 
     ''' <summary>
     ''' True only when every listed field matches and Payments match line by line in the same order.
     ''' Schedule takes no part in the comparison.
     ''' </summary>
-    Public Function AreEntriesEqual(ByVal first As LedgerAccount,
+    Public Function AreLeasesEqual(ByVal first As LedgerAccount,
                                     ByVal second As LedgerAccount) As Boolean
         Dim result As Boolean
 
@@ -423,7 +423,7 @@ Partial Module ScheduleModule
     ''' Payments and Schedule on the returned value are replaced with new List instances filled from
     ''' source.
     ''' </summary>
-    Friend Function CloneEntry(ByVal source As LedgerAccount) As LedgerAccount
+    Friend Function CloneLease(ByVal source As LedgerAccount) As LedgerAccount
         Dim clone As LedgerAccount = source
 
         With clone

@@ -11,8 +11,8 @@ Partial Public Class MainForm
     ''' columns 1 and 2, figures columns 3 to 8.
     ''' </summary>
     Friend Sub PopulateDisclosures()
-        If ScheduleModule.Pages.Count = 0 Then Exit Sub
-        Dim page As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        If ScheduleModule.Portfolios.Count = 0 Then Exit Sub
+        Dim page As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         Dim year As Integer = page.DisclosureYear
         Dim month As Integer = page.FiscalYearEndMonth
         Dim row As Integer = 1

@@ -8,17 +8,17 @@ Partial Public Class MainForm
     Private _shadeBitmapAlt As Bitmap
 
     ''' <summary>
-    ''' Pages are closed one at a time until none remain. If any ClosePortfolio call returns False,
+    ''' Portfolios are closed one at a time until none remain. If any ClosePortfolio call returns False,
     ''' the form stays open and the remaining pages stay open.
     ''' </summary>
     Private Sub frmMain_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
-        If ScheduleModule.Pages.Count > 0 Then
+        If ScheduleModule.Portfolios.Count > 0 Then
             Do
                 If Not ClosePortfolio() Then
                     e.Cancel = True
                     Exit Do
                 End If
-            Loop While ScheduleModule.Pages.Count <> 0
+            Loop While ScheduleModule.Portfolios.Count <> 0
         End If
     End Sub
 
@@ -28,21 +28,21 @@ Partial Public Class MainForm
         Else
             ' This skips the change when no page is open or the current page has no leases. The
             ' picture is still refreshed below.
-            If (ScheduleModule.Pages.Count > 0 AndAlso ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Count > 0) Then
+            If (ScheduleModule.Portfolios.Count > 0 AndAlso ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases.Count > 0) Then
                 If (rbtCombinedDetail.Checked) Then
-                    ' The batch is read out, changed and written back into Pages, so the change is
+                    ' The batch is read out, changed and written back into Portfolios, so the change is
                     ' stored even if ExportBatch is a structure.
-                    Dim detailBatch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                    Dim detailBatch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                     detailBatch.ConsolidatedLevel = ScheduleModule.AdjustmentRule.None
-                    ScheduleModule.Pages(ScheduleModule.CurrentIndex) = detailBatch
+                    ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = detailBatch
                 ElseIf (rbtCombinedMonthly.Checked) Then
-                    Dim monthlyBatch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                    Dim monthlyBatch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                     monthlyBatch.ConsolidatedLevel = ScheduleModule.AdjustmentRule.Monthly
-                    ScheduleModule.Pages(ScheduleModule.CurrentIndex) = monthlyBatch
+                    ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = monthlyBatch
                 Else
-                    Dim yearlyBatch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                    Dim yearlyBatch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                     yearlyBatch.ConsolidatedLevel = ScheduleModule.AdjustmentRule.Yearly
-                    ScheduleModule.Pages(ScheduleModule.CurrentIndex) = yearlyBatch
+                    ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = yearlyBatch
                 End If
             End If
             pbCombinedAmort.Refresh()
@@ -127,26 +127,26 @@ Partial Public Class MainForm
 
     ' *************** Edit Lease *******************
     Private Sub EditLease(ByVal leaseTag As Integer, Optional cancelRemove As Boolean = False)
-        ScheduleModule.SetCurrentEntryIndex(leaseTag)
+        ScheduleModule.SetCurrentLeaseIndex(leaseTag)
 
         ' The dialog gets a clone, taken before it opens, of the current lease.
-        My.Forms.frmEditLease._lease = ScheduleModule.CloneEntry(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()))
+        My.Forms.frmEditLease._lease = ScheduleModule.CloneLease(ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()))
 
         ShadeForm(True)
         If (My.Forms.frmEditLease.ShowDialog() = DialogResult.Cancel) Then
             ' cancelRemove is set for a lease that was just added, so Cancel deletes it.
             If (cancelRemove = True) Then
-                ScheduleModule.Pages(ScheduleModule.CurrentIndex).RemoveEntryAt(ScheduleModule.GetCurrentEntryIndex())
+                ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).RemoveLeaseAt(ScheduleModule.GetCurrentLeaseIndex())
                 ScheduleModule.MarkCurrentModified()
                 RefreshLayout()
             Else
                 ' Cancel on an existing lease writes the dialog's _lease back over the entry.
-                ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = My.Forms.frmEditLease._lease
+                ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = My.Forms.frmEditLease._lease
                 RefreshLayout()
             End If
         Else
             ScheduleModule.MarkCurrentModified()
-            SelectLease(ScheduleModule.GetCurrentEntryIndex(), True)
+            SelectLease(ScheduleModule.GetCurrentLeaseIndex(), True)
         End If
 
         ' After the refresh, this reselects the row whose Tag matches leaseTag and clears the
@@ -204,9 +204,9 @@ Partial Public Class MainForm
 
     Private Sub btnNew_Click(sender As Object, e As EventArgs) Handles btnNew.Click
         Dim selectedLease As Integer
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).AddEntry()
-        ' AddEntry appends, so the new lease is the last index.
-        selectedLease = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Count - 1
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).AddLease()
+        ' AddLease appends, so the new lease is the last index.
+        selectedLease = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases.Count - 1
         ' Passing True means Cancel in the dialog removes the empty new lease.
         EditLease(selectedLease, True)
     End Sub
@@ -257,7 +257,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub NewPortfolio()
-        ScheduleModule.AddPage()
+        ScheduleModule.AddPortfolio()
         btnListOfLeases.PerformClick()
         txtPortfolioName.Select()
         txtPortfolioName.SelectAll()
@@ -315,18 +315,18 @@ Partial Public Class MainForm
         End If
         ' This lists the code of every selected lease in the confirmation text.
         For currentIndex As Integer = grdLeases.SelectedRows.Count - 1 To 0 Step -1
-            textMsg += StringTable.ReadString(8043) + ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)).LeaseName + StringTable.ReadString(12962)
+            textMsg += StringTable.ReadString(8043) + ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)).LeaseName + StringTable.ReadString(12962)
         Next
         If MsgBox(textMsg, vbYesNo) = vbYes Then
             ' Indexes are walked from highest to lowest, so each removal does not shift the lower
             ' indexes still to be matched. The grid is not refreshed until all removals are done,
             ' so the row Tags still hold the old indexes.
-            For leaseIndex As Integer = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Count - 1 To 0 Step -1
+            For leaseIndex As Integer = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases.Count - 1 To 0 Step -1
                 Dim numRows As Integer = grdLeases.Rows.Count - 1
                 For currentIndex As Integer = 0 To numRows
                     If (grdLeases.Rows(currentIndex).Tag = leaseIndex) Then
                         If (grdLeases.Rows(currentIndex).Selected) Then
-                            ScheduleModule.Pages(ScheduleModule.CurrentIndex).RemoveEntryAt(leaseIndex)
+                            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).RemoveLeaseAt(leaseIndex)
                         End If
                         Exit For
                     End If
@@ -339,12 +339,12 @@ Partial Public Class MainForm
 
     Private Sub btnCopy_Click(sender As Object, e As EventArgs) Handles btnCopy.Click
         For currentIndex As Integer = grdLeases.SelectedRows.Count - 1 To 0 Step -1
-            Dim copiedLease As ScheduleModule.LedgerAccount = ScheduleModule.CloneEntry(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)))
+            Dim copiedLease As ScheduleModule.LedgerAccount = ScheduleModule.CloneLease(ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(CInt(grdLeases.Rows(grdLeases.SelectedRows(currentIndex).Index).Tag)))
             ' The copy gets a prefix on its LeaseName so it can be told apart from its source.
             copiedLease.LeaseName = StringTable.ReadString(12967) + copiedLease.LeaseName
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Add(copiedLease)
+            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases.Add(copiedLease)
             ' Each copy is appended, so its index is the last one.
-            SelectLease(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Count - 1, False)
+            SelectLease(ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases.Count - 1, False)
         Next
         ScheduleModule.MarkCurrentModified()
         RefreshLayout()

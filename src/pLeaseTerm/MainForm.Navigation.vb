@@ -24,7 +24,7 @@ Partial Public Class MainForm
                 Case btnConsolidated.Name
                     ' The consolidated tab of the current page is prepared before its panel is
                     ' made visible.
-                    ScheduleModule.Pages(ScheduleModule.CurrentIndex).MergeSections()
+                    ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).ConsolidateLeases()
                     oButton.BackColor = Color.LightGray
 
                     btnListOfLeases.BackColor = SystemColors.Control
@@ -80,7 +80,7 @@ Partial Public Class MainForm
         If e.Location <> Nothing Then
             ' Snaps to the top pixel of the row under the pointer. Int floors, so with a height of
             ' 20 and Y = 47 this gives Int(2.35) * 20 = 40.
-            DateRangeHelper.PageIndex = Int(e.Location.Y / DateRangeHelper.CellSize.Height) * DateRangeHelper.CellSize.Height
+            DateRangeHelper.HoverRowTop = Int(e.Location.Y / DateRangeHelper.CellSize.Height) * DateRangeHelper.CellSize.Height
             pbCombinedAmort.Refresh()
         End If
     End Sub
@@ -88,7 +88,7 @@ Partial Public Class MainForm
     Private Sub PbCombinedAmort_MouseLeave(sender As Object, e As EventArgs) Handles pbCombinedAmort.MouseLeave
         ' A negative value lies above every row top that MouseMove produces for points inside the
         ' box.
-        DateRangeHelper.PageIndex = -100
+        DateRangeHelper.HoverRowTop = -100
         pbCombinedAmort.Refresh()
     End Sub
 

@@ -13,23 +13,23 @@ Partial Public Class MainForm
         For i As Integer = menuItemPortfolio.DropDownItems.Count - 1 To 7 Step -1
             menuItemPortfolio.DropDownItems.RemoveAt(i)
         Next
-        If ScheduleModule.Pages.Count > 0 Then
+        If ScheduleModule.Portfolios.Count > 0 Then
             menuItemPortfolio.DropDownItems.Add(StringTable.ReadString(6302))
             ' Tag -1 marks this heading item so the click handler ignores it.
             menuItemPortfolio.DropDownItems.Item(menuItemPortfolio.DropDownItems.Count - 1).Tag = -1
-            For i As Integer = 0 To ScheduleModule.Pages.Count - 1
+            For i As Integer = 0 To ScheduleModule.Portfolios.Count - 1
                 Dim lease As New ToolStripMenuItem
                 Dim tsmi As ToolStripMenuItem = lease
-                tsmi.Text = ScheduleModule.Pages(i).Name
-                ' The tag is the index into Pages that the click handler makes current.
+                tsmi.Text = ScheduleModule.Portfolios(i).Name
+                ' The tag is the index into Portfolios that the click handler makes current.
                 lease.Tag = i
-                If i = ScheduleModule.CurrentIndex Then
+                If i = ScheduleModule.CurrentPortfolioIndex Then
                     lease.Checked = True
                 End If
                 Dim index As Integer = menuItemPortfolio.DropDownItems.Add(lease)
             Next
         End If
-        If ScheduleModule.Pages.Count = 0 Then
+        If ScheduleModule.Portfolios.Count = 0 Then
             menuItemFileSave.Enabled = False
             menuItemFileSaveAs.Enabled = False
             menuItemFileClose.Enabled = False
@@ -45,7 +45,7 @@ Partial Public Class MainForm
     ''' </summary>
     Private Sub UpdateView()
         Dim lease As ScheduleModule.ExportBatch
-        If ScheduleModule.Pages.Count = 0 Then
+        If ScheduleModule.Portfolios.Count = 0 Then
             SetPortfolioControlsEnabled(False)
             SetLeaseViewVisible(False)
 
@@ -59,7 +59,7 @@ Partial Public Class MainForm
             Exit Sub
         Else
             SetLeaseViewVisible(True)
-            lease = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex)
+            lease = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
             ' This enables cmbDisclosureYear unconditionally. The accounts check below must run
             ' afterwards to disable it again for a portfolio without leases.
             SetPortfolioControlsEnabled(True)
@@ -80,7 +80,7 @@ Partial Public Class MainForm
                     cmbAccountingStandard.SelectedIndex = 1
             End Select
 
-            If ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Leases.Count = 0 Then
+            If ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases.Count = 0 Then
                 'there are no leases loaded
                 btnListOfLeases.Enabled = True
                 btnConsolidated.Enabled = False
@@ -100,7 +100,7 @@ Partial Public Class MainForm
                 Dim maxDate As Date = Date.MinValue
 
                 'get min start and max end date in the leases loaded into the portfolio
-                For Each lse As ScheduleModule.LedgerAccount In ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Leases
+                For Each lse As ScheduleModule.LedgerAccount In ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases
                     If lse.StartDate < minDate Then
                         minDate = lse.StartDate
                     End If
@@ -122,8 +122,8 @@ Partial Public Class MainForm
 
                 Dim startYear As Date = minDate
 
-                Dim firstDay As Integer = ScheduleModule.GetFiscalYear(startYear, ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).FiscalYearEndMonth)
-                Dim lastDay As Integer = ScheduleModule.GetFiscalYear(maxDate, ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).FiscalYearEndMonth)
+                Dim firstDay As Integer = ScheduleModule.GetFiscalYear(startYear, ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).FiscalYearEndMonth)
+                Dim lastDay As Integer = ScheduleModule.GetFiscalYear(maxDate, ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).FiscalYearEndMonth)
 
                 Dim activeYear As Integer = lease.DisclosureYear
 
@@ -148,7 +148,7 @@ Partial Public Class MainForm
                     End If
                 End If
 
-                Select Case ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).ConsolidatedLevel
+                Select Case ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).ConsolidatedLevel
                     Case ScheduleModule.AdjustmentRule.None
                         rbtCombinedDetail.Checked = True
                     Case ScheduleModule.AdjustmentRule.Monthly
@@ -167,7 +167,7 @@ Partial Public Class MainForm
     Friend Sub RefreshLeaseGrid()
         'update the grid with the lease information.
         Dim selrows As New List(Of Integer)
-        If ScheduleModule.Pages.Count = 0 OrElse ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Leases.Count = 0 Then
+        If ScheduleModule.Portfolios.Count = 0 OrElse ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases.Count = 0 Then
             grdLeases.Rows.Clear()
             Exit Sub
         Else
@@ -178,8 +178,8 @@ Partial Public Class MainForm
                 If grdLeases.Rows.Item(i).Selected = True Then selrows.Add(grdLeases.Rows.Item(i).Tag)
             Next
             grdLeases.Rows.Clear()
-            For i = 0 To ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Leases.Count - 1
-                Dim l As ScheduleModule.LedgerAccount = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex).Leases.Item(i)
+            For i = 0 To ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases.Count - 1
+                Dim l As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases.Item(i)
                 Dim ld As DateRangeHelper.PeriodResult = DateRangeHelper.DescribePeriod(l.StartDate, l.EndDate)
                 Dim periodMonth As String = ld.Description
                 Dim element As String = ""
@@ -322,7 +322,7 @@ Partial Public Class MainForm
     ''' </summary>
     Private Function SavePortfolio(Optional ByVal SaveAs As Boolean = False) As DialogResult
 
-        Dim leasePortfolio As ScheduleModule.ExportBatch = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex)
+        Dim leasePortfolio As ScheduleModule.ExportBatch = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
 
         ' Only a portfolio with IsFileOpen True and a writable FileHandle is saved straight to
         ' FilePath. A read-only handle turns the save into Save As.
@@ -346,10 +346,10 @@ Partial Public Class MainForm
                     leasePortfolio.IsFileOpen = False
                 End If
 
-                ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = leasePortfolio
+                ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex) = leasePortfolio
                 If ProjectFile.Save(leasePortfolio, frmFileSave.FileName) Then
                     leasePortfolio.IsModified = False
-                    ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = leasePortfolio
+                    ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex) = leasePortfolio
                 Else
                     DlgResult = DialogResult.Cancel
                 End If
@@ -365,7 +365,7 @@ Partial Public Class MainForm
             Dim saved As Boolean = ProjectFile.Save(leasePortfolio, leasePortfolio.FilePath)
             If saved Then
                 leasePortfolio.IsModified = False
-                ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = leasePortfolio
+                ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex) = leasePortfolio
             End If
             RefreshLayout()
             Return If(saved, DialogResult.OK, DialogResult.Cancel)
@@ -377,22 +377,22 @@ Partial Public Class MainForm
     ''' Closes the currently selected portfolio.
     ''' </summary>
     Friend Function ClosePortfolio() As Boolean
-        If ScheduleModule.Pages.Count = 0 Then
+        If ScheduleModule.Portfolios.Count = 0 Then
             Return False
         End If
         Dim okayToClose As Boolean = True
-        Dim leasePortfolio As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim leasePortfolio As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
 
         If leasePortfolio.IsModified Then
 
             Dim s = StringTable.ReadString(9764)
-            Dim leasePortfolio2 As ScheduleModule.ExportBatch = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex)
+            Dim leasePortfolio2 As ScheduleModule.ExportBatch = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
 
             ' MsgBoxResult and DialogResult share the same values for Yes and Cancel, which these
             ' comparisons rely on. Answering No closes without saving.
             Dim Result As DialogResult = MsgBox(s & leasePortfolio2.BaseName & StringTable.ReadString(9827), MsgBoxStyle.YesNoCancel, StringTable.ReadString(4315))
             If Result = DialogResult.Yes Then
-                Dim leasePortfolio3 As ScheduleModule.ExportBatch = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex)
+                Dim leasePortfolio3 As ScheduleModule.ExportBatch = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
                 ' SaveAs is passed as Not IsFileOpen, so a portfolio without IsFileOpen is always saved
                 ' through the dialog.
                 Result = SavePortfolio(Not leasePortfolio3.IsFileOpen)
@@ -403,23 +403,23 @@ Partial Public Class MainForm
         End If
 
         If okayToClose Then
-            If ScheduleModule.Pages(ScheduleModule.CurrentIndex).IsFileOpen Then
-                Dim leasePortfolio2 As ScheduleModule.ExportBatch = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex)
+            If ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).IsFileOpen Then
+                Dim leasePortfolio2 As ScheduleModule.ExportBatch = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
                 leasePortfolio2.FileHandle.Dispose()
 
             End If
 
-            ScheduleModule.Pages.RemoveAt(ScheduleModule.CurrentIndex)
-            If ScheduleModule.Pages.Count > 0 Then
-                ' Closing the last entry leaves CurrentIndex past the end, so it is pulled back to
+            ScheduleModule.Portfolios.RemoveAt(ScheduleModule.CurrentPortfolioIndex)
+            If ScheduleModule.Portfolios.Count > 0 Then
+                ' Closing the last entry leaves CurrentPortfolioIndex past the end, so it is pulled back to
                 ' the new last portfolio. For example, with 3 pages, closing index 2 leaves 2
-                ' pages and CurrentIndex becomes 1.
-                If ScheduleModule.CurrentIndex > ScheduleModule.Pages.Count - 1 Then ScheduleModule.CurrentIndex = ScheduleModule.Pages.Count - 1
+                ' pages and CurrentPortfolioIndex becomes 1.
+                If ScheduleModule.CurrentPortfolioIndex > ScheduleModule.Portfolios.Count - 1 Then ScheduleModule.CurrentPortfolioIndex = ScheduleModule.Portfolios.Count - 1
                 SelectLease(-1, False)
             Else
-                ' With no portfolios left, the index is reset to 0. The views check Pages.Count
-                ' before reading Pages at CurrentIndex.
-                ScheduleModule.CurrentIndex = 0
+                ' With no portfolios left, the index is reset to 0. The views check Portfolios.Count
+                ' before reading Portfolios at CurrentPortfolioIndex.
+                ScheduleModule.CurrentPortfolioIndex = 0
             End If
 
             'close other data/reports that were displayed
@@ -436,8 +436,8 @@ Partial Public Class MainForm
 
         Dim response As Boolean = False
 
-        If ScheduleModule.Pages.Count = 1 Then
-            Dim l = ScheduleModule.Pages.Item(0)
+        If ScheduleModule.Portfolios.Count = 1 Then
+            Dim l = ScheduleModule.Portfolios.Item(0)
             ' Only a portfolio with IsModified and IsFileOpen both False is closed, so ClosePortfolio
             ' shows no save prompt. True means it was closed.
             If Not l.IsModified AndAlso Not l.IsFileOpen Then
@@ -506,11 +506,11 @@ Partial Public Class MainForm
     Private Sub OnPortfolioMenuItemClick(ByVal sender As Object, ByVal e As ToolStripItemClickedEventArgs) Handles menuItemPortfolio.DropDownItemClicked
 
         If SuppressEvents Then Exit Sub
-        ' Tag -1 is the heading added by RebuildPortfolioMenu. Other tags are indexes into Pages.
+        ' Tag -1 is the heading added by RebuildPortfolioMenu. Other tags are indexes into Portfolios.
         If e.ClickedItem.Tag = -1 Then
             Exit Sub
         Else
-            ScheduleModule.CurrentIndex = e.ClickedItem.Tag
+            ScheduleModule.CurrentPortfolioIndex = e.ClickedItem.Tag
             RefreshLayout()
         End If
 

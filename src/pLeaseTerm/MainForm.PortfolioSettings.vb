@@ -8,18 +8,18 @@ Partial Public Class MainForm
 
         If SuppressEvents Then Exit Sub
 
-        If ScheduleModule.Pages.Count > 0 Then
-            With ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        If ScheduleModule.Portfolios.Count > 0 Then
+            With ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                 ' The name is compared trimmed, so adding or removing only outer spaces never
                 ' marks the portfolio modified.
                 If .Name = Trim(txtPortfolioName.Text) Then
                 Else
-                    Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex)
+                    Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
                     With batch
                         .Name = Trim(txtPortfolioName.Text)
                         .IsModified = True
-                        ' Store the edited batch back into Pages so the list holds the new name.
-                        ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = batch
+                        ' Store the edited batch back into Portfolios so the list holds the new name.
+                        ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex) = batch
                     End With
                 End If
             End With
@@ -45,13 +45,13 @@ Partial Public Class MainForm
 
         If SuppressEvents Then Exit Sub
 
-        Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         With batch
             ' SelectedIndex is zero-based and months run 1 to 12, e.g. index 5 is stored as 6.
             If .FiscalYearEndMonth = cmbFYEMonth.SelectedIndex + 1 Then
             Else
                 .FiscalYearEndMonth = cmbFYEMonth.SelectedIndex + 1
-                ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = batch
+                ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex) = batch
                 ScheduleModule.MarkCurrentModified()
                 SelectLease(-1, True)
             End If
@@ -75,11 +75,11 @@ Partial Public Class MainForm
 
         If SuppressEvents Then Exit Sub
 
-        Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         With batch
             If .DisclosureYear <> cmbDisclosureYear.SelectedItem Then
                 .DisclosureYear = cmbDisclosureYear.SelectedItem
-                ScheduleModule.Pages.Item(ScheduleModule.CurrentIndex) = batch
+                ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex) = batch
                 ScheduleModule.MarkCurrentModified()
                 RefreshLayout()
             End If
@@ -102,12 +102,12 @@ Partial Public Class MainForm
 
         If SuppressEvents Then Exit Sub
 
-        Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         With batch
             If cmbAccountingStandard.Text = StringTable.ReadString(636) Then
                 If .AccountingStandard = ScheduleModule.Frequency2.On Then
                     .AccountingStandard = ScheduleModule.Frequency2.Off
-                    ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
+                    ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = batch
                     ScheduleModule.MarkCurrentModified()
                     SelectLease(-1, True)
                 End If
@@ -133,7 +133,7 @@ Partial Public Class MainForm
 
                     If blnProceed = True Then
                         .AccountingStandard = ScheduleModule.Frequency2.On
-                        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
+                        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = batch
                         ' Each account is read by index, changed and stored back at the same index
                         ' so the list holds the new LeaseType.
                         For i As Integer = 0 To .Leases.Count - 1
@@ -196,10 +196,10 @@ Partial Public Class MainForm
 
             ' Nothing is drawn while the panel is hidden, there are no pages, or the current page
             ' has no accounts.
-            If ScheduleModule.Pages.Count > 0 Then
-                With ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+            If ScheduleModule.Portfolios.Count > 0 Then
+                With ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                     If .Leases.Count > 0 Then
-                        DateRangeHelper.ExportSchedule(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Consolidated)
+                        DateRangeHelper.ExportSchedule(ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Consolidated)
                     End If
                 End With
             End If

@@ -114,9 +114,9 @@ Partial Public Class MainForm
 
     Friend Sub SelectLease(ByVal LeaseNumber As Integer, ByVal Refresh As Boolean)
 
-        ' This acts only on the page at ScheduleModule.CurrentIndex, so that index must point into
-        ' Pages before this is called.
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).ProcessSchedules(LeaseNumber)
+        ' This acts only on the page at ScheduleModule.CurrentPortfolioIndex, so that index must point into
+        ' Portfolios before this is called.
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).ProcessSchedules(LeaseNumber)
 
         If Refresh Then RefreshLayout()
 

@@ -12,10 +12,10 @@ Partial Public Class frmEditLease
     ''' </summary>
     Private Sub SaveAssetClass(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbAssetClass.SelectedValueChanged
         If _isUpdating Then Exit Sub
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         If account.AssetClass <> Trim(cmbAssetClass.Text) Then
             account.AssetClass = Trim(cmbAssetClass.Text)
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
             ScheduleModule.MarkCurrentModified()
             RefreshView(False)
         End If
@@ -33,20 +33,20 @@ Partial Public Class frmEditLease
 
     Private Sub CompoundingPeriodChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbCompoundingPeriod.SelectedValueChanged
         If _isUpdating Then Exit Sub
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         ' Only these two texts change the grouping, and only when it differs, so any other text
         ' leaves the account untouched.
         If cmbCompoundingPeriod.Text = StringTable.ReadString(1687) Then
             If account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Monthly Then
                 account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly
-                ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+                ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
                 ScheduleModule.MarkCurrentModified()
                 RefreshView(True)
             End If
         ElseIf cmbCompoundingPeriod.Text = StringTable.ReadString(1670) Then
             If account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly Then
                 account.CompoundingPeriod = ScheduleModule.AccrualPeriod.Monthly
-                ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+                ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
                 ScheduleModule.MarkCurrentModified()
                 RefreshView(True)
             End If
@@ -63,7 +63,7 @@ Partial Public Class frmEditLease
 
     Private Sub LeaseBeginDateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dtpLeaseBeginDate.ValueChanged
         If _isUpdating Then Exit Sub
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         account.StartDate = dtpLeaseBeginDate.Value
         ' Compares the pickers, so the end picker still shows the old end date. If it is not after
         ' the new start, the end becomes one year after the start, less one day.
@@ -90,7 +90,7 @@ Partial Public Class frmEditLease
                 account.TerminationDate = account.StartDate.AddDays(1)
             End If
         End If
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
     End Sub
@@ -105,7 +105,7 @@ Partial Public Class frmEditLease
 
     Private Sub LeaseEndDateChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles dtpLeaseEndDate.ValueChanged
         If _isUpdating Then Exit Sub
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         account.EndDate = dtpLeaseEndDate.Value
         ' Mirrors the start-date rule: if the end is not after the start, the start becomes one
         ' year before the end, plus one day.
@@ -128,7 +128,7 @@ Partial Public Class frmEditLease
                 account.TerminationDate = account.EndDate.AddDays(-1)
             End If
         End If
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
     End Sub
@@ -146,9 +146,9 @@ Partial Public Class frmEditLease
                 2000)
             dtpUsefulLifeEndDate.Value = dtpLeaseBeginDate.Value.AddDays(1)
         End If
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         account.UsefulLifeEndDate = dtpUsefulLifeEndDate.Value
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
     End Sub
@@ -163,12 +163,12 @@ Partial Public Class frmEditLease
 
     Private Sub ResetPaymentSchedule(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSortAndMerge.Click
         If _isUpdating Then Exit Sub
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         While account.HasSummaryChanges()
             account.Schedule = account.ExpandSchedule()
             account.Payments = account.BuildSummaries()
         End While
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
     End Sub
@@ -185,15 +185,15 @@ Partial Public Class frmEditLease
         Dim newPmt As ScheduleModule.EntryLine
         Dim pmtIndex As Integer
         If rowNumber = -1 Then
-            pmt = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments.Last()
-            pmtIndex = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments.Count - 1
+            pmt = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments.Last()
+            pmtIndex = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments.Count - 1
             rowNumber = pmtIndex + 1
         ElseIf rowNumber = 0 Then
-            pmt = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments(0)
+            pmt = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(0)
             pmtIndex = 0
         Else
-            If rowNumber <= ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments.Count - 1 Then
-                pmt = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments(rowNumber - 1)
+            If rowNumber <= ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments.Count - 1 Then
+                pmt = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(rowNumber - 1)
                 pmtIndex = rowNumber - 1
             End If
         End If
@@ -231,7 +231,7 @@ Partial Public Class frmEditLease
                 Next
         End Select
         newPmt.Amount = pmt.Amount
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments.Insert(rowNumber, newPmt)
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments.Insert(rowNumber, newPmt)
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
         ' Reads the rebuilt row list after RefreshView, so the focus lands on the inserted row.

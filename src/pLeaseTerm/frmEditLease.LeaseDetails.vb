@@ -9,7 +9,7 @@ Partial Public Class frmEditLease
     ''' match the entry count and lays out one row per entry.
     ''' </summary>
     Private Sub LoadLeaseDetails()
-        Dim lease As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim lease As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         Dim lease_item As ScheduleModule.LedgerAccount = lease.Leases(lease.SelectedLeaseIndex)
 
         txtLeaseName.Text = lease_item.LeaseName
@@ -107,7 +107,7 @@ Partial Public Class frmEditLease
         End If
 
         ' This reads the same page as lease above.
-        Dim temp As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        Dim temp As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         Select Case temp.LeaseLevel
             Case ScheduleModule.AdjustmentRule.None
                 rbtLeaseDetail.Checked = True

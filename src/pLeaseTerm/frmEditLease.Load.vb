@@ -101,8 +101,8 @@ Partial Public Class frmEditLease
         End If
 
         If dataOK Then
-            Dim batch As Accounting.ScheduleModule.ExportBatch = Accounting.ScheduleModule.Pages(Accounting.ScheduleModule.CurrentIndex)
-            batch.ProcessSchedules(Accounting.ScheduleModule.GetCurrentEntryIndex())
+            Dim batch As Accounting.ScheduleModule.ExportBatch = Accounting.ScheduleModule.Portfolios(Accounting.ScheduleModule.CurrentPortfolioIndex)
+            batch.ProcessSchedules(Accounting.ScheduleModule.GetCurrentLeaseIndex())
         End If
 
         _isUpdating = True

@@ -26,8 +26,8 @@ Partial Public Class frmEditLease
         Dim O = CInt(ExampleButton.Tag)
         Dim Result As Integer = MsgBox(StringTable.ReadString(6110), MsgBoxStyle.YesNo, StringTable.ReadString(6173))
         If Result = MsgBoxResult.Yes Then
-            Dim LeaseItem As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-            Dim UnitItem As ScheduleModule.LedgerAccount = LeaseItem.Leases(ScheduleModule.GetCurrentEntryIndex())
+            Dim LeaseItem As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+            Dim UnitItem As ScheduleModule.LedgerAccount = LeaseItem.Leases(ScheduleModule.GetCurrentLeaseIndex())
             ' Later entries shift down by one, so other rows' Tags no longer match their entries
             ' until the view is redrawn.
             UnitItem.Payments.RemoveAt(O)
@@ -151,15 +151,15 @@ Partial Public Class frmEditLease
             _amountTextBox.Text = CStr(_defaultValues(Tag).SelectedIndex)
         End If
 
-        Dim CurrentUnitChargeProperty As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments(Tag)
+        Dim CurrentUnitChargeProperty As ScheduleModule.EntryLine = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(Tag)
         ' The model is written back and refreshed only when the count really changed, which avoids
         ' redrawing on every focus change.
         If CurrentUnitChargeProperty.Repeats <> CDbl(_amountTextBox.Text) Then
 
             CurrentUnitChargeProperty.Repeats = CInt(_amountTextBox.Text)
 
-            Dim LeaseInfo As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-            Dim UnitInfo As ScheduleModule.LedgerAccount = LeaseInfo.Leases(ScheduleModule.GetCurrentEntryIndex())
+            Dim LeaseInfo As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+            Dim UnitInfo As ScheduleModule.LedgerAccount = LeaseInfo.Leases(ScheduleModule.GetCurrentLeaseIndex())
             UnitInfo.Payments(Tag) = CurrentUnitChargeProperty
 
             ScheduleModule.MarkCurrentModified()
@@ -189,14 +189,14 @@ Partial Public Class frmEditLease
                 result = ScheduleModule.Frequency.Yearly
         End Select
 
-        Dim Lease As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
-        Dim UnitInfo As ScheduleModule.LedgerAccount = Lease.Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim Lease As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+        Dim UnitInfo As ScheduleModule.LedgerAccount = Lease.Leases(ScheduleModule.GetCurrentLeaseIndex())
         Dim ChargeInfo As ScheduleModule.EntryLine = UnitInfo.Payments(Tag)
         If ChargeInfo.Frequency = result Then
             'nothing has changed, return
         Else
             ChargeInfo.Frequency = result
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments(Tag) = ChargeInfo
+            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(Tag) = ChargeInfo
             ScheduleModule.MarkCurrentModified()
             'update totals when property has changed
             RefreshView(True)

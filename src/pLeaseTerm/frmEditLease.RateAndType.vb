@@ -199,12 +199,12 @@ Partial Public Class frmEditLease
 
         ' The record is compared first, so a change that leaves the trimmed name the same does not
         ' mark the entry modified.
-        If ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).LeaseName <> Trim(Me.txtLeaseName.Text) Then
-            Dim T As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        If ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).LeaseName <> Trim(Me.txtLeaseName.Text) Then
+            Dim T As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
             T.LeaseName = Trim(Me.txtLeaseName.Text)
             ' The page and entry indices are looked up again for the write-back, so the current
             ' page and entry must not change between the read and the write.
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = T
+            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = T
 
             ScheduleModule.MarkCurrentModified()
             RefreshView(False)
@@ -294,13 +294,13 @@ Partial Public Class frmEditLease
             decDiscountRate = 0
         End If
 
-        Dim T As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim T As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         ' The record is written back and marked modified only when the rate differs, so leaving
         ' the box without an edit changes nothing.
         If T.DiscountRate <> decDiscountRate Then
             T.DiscountRate = decDiscountRate
 
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = T
+            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = T
 
             ScheduleModule.MarkCurrentModified()
             RefreshView(True)
@@ -371,7 +371,7 @@ Partial Public Class frmEditLease
         If _isUpdating = True Then Exit Sub
 
         Dim ExpenseAge As ScheduleModule.LedgerAccount
-        ExpenseAge = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        ExpenseAge = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
 
         ' The branch is chosen by the displayed text. Any other text changes nothing.
         Select Case Me.cmbLeaseType.Text
@@ -379,7 +379,7 @@ Partial Public Class frmEditLease
                 If ExpenseAge.LeaseType <> ScheduleModule.AccountCategory.Finance Then
                     ExpenseAge.LeaseType = ScheduleModule.AccountCategory.Finance
 
-                    ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = ExpenseAge
+                    ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = ExpenseAge
 
                     ScheduleModule.MarkCurrentModified()
                     RefreshView(True)
@@ -387,14 +387,14 @@ Partial Public Class frmEditLease
             Case StringTable.ReadString(2197)
                 ' When the page frequency is On, the operating choice is refused with a message
                 ' and the stored category is left as it was.
-                If ScheduleModule.Pages(ScheduleModule.CurrentIndex).AccountingStandard = ScheduleModule.Frequency2.On Then
+                If ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).AccountingStandard = ScheduleModule.Frequency2.On Then
                     MsgBox(StringTable.ReadString(5750), MsgBoxStyle.OkOnly, StringTable.ReadString(5886))
                     RefreshView(True)
                 Else
                     If ExpenseAge.LeaseType <> ScheduleModule.AccountCategory.Operating Then
                         ExpenseAge.LeaseType = ScheduleModule.AccountCategory.Operating
 
-                        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = ExpenseAge
+                        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = ExpenseAge
 
                         ScheduleModule.MarkCurrentModified()
                         RefreshView(True)

@@ -14,12 +14,12 @@ Partial Class frmEditLease
             Beep()
             _activeTextBox.Text = CStr(_defaultValues(rowIndex).ConsiderationAmount)
         End If
-        Dim entry As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments(rowIndex)
+        Dim entry As ScheduleModule.EntryLine = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(rowIndex)
         ' Only a real change marks the schedule modified; an unchanged value just redraws with
         ' RefreshView(False).
         If Not (CDbl(entry.Amount) = CDbl(_activeTextBox.Text)) Then
             entry.Amount = CDec(_activeTextBox.Text)
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments(rowIndex) = entry
+            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(rowIndex) = entry
             ScheduleModule.MarkCurrentModified()
             RefreshView(True)
         Else
@@ -31,9 +31,9 @@ Partial Class frmEditLease
         If _isUpdating Then Return
         Dim picker As DateTimePicker = TryCast(sender, DateTimePicker)
         Dim rowIndex As Integer = CInt(picker.Tag)
-        Dim entry As ScheduleModule.EntryLine = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments(rowIndex)
+        Dim entry As ScheduleModule.EntryLine = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(rowIndex)
         entry.Date = picker.Value
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()).Payments(rowIndex) = entry
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(rowIndex) = entry
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
     End Sub
@@ -55,9 +55,9 @@ Partial Class frmEditLease
         DateRangeHelper.Options.Canvas = e.Graphics
         DateRangeHelper.Options.Canvas.TextRenderingHint = System.Drawing.Text.TextRenderingHint.ClearTypeGridFit
         ' With no pages or no accounts there is nothing to draw, and the picture stays blank.
-        If ScheduleModule.Pages.Count > 0 Then
-            If ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Count > 0 Then
-                DateRangeHelper.ExportSchedule(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()))
+        If ScheduleModule.Portfolios.Count > 0 Then
+            If ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases.Count > 0 Then
+                DateRangeHelper.ExportSchedule(ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()))
             End If
         End If
     End Sub
@@ -68,19 +68,19 @@ Partial Class frmEditLease
     ''' </summary>
     Private Sub ReportingLevelChanged(sender As Object, e As EventArgs) Handles rbtLeaseDetail.CheckedChanged, rbtLeaseAnnually.CheckedChanged, rbtLeaseMonthly.CheckedChanged
         If _isUpdating Then Exit Sub
-        If ScheduleModule.Pages.Count > 0 AndAlso ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases.Count > 0 Then
+        If ScheduleModule.Portfolios.Count > 0 AndAlso ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases.Count > 0 Then
             If rbtLeaseDetail.Checked Then
-                Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                 batch.LeaseLevel = ScheduleModule.AdjustmentRule.None
-                ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
+                ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = batch
             ElseIf rbtLeaseMonthly.Checked Then
-                Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                 batch.LeaseLevel = ScheduleModule.AdjustmentRule.Monthly
-                ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
+                ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = batch
             Else
-                Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+                Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                 batch.LeaseLevel = ScheduleModule.AdjustmentRule.Yearly
-                ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
+                ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = batch
             End If
         End If
         pbLeaseAmort.Refresh()
@@ -184,7 +184,7 @@ Partial Class frmEditLease
         ' Only a user close asks; closes started by code pass straight through. The current
         ' account is compared with the _lease snapshot.
         If e.CloseReason = CloseReason.UserClosing Then
-            If ScheduleModule.AreEntriesEqual(ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()), _lease) Then
+            If ScheduleModule.AreLeasesEqual(ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()), _lease) Then
                 DialogResult = System.Windows.Forms.DialogResult.OK
             Else
                 Select Case MsgBox(StringTable.ReadString(6442), MsgBoxStyle.YesNoCancel)
@@ -202,7 +202,7 @@ Partial Class frmEditLease
     End Sub
 
     Private Sub EqualToLeaseTermChanged(sender As Object, e As EventArgs) Handles chkEqualToLeaseTerm.CheckedChanged
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         If chkEqualToLeaseTerm.Checked Then
             ' Tying the useful life to the lease term copies the lease end date into UsefulLifeEndDate.
             account.UsefulLifeIsLeaseTerm = True
@@ -210,7 +210,7 @@ Partial Class frmEditLease
         Else
             account.UsefulLifeIsLeaseTerm = False
         End If
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
     End Sub
@@ -249,7 +249,7 @@ Partial Class frmEditLease
     End Sub
 
     Private Sub UsefulLifeEndDateValidating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles dtpUsefulLifeEndDate.Validating
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         ' The useful-life end must be strictly after the start; an equal date is rejected as well.
         ' The tooltip shows for 2000 ms.
         If Not (DateTime.Compare(dtpUsefulLifeEndDate.Value, account.StartDate) > 0) Then
@@ -275,7 +275,7 @@ Partial Class frmEditLease
     Private Sub TerminateLeaseChanged(sender As Object, e As EventArgs) Handles chkTerminateLease.CheckedChanged
         If _isUpdating Then Exit Sub
         _isUpdating = True
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         If chkTerminateLease.Checked Then
             account.IsTerminated = True
             ' When the account is not open, the termination window ends at whichever is later,
@@ -296,7 +296,7 @@ Partial Class frmEditLease
         Else
             account.IsTerminated = False
         End If
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
         _isUpdating = False
         RefreshView(True)
     End Sub

@@ -33,9 +33,9 @@ Partial Public Class frmEditLease
 
         ' The entry is changed and then stored back. If LedgerAccount is a structure, the local is
         ' a copy and the change would be lost without the store.
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         account.TerminationDate = dtpTerminationDate.Value
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
         RefreshView(True)
 
     End Sub
@@ -97,7 +97,7 @@ Partial Public Class frmEditLease
             txtConsideration.Select()
         End If
 
-        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex())
+        Dim account As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
 
         ' Double and String are compared by implicit conversion. An unchanged amount only redraws
         ' and does not mark the entry modified.
@@ -105,7 +105,7 @@ Partial Public Class frmEditLease
             RefreshView(False)
         Else
             account.Consideration = txtConsideration.Text
-            ScheduleModule.Pages(ScheduleModule.CurrentIndex).Leases(ScheduleModule.GetCurrentEntryIndex()) = account
+            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = account
             ScheduleModule.MarkCurrentModified()
             RefreshView(True)
         End If
@@ -122,13 +122,13 @@ Partial Public Class frmEditLease
         eloc = e.Location
         ' Snaps the pointer to the top of its row. With a height of 20 and Y = 47, Int(2.35) = 2,
         ' giving 40.
-        DateRangeHelper.PageIndex = Int(e.Location.Y / DateRangeHelper.CellSize.Height) * DateRangeHelper.CellSize.Height
+        DateRangeHelper.HoverRowTop = Int(e.Location.Y / DateRangeHelper.CellSize.Height) * DateRangeHelper.CellSize.Height
         pbLeaseAmort.Refresh()
     End Sub
 
     Private Sub LeaseAmortMouseLeave(sender As Object, e As EventArgs) Handles pbLeaseAmort.MouseLeave
         ' The MouseMove snap never gives -100 for a point inside the box.
-        DateRangeHelper.PageIndex = -100
+        DateRangeHelper.HoverRowTop = -100
         pbLeaseAmort.Refresh()
     End Sub
 

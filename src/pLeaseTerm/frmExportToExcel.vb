@@ -57,12 +57,12 @@ Public Class frmExportToExcel
         ' Centres the progress window over this dialog, e.g. X 100, width 500, progress width 300
         ' gives X 200.
         My.Forms.frmExportStatus.Location = New Point(CInt(Me.Location.X + (Me.Width - My.Forms.frmExportStatus.Width) / 2), CInt(Me.Location.Y + (Me.Height - My.Forms.frmExportStatus.Height) / 2))
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex).MergeSections()
-        Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Pages(ScheduleModule.CurrentIndex)
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).ConsolidateLeases()
+        Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         batch.DisclosureYear = disclosureYear
-        ' The changed batch is stored back into Pages so the current page holds the chosen year
+        ' The changed batch is stored back into Portfolios so the current page holds the chosen year
         ' before export.
-        ScheduleModule.Pages(ScheduleModule.CurrentIndex) = batch
+        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = batch
         Try
             batch.ExportWorkbook()
         Finally
