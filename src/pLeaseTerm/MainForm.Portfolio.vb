@@ -18,15 +18,14 @@ Partial Public Class MainForm
             ' Tag -1 marks this heading item so the click handler ignores it.
             menuItemPortfolio.DropDownItems.Item(menuItemPortfolio.DropDownItems.Count - 1).Tag = -1
             For i As Integer = 0 To ScheduleModule.Portfolios.Count - 1
-                Dim lease As New ToolStripMenuItem
-                Dim tsmi As ToolStripMenuItem = lease
-                tsmi.Text = ScheduleModule.Portfolios(i).Name
+                Dim portfolioItem As New ToolStripMenuItem
+                portfolioItem.Text = ScheduleModule.Portfolios(i).Name
                 ' The tag is the index into Portfolios that the click handler makes current.
-                lease.Tag = i
+                portfolioItem.Tag = i
                 If i = ScheduleModule.CurrentPortfolioIndex Then
-                    lease.Checked = True
+                    portfolioItem.Checked = True
                 End If
-                Dim index As Integer = menuItemPortfolio.DropDownItems.Add(lease)
+                menuItemPortfolio.DropDownItems.Add(portfolioItem)
             Next
         End If
         If ScheduleModule.Portfolios.Count = 0 Then
@@ -44,7 +43,7 @@ Partial Public Class MainForm
     ''' Sets up the form according to what portfolio is selected
     ''' </summary>
     Private Sub UpdateView()
-        Dim lease As ScheduleModule.ExportBatch
+        Dim portfolio As ScheduleModule.ExportBatch
         If ScheduleModule.Portfolios.Count = 0 Then
             SetPortfolioControlsEnabled(False)
             SetLeaseViewVisible(False)
@@ -59,21 +58,21 @@ Partial Public Class MainForm
             Exit Sub
         Else
             SetLeaseViewVisible(True)
-            lease = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
+            portfolio = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
             ' This enables cmbDisclosureYear unconditionally. The accounts check below must run
             ' afterwards to disable it again for a portfolio without leases.
             SetPortfolioControlsEnabled(True)
 
 
-            txtPortfolioName.Text = lease.Name
-            Me.Text = StringTable.ReadString(9502) & lease.FilePath & StringTable.ReadString(9537) & Me.ProductVersion & StringTable.ReadString(9594) & DateRangeHelper.Caption & StringTable.ReadString(9617)
+            txtPortfolioName.Text = portfolio.Name
+            Me.Text = StringTable.ReadString(9502) & portfolio.FilePath & StringTable.ReadString(9537) & Me.ProductVersion & StringTable.ReadString(9594) & DateRangeHelper.Caption & StringTable.ReadString(9617)
 
             ' FiscalYearEndMonth runs 1 to 12 and maps to combo indexes 0 to 11. A value outside
             ' that range throws.
-            cmbFYEMonth.SelectedIndex = lease.FiscalYearEndMonth - 1
+            cmbFYEMonth.SelectedIndex = portfolio.FiscalYearEndMonth - 1
 
             ' AccountingStandard values other than Off and On leave the previous selection in place.
-            Select Case lease.AccountingStandard
+            Select Case portfolio.AccountingStandard
                 Case ScheduleModule.Frequency2.Off
                     cmbAccountingStandard.SelectedIndex = 0
                 Case ScheduleModule.Frequency2.On
@@ -100,39 +99,37 @@ Partial Public Class MainForm
                 Dim maxDate As Date = Date.MinValue
 
                 'get min start and max end date in the leases loaded into the portfolio
-                For Each lse As ScheduleModule.LedgerAccount In ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases
-                    If lse.StartDate < minDate Then
-                        minDate = lse.StartDate
+                For Each lease As ScheduleModule.LedgerAccount In ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases
+                    If lease.StartDate < minDate Then
+                        minDate = lease.StartDate
                     End If
 
                     ' Every account needs at least one entry in Schedule, or reading the first
                     ' entry throws. The range covers both the lease dates and the entry dates.
-                    If lse.Schedule(0).Date < minDate Then
-                        minDate = lse.Schedule(0).Date
+                    If lease.Schedule(0).Date < minDate Then
+                        minDate = lease.Schedule(0).Date
                     End If
 
-                    If lse.EndDate > maxDate Then
-                        maxDate = lse.EndDate
+                    If lease.EndDate > maxDate Then
+                        maxDate = lease.EndDate
                     End If
 
-                    If lse.Schedule.Last.Date > maxDate Then
-                        maxDate = lse.Schedule.Last.Date
+                    If lease.Schedule.Last.Date > maxDate Then
+                        maxDate = lease.Schedule.Last.Date
                     End If
                 Next
 
-                Dim startYear As Date = minDate
+                Dim firstYear As Integer = ScheduleModule.GetFiscalYear(minDate, ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).FiscalYearEndMonth)
+                Dim lastYear As Integer = ScheduleModule.GetFiscalYear(maxDate, ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).FiscalYearEndMonth)
 
-                Dim firstDay As Integer = ScheduleModule.GetFiscalYear(startYear, ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).FiscalYearEndMonth)
-                Dim lastDay As Integer = ScheduleModule.GetFiscalYear(maxDate, ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).FiscalYearEndMonth)
-
-                Dim activeYear As Integer = lease.DisclosureYear
+                Dim activeYear As Integer = portfolio.DisclosureYear
 
                 cmbDisclosureYear.Items.Clear()
                 ' There is one item per fiscal year from the earliest to the latest date. For
-                ' example, fiscal years 2021 through 2024 give four items. The portfolio's Year is
+                ' example, fiscal years 2021 through 2024 give four items. The portfolio's DisclosureYear is
                 ' preselected when it falls inside the range.
-                For fy = firstDay To lastDay
-                    Dim val = cmbDisclosureYear.Items.Add(fy)
+                For fy = firstYear To lastYear
+                    cmbDisclosureYear.Items.Add(fy)
                     If activeYear = fy Then
                         cmbDisclosureYear.SelectedIndex = cmbDisclosureYear.Items.Count - 1
                     End If
@@ -166,7 +163,7 @@ Partial Public Class MainForm
     ''' </summary>
     Friend Sub RefreshLeaseGrid()
         'update the grid with the lease information.
-        Dim selrows As New List(Of Integer)
+        Dim selectedLeases As New List(Of Integer)
         If ScheduleModule.Portfolios.Count = 0 OrElse ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases.Count = 0 Then
             grdLeases.Rows.Clear()
             Exit Sub
@@ -175,24 +172,24 @@ Partial Public Class MainForm
             For i = 0 To grdLeases.Rows.Count - 1
                 ' Tags hold account indexes, not row positions, so the remembered selection
                 ' survives the grid having been sorted.
-                If grdLeases.Rows.Item(i).Selected = True Then selrows.Add(grdLeases.Rows.Item(i).Tag)
+                If grdLeases.Rows.Item(i).Selected = True Then selectedLeases.Add(grdLeases.Rows.Item(i).Tag)
             Next
             grdLeases.Rows.Clear()
             For i = 0 To ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases.Count - 1
-                Dim l As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases.Item(i)
-                Dim ld As DateRangeHelper.PeriodResult = DateRangeHelper.DescribePeriod(l.StartDate, l.EndDate)
-                Dim periodMonth As String = ld.Description
-                Dim element As String = ""
+                Dim lease As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex).Leases.Item(i)
+                Dim term As DateRangeHelper.PeriodResult = DateRangeHelper.DescribePeriod(lease.StartDate, lease.EndDate)
+                Dim periodMonth As String = term.Description
+                Dim terminationDate As String = ""
                 ' The termination date column is filled only for terminated leases.
-                If l.IsTerminated Then
-                    element = l.TerminationDate
+                If lease.IsTerminated Then
+                    terminationDate = lease.TerminationDate
                 End If
 
-                Dim index As Integer = grdLeases.Rows.Add(New String() {l.LeaseName, l.AssetClass, l.LeaseType.ToString, l.DiscountRate.ToString(StringTable.ReadString(9622)), l.StartDate, l.EndDate, periodMonth, element, StringTable.ReadString(9641)})
+                grdLeases.Rows.Add(New String() {lease.LeaseName, lease.AssetClass, lease.LeaseType.ToString, lease.DiscountRate.ToString(StringTable.ReadString(9622)), lease.StartDate, lease.EndDate, periodMonth, terminationDate, StringTable.ReadString(9641)})
                 ' Row i is tagged with account index i before any sort, so the Tag maps a row back
                 ' to Leases after sorting.
                 grdLeases.Rows.Item(grdLeases.Rows.Count - 1).Tag = i
-                If selrows.Contains(i) Then
+                If selectedLeases.Contains(i) Then
                     grdLeases.CurrentCell = grdLeases(0, i)
                 End If
             Next
@@ -201,7 +198,7 @@ Partial Public Class MainForm
             ' positions still equal account indexes because the grid has not been sorted again
             ' yet.
             For i = 0 To grdLeases.Rows.Count - 1
-                If selrows.Contains(i) Then grdLeases.Rows.Item(i).Selected = True
+                If selectedLeases.Contains(i) Then grdLeases.Rows.Item(i).Selected = True
             Next
             ' The previous sort column and direction are applied again to the rebuilt rows.
             If Not IsNothing(grdLeases.SortedColumn) Then
@@ -385,17 +382,13 @@ Partial Public Class MainForm
 
         If leasePortfolio.IsModified Then
 
-            Dim s = StringTable.ReadString(9764)
-            Dim leasePortfolio2 As ScheduleModule.ExportBatch = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
-
             ' MsgBoxResult and DialogResult share the same values for Yes and Cancel, which these
             ' comparisons rely on. Answering No closes without saving.
-            Dim Result As DialogResult = MsgBox(s & leasePortfolio2.BaseName & StringTable.ReadString(9827), MsgBoxStyle.YesNoCancel, StringTable.ReadString(4315))
+            Dim Result As DialogResult = MsgBox(StringTable.ReadString(9764) & leasePortfolio.BaseName & StringTable.ReadString(9827), MsgBoxStyle.YesNoCancel, StringTable.ReadString(4315))
             If Result = DialogResult.Yes Then
-                Dim leasePortfolio3 As ScheduleModule.ExportBatch = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
                 ' SaveAs is passed as Not IsFileOpen, so a portfolio without IsFileOpen is always saved
                 ' through the dialog.
-                Result = SavePortfolio(Not leasePortfolio3.IsFileOpen)
+                Result = SavePortfolio(Not leasePortfolio.IsFileOpen)
                 If Result = DialogResult.Cancel Then okayToClose = False
             ElseIf Result = DialogResult.Cancel Then
                 okayToClose = False
@@ -404,16 +397,15 @@ Partial Public Class MainForm
 
         If okayToClose Then
             If ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).IsFileOpen Then
-                Dim leasePortfolio2 As ScheduleModule.ExportBatch = ScheduleModule.Portfolios.Item(ScheduleModule.CurrentPortfolioIndex)
-                leasePortfolio2.FileHandle.Dispose()
+                ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).FileHandle.Dispose()
 
             End If
 
             ScheduleModule.Portfolios.RemoveAt(ScheduleModule.CurrentPortfolioIndex)
             If ScheduleModule.Portfolios.Count > 0 Then
                 ' Closing the last entry leaves CurrentPortfolioIndex past the end, so it is pulled back to
-                ' the new last portfolio. For example, with 3 pages, closing index 2 leaves 2
-                ' pages and CurrentPortfolioIndex becomes 1.
+                ' the new last portfolio. For example, with 3 portfolios, closing index 2 leaves 2
+                ' portfolios and CurrentPortfolioIndex becomes 1.
                 If ScheduleModule.CurrentPortfolioIndex > ScheduleModule.Portfolios.Count - 1 Then ScheduleModule.CurrentPortfolioIndex = ScheduleModule.Portfolios.Count - 1
                 SelectLease(-1, False)
             Else
@@ -437,10 +429,10 @@ Partial Public Class MainForm
         Dim response As Boolean = False
 
         If ScheduleModule.Portfolios.Count = 1 Then
-            Dim l = ScheduleModule.Portfolios.Item(0)
+            Dim portfolio = ScheduleModule.Portfolios.Item(0)
             ' Only a portfolio with IsModified and IsFileOpen both False is closed, so ClosePortfolio
             ' shows no save prompt. True means it was closed.
-            If Not l.IsModified AndAlso Not l.IsFileOpen Then
+            If Not portfolio.IsModified AndAlso Not portfolio.IsFileOpen Then
                 ClosePortfolio()
                 response = True
             End If
@@ -471,7 +463,7 @@ Partial Public Class MainForm
         menuItemFileClose.Click
 
         If SuppressEvents Then Exit Sub
-        Dim closed As Boolean = ClosePortfolio()
+        ClosePortfolio()
 
     End Sub
 
@@ -479,7 +471,7 @@ Partial Public Class MainForm
         menuItemFileSave.Click
 
         If SuppressEvents Then Exit Sub
-        Dim response As DialogResult = SavePortfolio()
+        SavePortfolio()
 
     End Sub
 
@@ -487,7 +479,7 @@ Partial Public Class MainForm
         menuItemFileSaveAs.Click
 
         If SuppressEvents Then Exit Sub
-        Dim response As DialogResult = SavePortfolio(True)
+        SavePortfolio(True)
 
     End Sub
 
