@@ -213,7 +213,7 @@ Public Class MainFormTests
 
     ''' <summary>Paints the disclosures box onto a bitmap, as its Paint event does.</summary>
     Private Function PaintDisclosures() As Bitmap
-        Return PaintToBitmap(_form, "OnHeaderPaint", 1600)
+        Return PaintToBitmap(_form, "OnDisclosuresPaint", 1600)
     End Function
 
     <Fact>

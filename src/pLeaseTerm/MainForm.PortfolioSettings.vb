@@ -59,7 +59,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnDisclosureYearKeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles cmbFYEMonth.KeyDown
+    Private Sub OnFiscalYearEndMonthKeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles cmbFYEMonth.KeyDown
 
         If SuppressEvents Then Exit Sub
 
@@ -87,7 +87,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnAccountingStandardKeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles cmbDisclosureYear.KeyDown
+    Private Sub OnDisclosureYearKeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles cmbDisclosureYear.KeyDown
 
         If SuppressEvents Then Exit Sub
 
@@ -115,8 +115,8 @@ Partial Public Class MainForm
                 Dim blnProceed As Boolean = False
                 If .AccountingStandard = ScheduleModule.Frequency2.Off Then
                     Dim iCountOperatingLeases As Integer = 0
-                    For Each leaseitem In .Leases
-                        If leaseitem.LeaseType = ScheduleModule.AccountCategory.Operating Then
+                    For Each lease In .Leases
+                        If lease.LeaseType = ScheduleModule.AccountCategory.Operating Then
                             iCountOperatingLeases = iCountOperatingLeases + 1
                         End If
                     Next
@@ -137,12 +137,12 @@ Partial Public Class MainForm
                         ' Each account is read by index, changed and stored back at the same index
                         ' so the list holds the new LeaseType.
                         For i As Integer = 0 To .Leases.Count - 1
-                            Dim listleases As ScheduleModule.LedgerAccount = .Leases.Item(i)
-                            If listleases.LeaseType = ScheduleModule.AccountCategory.Operating Then
+                            Dim lease As ScheduleModule.LedgerAccount = .Leases.Item(i)
+                            If lease.LeaseType = ScheduleModule.AccountCategory.Operating Then
                                 ' Only Operating accounts become Finance; nothing in this handler
                                 ' turns them back when the other standard is chosen later.
-                                listleases.LeaseType = ScheduleModule.AccountCategory.Finance
-                                .Leases.Item(i) = listleases
+                                lease.LeaseType = ScheduleModule.AccountCategory.Finance
+                                .Leases.Item(i) = lease
                             End If
                         Next
                         ScheduleModule.MarkCurrentModified()
@@ -154,7 +154,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnFYEMonthKeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles cmbAccountingStandard.KeyDown
+    Private Sub OnAccountingStandardKeyDown(sender As System.Object, e As System.Windows.Forms.KeyEventArgs) Handles cmbAccountingStandard.KeyDown
 
         If SuppressEvents Then Exit Sub
 
@@ -165,7 +165,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnFormLoad(sender As System.Object, e As System.EventArgs) Handles btnExport.Click
+    Private Sub OnExportClick(sender As System.Object, e As System.EventArgs) Handles btnExport.Click
 
         If Now > #9/30/2023# Then
             Dim result As MsgBoxResult = MsgBox("The key usage date has expired. Please contact the administrator.", MsgBoxStyle.Critical, "Warning")
@@ -185,8 +185,6 @@ Partial Public Class MainForm
     Private Sub OnCombinedAmortPaint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles pbCombinedAmort.Paint
 
         If pnlCombinedAmort.Visible Then
-            Dim g As System.Drawing.Graphics = e.Graphics
-
             ' The shared settings must get this event's Graphics each time, because e.Graphics is
             ' only valid during this Paint call.
             DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen
@@ -207,9 +205,8 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub OnHeaderPaint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles pbDisclosures.Paint
+    Private Sub OnDisclosuresPaint(sender As System.Object, e As System.Windows.Forms.PaintEventArgs) Handles pbDisclosures.Paint
 
-        Dim g As System.Drawing.Graphics = e.Graphics
         ' Same setup as the amortization graph, but disclosures are drawn on every paint without
         ' the count checks.
         DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen
