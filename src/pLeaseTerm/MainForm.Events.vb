@@ -9,9 +9,9 @@ Partial Public Class MainForm
 
     ''' <summary>
     ''' Portfolios are closed one at a time until none remain. If any ClosePortfolio call returns False,
-    ''' the form stays open and the remaining pages stay open.
+    ''' the form stays open and the remaining portfolios stay open.
     ''' </summary>
-    Private Sub frmMain_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub MainForm_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
         If ScheduleModule.Portfolios.Count > 0 Then
             Do
                 If Not ClosePortfolio() Then
@@ -211,7 +211,7 @@ Partial Public Class MainForm
         EditLease(selectedLease, True)
     End Sub
 
-    Private Sub pnlLeases_Resize(sender As Object, e As EventArgs) Handles Me.Resize
+    Private Sub MainForm_Resize(sender As Object, e As EventArgs) Handles Me.Resize
         ' This is a 10 pixel margin on every edge. For client width 800, the portfolio panel is
         ' 780 wide.
         Dim leftright As Integer = 10
@@ -267,7 +267,7 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub OpenPortfolio()
-        Dim mClosed As Boolean = CloseSinglePortfolio()
+        CloseSinglePortfolio()
         ' Clearing FileName stops the dialog from offering the last chosen file.
         frmFileOpen.FileName = ""
         frmFileOpen.Filter = StringTable.ReadString(9731)
@@ -291,19 +291,15 @@ Partial Public Class MainForm
     End Sub
 
     Private Sub btnSavePortfolio_Click(sender As Object, e As EventArgs) Handles btnSavePortfolio.Click
-        Dim response As DialogResult
-
-        response = SavePortfolio(False)
+        SavePortfolio(False)
     End Sub
 
     Private Sub btnSavePortfolioAs_Click(sender As Object, e As EventArgs) Handles btnSavePortfolioAs.Click
-        Dim response As DialogResult
-
-        response = SavePortfolio(True)
+        SavePortfolio(True)
     End Sub
 
     Private Sub btnClosePortfolio_Click(sender As Object, e As EventArgs) Handles btnClosePortfolio.Click
-        Dim mCancel As Boolean = ClosePortfolio()
+        ClosePortfolio()
     End Sub
 
     Private Sub btnRemove_Click(sender As Object, e As EventArgs) Handles btnRemove.Click

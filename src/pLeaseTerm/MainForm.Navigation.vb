@@ -68,7 +68,7 @@ Partial Public Class MainForm
 
     End Sub
 
-    Private Sub PbCombinedAmort_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmbAccountingStandard.MouseWheel, cmbFYEMonth.MouseWheel, cmbDisclosureYear.MouseWheel
+    Private Sub ComboBox_MouseWheel(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles cmbAccountingStandard.MouseWheel, cmbFYEMonth.MouseWheel, cmbDisclosureYear.MouseWheel
         ' Marking the wheel event handled stops it from changing the selected value of these combo
         ' boxes.
         Dim oHandledEventArgs As HandledMouseEventArgs = DirectCast(e, HandledMouseEventArgs)
@@ -123,7 +123,7 @@ Partial Public Class MainForm
         Dim bHandled As Boolean
         ' Arrow keys scroll by 30 pixels and Page Up or Page Down by 250, on whichever schedule
         ' panel is showing.
-        Const nKeystrokesScrollPosition = CInt(30) ' change to control scrolling with keystrokes (arrows)
+        Const nKeystrokesScrollPosition = 30 ' change to control scrolling with keystrokes (arrows)
         Const nKeystrokesPageSize = 250
         Dim oPanel As Panel
         ' While any of the three combo lists is dropped down, nothing here runs and the key is
