@@ -34,7 +34,7 @@ Public Class EditLeaseTests
 
     ''' <summary>A control of one payment row, by its field name in the dialog's row list.</summary>
     Private Function RowPart(Of T)(index As Integer, part As String) As T
-        Dim rows = DirectCast(GetType(frmEditLease).GetField("_defaultValues", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(_dialog), IList)
+        Dim rows = DirectCast(GetType(frmEditLease).GetField("_paymentRows", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).GetValue(_dialog), IList)
         Return DirectCast(rows(index).GetType().GetField(part).GetValue(rows(index)), T)
     End Function
 
@@ -67,7 +67,7 @@ Public Class EditLeaseTests
         Assert.Equal({"3", "0", "0"}, Term())
         Assert.True(_dialog.chkEqualToLeaseTerm.Checked)
         Assert.False(_dialog.chkTerminateLease.Checked)
-        Assert.Equal("36", RowPart(Of TextBox)(0, "RateTextBox").Text)
+        Assert.Equal("36", RowPart(Of TextBox)(0, "RepeatsTextBox").Text)
         ' The totals: 36 payments of 1000, and their value discounted at 5%.
         Assert.Equal("36000.00", _dialog.lblTotalPaymentsAmount.Text)
         Assert.InRange(lease.DiscountedValue, 32000D, 34000D)
@@ -217,18 +217,18 @@ Public Class EditLeaseTests
     <Fact>
     Public Sub PaymentRows_AddCopiesTheRowBeforeAndEmptyOrZeroIsPutBack()
         EditWorkedLease()
-        Assert.False(RowPart(Of Button)(0, "CancelButton").Enabled)
+        Assert.False(RowPart(Of Button)(0, "DeleteButton").Enabled)
         Raise(_dialog, "AddPaymentRow", sender:=AppendButton())
         Dim added = Current().Payments(1)
         Assert.Equal({#3/31/2024#.ToString(), "3", "1010", "Monthly"}, {added.Date.ToString(), CStr(added.Repeats), CStr(added.Amount), added.Frequency.ToString()})
         Assert.Equal("6060.00", _dialog.lblTotalPaymentsAmount.Text)
-        Assert.True(RowPart(Of Button)(0, "CancelButton").Enabled)
+        Assert.True(RowPart(Of Button)(0, "DeleteButton").Enabled)
 
         ' The repeats box: zero is put back to the count it had, another count is kept.
-        Dim repeats = RowPart(Of TextBox)(1, "RateTextBox")
+        Dim repeats = RowPart(Of TextBox)(1, "RepeatsTextBox")
         Raise(_dialog, "CommitMonths", sender:=repeats)
         repeats.Text = "0"
-        Assert.Equal(Color.Red, RowPart(Of Panel)(1, "HeaderPanel").BackColor)
+        Assert.Equal(Color.Red, RowPart(Of Panel)(1, "RepeatsFrame").BackColor)
         Raise(_dialog, "ValidateMonths", sender:=repeats)
         Assert.Equal("3", repeats.Text)
         repeats.Text = "5"
@@ -236,7 +236,7 @@ Public Class EditLeaseTests
         Assert.Equal(5, Current().Payments(1).Repeats)
 
         ' The amount box, entered with its amount shown as currency.
-        Dim amount = RowPart(Of TextBox)(0, "ConsiderationBox")
+        Dim amount = RowPart(Of TextBox)(0, "AmountTextBox")
         Raise(_dialog, "StripAmountFormatting", sender:=amount)
         Raise(_dialog, "CommitAmount", sender:=amount)
         amount.Text = "0"
@@ -247,7 +247,7 @@ Public Class EditLeaseTests
         Assert.Equal(1200D, Current().Payments(0).Amount)
 
         ' A new first payment date moves the schedule.
-        RowPart(Of DateTimePicker)(0, "TerminationPicker").Value = #3/15/2024#
+        RowPart(Of DateTimePicker)(0, "StartDatePicker").Value = #3/15/2024#
         Assert.Equal(#3/15/2024#, Current().Payments(0).Date)
         Assert.Contains(Current().Schedule, Function(e) e.Date = #3/15/2024# AndAlso e.Amount = 1200D)
     End Sub

@@ -201,7 +201,7 @@ Partial Public Class frmEditLease
         newPmt.Frequency = pmt.Frequency
         ' The new date starts from the date shown in the copied row's label, read with CDate in
         ' the current culture.
-        newPmt.Date = CDate(_defaultValues(pmtIndex).ConsiderationLabel.Text)
+        newPmt.Date = CDate(_paymentRows(pmtIndex).LastDateLabel.Text)
         Dim rollForwardDay As Integer
         ' A month-end date passes 0 and any other date passes its day number. For example, the
         ' 31st of a 31-day month passes 0 and the 15th passes 15.
@@ -235,8 +235,8 @@ Partial Public Class frmEditLease
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
         ' Reads the rebuilt row list after RefreshView, so the focus lands on the inserted row.
-        Dim pnl As PaymentRow = _defaultValues.Item(rowNumber)
-        pnl.RateTextBox.Select()
+        Dim pnl As PaymentRow = _paymentRows.Item(rowNumber)
+        pnl.RepeatsTextBox.Select()
         pnlLeasePayments.Refresh()
     End Sub
 

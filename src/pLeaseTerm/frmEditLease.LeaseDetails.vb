@@ -5,44 +5,44 @@ Partial Public Class frmEditLease
     Inherits Form
 
     ''' <summary>
-    ''' Fills the form from the selected entry of the current page, then makes the payment-row pool
+    ''' Fills the form from the selected lease of the current portfolio, then makes the payment-row pool
     ''' match the entry count and lays out one row per entry.
     ''' </summary>
     Private Sub LoadLeaseDetails()
-        Dim lease As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
-        Dim lease_item As ScheduleModule.LedgerAccount = lease.Leases(lease.SelectedLeaseIndex)
+        Dim portfolio As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+        Dim lease As ScheduleModule.LedgerAccount = portfolio.Leases(portfolio.SelectedLeaseIndex)
 
-        txtLeaseName.Text = lease_item.LeaseName
+        txtLeaseName.Text = lease.LeaseName
 
         ' The lease type combo can only be edited while the page's AccountingStandard is Off.
-        Select Case lease.AccountingStandard
+        Select Case portfolio.AccountingStandard
             Case ScheduleModule.Frequency2.Off
                 cmbLeaseType.Enabled = True
             Case ScheduleModule.Frequency2.[On]
                 cmbLeaseType.Enabled = False
         End Select
 
-        txtDiscountRate.Text = (lease_item.DiscountRate * 100).ToString("0.0###") & "%"
+        txtDiscountRate.Text = (lease.DiscountRate * 100).ToString("0.0###") & "%"
 
         ' Any other category leaves the combo on its previous selection.
-        Select Case lease_item.LeaseType
+        Select Case lease.LeaseType
             Case ScheduleModule.AccountCategory.Finance
                 cmbLeaseType.SelectedIndex = 0
             Case ScheduleModule.AccountCategory.Operating
                 cmbLeaseType.SelectedIndex = 1
         End Select
 
-        dtpLeaseBeginDate.Value = lease_item.StartDate
-        dtpLeaseEndDate.Value = lease_item.EndDate
+        dtpLeaseBeginDate.Value = lease.StartDate
+        dtpLeaseEndDate.Value = lease.EndDate
 
-        dtpUsefulLifeEndDate.Value = lease_item.UsefulLifeEndDate
-        Dim usefulLifeYMD As DateRangeHelper.PeriodResult = DateRangeHelper.DescribePeriod(lease_item.StartDate, lease_item.UsefulLifeEndDate)
+        dtpUsefulLifeEndDate.Value = lease.UsefulLifeEndDate
+        Dim usefulLifeYMD As DateRangeHelper.PeriodResult = DateRangeHelper.DescribePeriod(lease.StartDate, lease.UsefulLifeEndDate)
         txtUsefulLifeYears.Text = usefulLifeYMD.Years
         txtUsefulLifeMonths.Text = usefulLifeYMD.Months
         txtUsefulLifeDays.Text = usefulLifeYMD.Days
         ' When UsefulLifeIsLeaseTerm, useful life equals the lease term, so its fields still show values but are
         ' locked.
-        If lease_item.UsefulLifeIsLeaseTerm Then
+        If lease.UsefulLifeIsLeaseTerm Then
             chkEqualToLeaseTerm.Checked = True
             lblUsefulLifeThruDate.Enabled = False
             lblUsefulLifeYears.Enabled = False
@@ -64,18 +64,18 @@ Partial Public Class frmEditLease
             txtUsefulLifeDays.Enabled = True
         End If
 
-        chkTerminateLease.Checked = lease_item.IsTerminated
-        If lease_item.IsTerminated Then
-            dtpTerminationDate.Value = lease_item.TerminationDate
+        chkTerminateLease.Checked = lease.IsTerminated
+        If lease.IsTerminated Then
+            dtpTerminationDate.Value = lease.TerminationDate
             dtpTerminationDate.CustomFormat = "MM/dd/yyyy"
             dtpTerminationDate.Enabled = True
             lblConsideration.Enabled = True
             txtConsideration.Enabled = True
-            txtConsideration.Text = lease_item.Consideration.ToString("0.00")
+            txtConsideration.Text = lease.Consideration.ToString("0.00")
             lblTerminationDate.Enabled = True
             lblGainLossLabel.Enabled = True
             lblGainLossAmount.Enabled = True
-            lblGainLossAmount.Text = lease_item.GainLoss.ToString("0.00")
+            lblGainLossAmount.Text = lease.GainLoss.ToString("0.00")
         Else
             ' A single space as the format makes the disabled picker look blank while keeping its
             ' Value.
@@ -95,20 +95,18 @@ Partial Public Class frmEditLease
         txtLeaseTermMonths.Text = ymd.Months
         txtLeaseTermDays.Text = ymd.Days
 
-        lblTotalPaymentsAmount.Text = lease_item.TotalPayments.ToString("0.00")
-        lblDiscountedValueAmount.Text = lease_item.DiscountedValue.ToString("0.00")
+        lblTotalPaymentsAmount.Text = lease.TotalPayments.ToString("0.00")
+        lblDiscountedValueAmount.Text = lease.DiscountedValue.ToString("0.00")
 
-        cmbAssetClass.Text = lease_item.AssetClass
+        cmbAssetClass.Text = lease.AssetClass
 
-        If lease_item.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly Then
+        If lease.CompoundingPeriod = ScheduleModule.AccrualPeriod.Yearly Then
             cmbCompoundingPeriod.Text = "Annually"
         Else
             cmbCompoundingPeriod.Text = "Monthly"
         End If
 
-        ' This reads the same page as lease above.
-        Dim temp As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
-        Select Case temp.LeaseLevel
+        Select Case portfolio.LeaseLevel
             Case ScheduleModule.AdjustmentRule.None
                 rbtLeaseDetail.Checked = True
             Case ScheduleModule.AdjustmentRule.Monthly
@@ -118,92 +116,92 @@ Partial Public Class frmEditLease
         End Select
 
         ' Rows are pooled: missing ones are created and excess ones removed, so afterwards
-        ' _defaultValues.Count equals Payments.Count.
-        If lease_item.Payments.Count > _defaultValues.Count Then
-            For version As Integer = 1 To lease_item.Payments.Count - _defaultValues.Count
+        ' _paymentRows.Count equals Payments.Count.
+        If lease.Payments.Count > _paymentRows.Count Then
+            For added As Integer = 1 To lease.Payments.Count - _paymentRows.Count
                 Dim newRow As PaymentRow = CreateControls()
-                pnlLeasePayments.Controls.Add(newRow.SaveButton)
-                pnlLeasePayments.Controls.Add(newRow.CancelButton)
+                pnlLeasePayments.Controls.Add(newRow.InsertButton)
+                pnlLeasePayments.Controls.Add(newRow.DeleteButton)
 
-                pnlLeasePayments.Controls.Add(newRow.HeaderPanel)
-                newRow.HeaderPanel.Controls.Add(newRow.FooterPanel)
+                pnlLeasePayments.Controls.Add(newRow.RepeatsFrame)
+                newRow.RepeatsFrame.Controls.Add(newRow.RepeatsPanel)
 
-                newRow.FooterPanel.Controls.Add(newRow.RateTextBox)
+                newRow.RepeatsPanel.Controls.Add(newRow.RepeatsTextBox)
 
-                pnlLeasePayments.Controls.Add(newRow.TypePanel)
-                newRow.TypePanel.Controls.Add(newRow.TypeComboBox)
+                pnlLeasePayments.Controls.Add(newRow.FrequencyPanel)
+                newRow.FrequencyPanel.Controls.Add(newRow.FrequencyComboBox)
 
-                pnlLeasePayments.Controls.Add(newRow.TypeLabel)
+                pnlLeasePayments.Controls.Add(newRow.FrequencyLabel)
 
-                pnlLeasePayments.Controls.Add(newRow.BeginDateLabel)
-                pnlLeasePayments.Controls.Add(newRow.AmortPanel)
-                newRow.AmortPanel.Controls.Add(newRow.ConsiderationPanel)
-                newRow.ConsiderationPanel.Controls.Add(newRow.ConsiderationBox)
-                pnlLeasePayments.Controls.Add(newRow.EndDateLabel)
-                pnlLeasePayments.Controls.Add(newRow.TerminationPicker)
+                pnlLeasePayments.Controls.Add(newRow.CurrencyLabel)
+                pnlLeasePayments.Controls.Add(newRow.AmountFrame)
+                newRow.AmountFrame.Controls.Add(newRow.AmountPanel)
+                newRow.AmountPanel.Controls.Add(newRow.AmountTextBox)
+                pnlLeasePayments.Controls.Add(newRow.StartDateCaption)
+                pnlLeasePayments.Controls.Add(newRow.StartDatePicker)
 
-                pnlLeasePayments.Controls.Add(newRow.TerminationLabel)
-                pnlLeasePayments.Controls.Add(newRow.ConsiderationLabel)
+                pnlLeasePayments.Controls.Add(newRow.EndDateCaption)
+                pnlLeasePayments.Controls.Add(newRow.LastDateLabel)
 
                 ' Handlers are attached only when a row is created, so reused rows keep theirs.
-                AddHandler newRow.SaveButton.Click, AddressOf AddPaymentRow
-                AddHandler newRow.SaveButton.Paint, AddressOf PaintButtonIndicator
-                AddHandler newRow.SaveButton.MouseHover, AddressOf ShowManualTip
-                AddHandler newRow.CancelButton.Click, AddressOf DeleteEntry
-                AddHandler newRow.CancelButton.Paint, AddressOf PaintButton
-                AddHandler newRow.CancelButton.MouseHover, AddressOf ShowSecondTip
-                AddHandler newRow.RateTextBox.KeyDown, AddressOf MonthsKeyDown
-                AddHandler newRow.RateTextBox.KeyPress, AddressOf MonthsKeyPress
-                AddHandler newRow.RateTextBox.Enter, AddressOf CommitMonths
-                AddHandler newRow.RateTextBox.Leave, AddressOf ValidateMonths
-                AddHandler newRow.RateTextBox.TextChanged, AddressOf FilterMonthsText
-                AddHandler newRow.TypeComboBox.SelectedValueChanged, AddressOf FrequencyChanged
-                AddHandler newRow.TypeComboBox.KeyDown, AddressOf FrequencyKeyDown
-                AddHandler newRow.TypeComboBox.MouseWheel, AddressOf SuppressMouseWheel
-                AddHandler newRow.ConsiderationBox.KeyDown, AddressOf AmountKeyDown
-                AddHandler newRow.ConsiderationBox.Enter, AddressOf StripAmountFormatting
-                AddHandler newRow.ConsiderationBox.KeyPress, AddressOf AmountKeyPress
-                AddHandler newRow.ConsiderationBox.LostFocus, AddressOf LeaseTextBoxValidated
+                AddHandler newRow.InsertButton.Click, AddressOf AddPaymentRow
+                AddHandler newRow.InsertButton.Paint, AddressOf PaintButtonIndicator
+                AddHandler newRow.InsertButton.MouseHover, AddressOf ShowManualTip
+                AddHandler newRow.DeleteButton.Click, AddressOf DeletePaymentRow
+                AddHandler newRow.DeleteButton.Paint, AddressOf PaintDeleteButton
+                AddHandler newRow.DeleteButton.MouseHover, AddressOf ShowDeleteTip
+                AddHandler newRow.RepeatsTextBox.KeyDown, AddressOf MonthsKeyDown
+                AddHandler newRow.RepeatsTextBox.KeyPress, AddressOf MonthsKeyPress
+                AddHandler newRow.RepeatsTextBox.Enter, AddressOf CommitMonths
+                AddHandler newRow.RepeatsTextBox.Leave, AddressOf ValidateMonths
+                AddHandler newRow.RepeatsTextBox.TextChanged, AddressOf FilterMonthsText
+                AddHandler newRow.FrequencyComboBox.SelectedValueChanged, AddressOf FrequencyChanged
+                AddHandler newRow.FrequencyComboBox.KeyDown, AddressOf FrequencyKeyDown
+                AddHandler newRow.FrequencyComboBox.MouseWheel, AddressOf SuppressMouseWheel
+                AddHandler newRow.AmountTextBox.KeyDown, AddressOf AmountKeyDown
+                AddHandler newRow.AmountTextBox.Enter, AddressOf StripAmountFormatting
+                AddHandler newRow.AmountTextBox.KeyPress, AddressOf AmountKeyPress
+                AddHandler newRow.AmountTextBox.LostFocus, AddressOf LeaseTextBoxValidated
                 ' This is the second Enter handler on the box; the two run in the order they were
                 ' added, StripAmountFormatting first.
-                AddHandler newRow.ConsiderationBox.Enter, AddressOf CommitAmount
-                AddHandler newRow.ConsiderationBox.TextChanged, AddressOf ValidateAmount
-                AddHandler newRow.TerminationPicker.ValueChanged, AddressOf DatePickerValueChanged
-                AddHandler newRow.TerminationPicker.KeyDown, AddressOf HandleEnterKeyDown
+                AddHandler newRow.AmountTextBox.Enter, AddressOf CommitAmount
+                AddHandler newRow.AmountTextBox.TextChanged, AddressOf ValidateAmount
+                AddHandler newRow.StartDatePicker.ValueChanged, AddressOf DatePickerValueChanged
+                AddHandler newRow.StartDatePicker.KeyDown, AddressOf HandleEnterKeyDown
 
-                _defaultValues.Add(newRow)
+                _paymentRows.Add(newRow)
             Next
-        ElseIf lease_item.Payments.Count < _defaultValues.Count Then
+        ElseIf lease.Payments.Count < _paymentRows.Count Then
             Dim index As Integer
             ' Counting down from the end means RemoveAt never shifts a row still waiting to be
             ' removed.
-            For index = _defaultValues.Count - 1 To lease_item.Payments.Count Step -1
-                Dim temp_row As PaymentRow = _defaultValues(index)
-                pnlLeasePayments.Controls.Remove(temp_row.SaveButton)
-                pnlLeasePayments.Controls.Remove(temp_row.CancelButton)
+            For index = _paymentRows.Count - 1 To lease.Payments.Count Step -1
+                Dim oldRow As PaymentRow = _paymentRows(index)
+                pnlLeasePayments.Controls.Remove(oldRow.InsertButton)
+                pnlLeasePayments.Controls.Remove(oldRow.DeleteButton)
 
-                pnlLeasePayments.Controls.Remove(temp_row.HeaderPanel)
-                temp_row.HeaderPanel.Controls.Remove(temp_row.FooterPanel)
+                pnlLeasePayments.Controls.Remove(oldRow.RepeatsFrame)
+                oldRow.RepeatsFrame.Controls.Remove(oldRow.RepeatsPanel)
 
-                temp_row.FooterPanel.Controls.Remove(temp_row.RateTextBox)
+                oldRow.RepeatsPanel.Controls.Remove(oldRow.RepeatsTextBox)
 
-                pnlLeasePayments.Controls.Remove(temp_row.TypePanel)
-                temp_row.TypePanel.Controls.Remove(temp_row.TypeComboBox)
+                pnlLeasePayments.Controls.Remove(oldRow.FrequencyPanel)
+                oldRow.FrequencyPanel.Controls.Remove(oldRow.FrequencyComboBox)
 
-                pnlLeasePayments.Controls.Remove(temp_row.TypeLabel)
+                pnlLeasePayments.Controls.Remove(oldRow.FrequencyLabel)
 
-                pnlLeasePayments.Controls.Remove(temp_row.BeginDateLabel)
-                pnlLeasePayments.Controls.Remove(temp_row.AmortPanel)
-                temp_row.AmortPanel.Controls.Remove(temp_row.ConsiderationPanel)
-                temp_row.ConsiderationPanel.Controls.Remove(temp_row.ConsiderationBox)
-                pnlLeasePayments.Controls.Remove(temp_row.EndDateLabel)
-                pnlLeasePayments.Controls.Remove(temp_row.TerminationPicker)
+                pnlLeasePayments.Controls.Remove(oldRow.CurrencyLabel)
+                pnlLeasePayments.Controls.Remove(oldRow.AmountFrame)
+                oldRow.AmountFrame.Controls.Remove(oldRow.AmountPanel)
+                oldRow.AmountPanel.Controls.Remove(oldRow.AmountTextBox)
+                pnlLeasePayments.Controls.Remove(oldRow.StartDateCaption)
+                pnlLeasePayments.Controls.Remove(oldRow.StartDatePicker)
 
-                pnlLeasePayments.Controls.Remove(temp_row.TerminationLabel)
-                pnlLeasePayments.Controls.Remove(temp_row.ConsiderationLabel)
+                pnlLeasePayments.Controls.Remove(oldRow.EndDateCaption)
+                pnlLeasePayments.Controls.Remove(oldRow.LastDateLabel)
 
-                temp_row = Nothing
-                _defaultValues.RemoveAt(index)
+                oldRow = Nothing
+                _paymentRows.RemoveAt(index)
             Next
         End If
 
@@ -213,74 +211,73 @@ Partial Public Class frmEditLease
         Dim nextTop As Integer = pmtRowHeight + pnlLeasePayments.AutoScrollPosition.Y
         Dim leftPos As Integer
 
-        For irow As Integer = 0 To lease_item.Payments.Count - 1
-            Dim pmtRow As PaymentRow = _defaultValues(irow)
+        For irow As Integer = 0 To lease.Payments.Count - 1
+            Dim pmtRow As PaymentRow = _paymentRows(irow)
             With pmtRow
 
                 ' Six tab stops per row, e.g. row 2 uses 12 to 17; controls inside the panels are
                 ' not numbered here.
-                .SaveButton.TabIndex = irow * 6 + 0
-                .CancelButton.TabIndex = irow * 6 + 1
-                .HeaderPanel.TabIndex = irow * 6 + 2
-                .TypePanel.TabIndex = irow * 6 + 3
-                .AmortPanel.TabIndex = irow * 6 + 4
-                .TerminationPicker.TabIndex = irow * 6 + 5
+                .InsertButton.TabIndex = irow * 6 + 0
+                .DeleteButton.TabIndex = irow * 6 + 1
+                .RepeatsFrame.TabIndex = irow * 6 + 2
+                .FrequencyPanel.TabIndex = irow * 6 + 3
+                .AmountFrame.TabIndex = irow * 6 + 4
+                .StartDatePicker.TabIndex = irow * 6 + 5
 
-                .RateTextBox.Text = lease_item.Payments(irow).Repeats
+                .RepeatsTextBox.Text = lease.Payments(irow).Repeats
 
                 ' "C" formats with the current culture's currency settings.
-                .ConsiderationBox.Text = lease_item.Payments(irow).Amount.ToString("C")
+                .AmountTextBox.Text = lease.Payments(irow).Amount.ToString("C")
 
-                .TypeComboBox.Items.Clear()
+                .FrequencyComboBox.Items.Clear()
                 ' A single repeat offers only the one-time choice, which is selected at index 0.
-                If .RateTextBox.Text = 1 Then
-                    Dim oneTime As Integer = .TypeComboBox.Items.Add("One Time Pmt Only")
-                    .TypeComboBox.SelectedIndex = 0
-                    .TypeLabel.Text = "Annually"
+                If .RepeatsTextBox.Text = 1 Then
+                    .FrequencyComboBox.Items.Add("One Time Pmt Only")
+                    .FrequencyComboBox.SelectedIndex = 0
+                    .FrequencyLabel.Text = "Annually"
                 Else
-                    Dim i As Integer
-                    i = .TypeComboBox.Items.Add("Daily")
-                    i = .TypeComboBox.Items.Add("Weekly")
-                    .TypeComboBox.Items.Add("Fortnightly")
-                    i = .TypeComboBox.Items.Add("Monthly")
-                    i = .TypeComboBox.Items.Add(StringTable.ReadString(5549))
-                    .TypeComboBox.Items.Add("Annually")
+                    .FrequencyComboBox.Items.Add("Daily")
+                    .FrequencyComboBox.Items.Add("Weekly")
+                    .FrequencyComboBox.Items.Add("Fortnightly")
+                    .FrequencyComboBox.Items.Add("Monthly")
+                    .FrequencyComboBox.Items.Add(StringTable.ReadString(5549))
+                    .FrequencyComboBox.Items.Add("Annually")
                     ' The item order above must match the numbering of Frequency; an index outside
                     ' 0 to 5 throws.
-                    .TypeComboBox.SelectedIndex = lease_item.Payments(irow).Frequency
-                    .TypeLabel.Text = "Beginning"
+                    .FrequencyComboBox.SelectedIndex = lease.Payments(irow).Frequency
+                    .FrequencyLabel.Text = "Beginning"
                 End If
 
-                .TerminationPicker.Value = lease_item.Payments(irow).Date
+                .StartDatePicker.Value = lease.Payments(irow).Date
 
                 ' This must follow filling the combo, because the end date uses the selected
                 ' item's text.
-                Dim endDate As DateTime = AdvanceByFrequency(lease_item.Payments(irow).Repeats, .TypeComboBox.SelectedItem, lease_item.Payments(irow).Date)
-                .ConsiderationLabel.Text = endDate.ToString("MM/dd/yyyy")
+                Dim endDate As DateTime = AdvanceByFrequency(lease.Payments(irow).Repeats, .FrequencyComboBox.SelectedItem, lease.Payments(irow).Date)
+                .LastDateLabel.Text = endDate.ToString("MM/dd/yyyy")
 
                 leftPos = 10
 
-                With .SaveButton
+                With .InsertButton
                     .Tag = irow
                     .Left = leftPos
-                    .Height = pmtRow.ConsiderationBox.Height
+                    .Height = pmtRow.AmountTextBox.Height
                     ' An even height makes Height / 2 a whole number, so the button is centred
                     ' without rounding; 21 becomes 22.
                     If .Height Mod 2 <> 0 Then
                         .Height += 1
                     End If
-                    ' The save button sits half a row above the rest of its row, between it and
+                    ' The insert button sits half a row above the rest of its row, between it and
                     ' the previous row. For example, first row with height 22: Top = 28 - 11 - 14
-                    ' = 3, while the cancel button gets 28 - 11 = 17.
+                    ' = 3, while the delete button gets 28 - 11 = 17.
                     .Top = nextTop - .Height / 2 - pmtRowHeight / 2
                     .Width = .Height
                 End With
-                leftPos += .SaveButton.Width + 7
+                leftPos += .InsertButton.Width + 7
 
-                With .CancelButton
+                With .DeleteButton
                     .Tag = irow
                     .Left = leftPos
-                    .Height = pmtRow.ConsiderationBox.Height
+                    .Height = pmtRow.AmountTextBox.Height
                     If .Height Mod 2 <> 0 Then
                         .Height += 1
                     End If
@@ -289,42 +286,42 @@ Partial Public Class frmEditLease
                 End With
 
                 ' A lone row cannot be deleted.
-                If lease_item.Payments.Count > 1 Then
-                    .CancelButton.Enabled = True
+                If lease.Payments.Count > 1 Then
+                    .DeleteButton.Enabled = True
                 Else
-                    .CancelButton.Enabled = False
+                    .DeleteButton.Enabled = False
                 End If
 
-                leftPos += .CancelButton.Width + 15
+                leftPos += .DeleteButton.Width + 15
 
-                With .HeaderPanel
+                With .RepeatsFrame
                     .Tag = irow
                     .Left = leftPos
                     .Top = nextTop - .Height / 2
                     .Visible = True
                 End With
 
-                leftPos += .HeaderPanel.Width + 10
+                leftPos += .RepeatsFrame.Width + 10
 
-                .FooterPanel.Visible = True
+                .RepeatsPanel.Visible = True
 
-                .RateTextBox.Visible = True
+                .RepeatsTextBox.Visible = True
 
-                .RateTextBox.Tag = irow
+                .RepeatsTextBox.Tag = irow
 
-                With .TypePanel
+                With .FrequencyPanel
                     .Tag = irow
                     .Left = leftPos
                     .Top = nextTop - .Height / 2
                     .Visible = True
                 End With
 
-                .TypeComboBox.Visible = True
-                .TypeComboBox.Tag = irow
+                .FrequencyComboBox.Visible = True
+                .FrequencyComboBox.Tag = irow
 
-                leftPos += .TypePanel.Width + 15
+                leftPos += .FrequencyPanel.Width + 15
 
-                With .TypeLabel
+                With .FrequencyLabel
                     .Tag = irow
                     .Left = leftPos
                     .Top = nextTop - .Height / 2
@@ -335,37 +332,37 @@ Partial Public Class frmEditLease
                 ' amount column lines up.
                 leftPos += _measuredWidthOne + 3
 
-                With .AmortPanel
+                With .AmountFrame
                     .Tag = irow
                     .Left = leftPos
                     .Top = nextTop - .Height / 2
                     .Visible = True
                 End With
 
-                .ConsiderationPanel.Visible = True
-                .ConsiderationBox.Visible = True
-                .ConsiderationBox.Tag = irow
+                .AmountPanel.Visible = True
+                .AmountTextBox.Visible = True
+                .AmountTextBox.Tag = irow
 
-                With .BeginDateLabel
+                With .CurrencyLabel
                     .Tag = irow
-                    ' The begin-date label is placed over the amount panel, 3 px in from its left
+                    ' The currency label is placed over the amount frame, 3 px in from its left
                     ' edge.
                     .Left = leftPos + 3
                     .Top = nextTop - .Height / 2
                     .Visible = True
                 End With
 
-                leftPos += .AmortPanel.Width + 15
+                leftPos += .AmountFrame.Width + 15
 
-                With .EndDateLabel
+                With .StartDateCaption
                     .Tag = irow
                     .Left = leftPos
                     .Top = nextTop - .Height / 2
                     .Visible = True
                 End With
 
-                leftPos += .EndDateLabel.Width + 3
-                With .TerminationPicker
+                leftPos += .StartDateCaption.Width + 3
+                With .StartDatePicker
                     .Tag = irow
                     .Left = leftPos
                     .Top = nextTop - .Height / 2
@@ -373,24 +370,24 @@ Partial Public Class frmEditLease
                     .Width = 85
                 End With
 
-                leftPos += .TerminationPicker.Width + 15
+                leftPos += .StartDatePicker.Width + 15
 
-                With .TerminationLabel
+                With .EndDateCaption
                     .Tag = irow
                     .Left = leftPos
                     .Top = nextTop - .Height / 2
                     .Visible = True
                 End With
 
-                leftPos += .TerminationLabel.Width + 3
-                With .ConsiderationLabel
+                leftPos += .EndDateCaption.Width + 3
+                With .LastDateLabel
                     .Tag = irow
                     .Left = leftPos
                     .Top = nextTop - .Height / 2
                     .Visible = True
                 End With
 
-                leftPos += .ConsiderationLabel.Width + 10
+                leftPos += .LastDateLabel.Width + 10
 
                 ' The sort-and-merge button is aligned with the first row only.
                 If irow = 0 Then
@@ -406,7 +403,7 @@ Partial Public Class frmEditLease
             End With
             ' If PaymentRow is a structure, the edits above were made on a copy, and this
             ' write-back keeps them.
-            _defaultValues(irow) = pmtRow
+            _paymentRows(irow) = pmtRow
         Next
 
         leftPos = 10
@@ -415,14 +412,14 @@ Partial Public Class frmEditLease
             .Tag = -1
             .Left = leftPos
             ' This assumes at least one payment row; with no entries, index 0 does not exist.
-            .Height = _defaultValues(0).SaveButton.Height
-            ' Like the row save buttons, this sits half a row above the next free row, below the
+            .Height = _paymentRows(0).InsertButton.Height
+            ' Like the row insert buttons, this sits half a row above the next free row, below the
             ' last row.
             .Top = nextTop - .Height / 2 - pmtRowHeight / 2
             .Width = .Height
         End With
 
-        btnSortAndMerge.Enabled = lease_item.HasSummaryChanges()
+        btnSortAndMerge.Enabled = lease.HasSummaryChanges()
     End Sub
 End Class
 End Namespace

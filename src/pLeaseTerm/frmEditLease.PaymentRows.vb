@@ -6,73 +6,73 @@ Partial Public Class frmEditLease
     Inherits Form
 
     Private Sub ShowManualTip(sender As Object, e As EventArgs)
-        Dim ExampleButton = TryCast(sender, Button)
+        Dim button = TryCast(sender, Button)
         ' A Static local keeps its count for the life of this form instance, so the hint is shown
         ' at most twice and then the tooltip is cleared.
         Static _manualTipCount As Integer = 0
         If _manualTipCount < 2 Then
-            ToolTip_Manual.Show(StringTable.ReadString(6033), ExampleButton, 6000)
+            ToolTip_Manual.Show(StringTable.ReadString(6033), button, 6000)
             _manualTipCount += 1
         Else
-            ' Both hints share ToolTip_Manual, so this also clears the tip from ShowSecondTip.
+            ' Both hints share ToolTip_Manual, so this also clears the tip from ShowDeleteTip.
             ToolTip_Manual.RemoveAll()
         End If
     End Sub
 
-    Private Sub DeleteEntry(sender As Object, e As EventArgs)
+    Private Sub DeletePaymentRow(sender As Object, e As EventArgs)
         If _isUpdating Then Return
-        Dim ExampleButton = TryCast(sender, Button)
+        Dim button = TryCast(sender, Button)
         ' The Tag holds the index of this line in the current account's Payments.
-        Dim O = CInt(ExampleButton.Tag)
+        Dim rowIndex = CInt(button.Tag)
         Dim Result As Integer = MsgBox(StringTable.ReadString(6110), MsgBoxStyle.YesNo, StringTable.ReadString(6173))
         If Result = MsgBoxResult.Yes Then
-            Dim LeaseItem As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
-            Dim UnitItem As ScheduleModule.LedgerAccount = LeaseItem.Leases(ScheduleModule.GetCurrentLeaseIndex())
+            Dim portfolio As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+            Dim lease As ScheduleModule.LedgerAccount = portfolio.Leases(ScheduleModule.GetCurrentLeaseIndex())
             ' Later entries shift down by one, so other rows' Tags no longer match their entries
             ' until the view is redrawn.
-            UnitItem.Payments.RemoveAt(O)
+            lease.Payments.RemoveAt(rowIndex)
             ScheduleModule.MarkCurrentModified()
             RefreshView(True)
         End If
     End Sub
 
-    Private Sub PaintButton(sender As Object, e As System.Windows.Forms.PaintEventArgs)
+    Private Sub PaintDeleteButton(sender As Object, e As System.Windows.Forms.PaintEventArgs)
         If _isUpdating Then Return
-        Dim ExampleButton = TryCast(sender, Button)
+        Dim button = TryCast(sender, Button)
         e.Graphics.PageUnit = GraphicsUnit.Pixel
 
         ' Worked example: width 40 gives a bar 20 wide and CInt(4.8) = 5 high.
-        Dim circleDiameter = CInt(ExampleButton.Width * 0.5)
-        Dim Area As Integer = CInt(ExampleButton.Width * 0.12)
+        Dim barWidth = CInt(button.Width * 0.5)
+        Dim barHeight As Integer = CInt(button.Width * 0.12)
 
         ' Make sure it's even
-        If circleDiameter Mod 2 <> 0 Then circleDiameter += 1
+        If barWidth Mod 2 <> 0 Then barWidth += 1
         ' The 5 is bumped to 6, so with height 30 the bar starts at (40 - 20) / 2 = 10 across and
         ' (30 - 6) / 2 = 12 down.
-        If Area Mod 2 <> 0 Then Area += 1
+        If barHeight Mod 2 <> 0 Then barHeight += 1
 
         ' Get the center point
-        Dim leftEdge = CInt((ExampleButton.Width - circleDiameter) / 2)
-        Dim topEdge = CInt((ExampleButton.Height - Area) / 2)
+        Dim leftEdge = CInt((button.Width - barWidth) / 2)
+        Dim topEdge = CInt((button.Height - barHeight) / 2)
 
-        Dim Rectangle As New Rectangle(leftEdge, topEdge, circleDiameter, Area)
+        Dim bar As New Rectangle(leftEdge, topEdge, barWidth, barHeight)
 
         Dim RectColor As Brush
-        If ExampleButton.Enabled = True Then
+        If button.Enabled = True Then
             RectColor = Brushes.Red
-            e.Graphics.FillRectangle(RectColor, Rectangle)
+            e.Graphics.FillRectangle(RectColor, bar)
         Else
             RectColor = Brushes.Gray
-            e.Graphics.FillRectangle(RectColor, Rectangle)
+            e.Graphics.FillRectangle(RectColor, bar)
         End If
     End Sub
 
-    Private Sub ShowSecondTip(sender As Object, e As EventArgs)
-        Dim ExampleButton = TryCast(sender, Button)
-        Static _activeRowIndex As Integer = 0
-        If _activeRowIndex < 2 Then
-            ToolTip_Manual.Show(StringTable.ReadString(6216), ExampleButton, 6000)
-            _activeRowIndex += 1
+    Private Sub ShowDeleteTip(sender As Object, e As EventArgs)
+        Dim button = TryCast(sender, Button)
+        Static _deleteTipCount As Integer = 0
+        If _deleteTipCount < 2 Then
+            ToolTip_Manual.Show(StringTable.ReadString(6216), button, 6000)
+            _deleteTipCount += 1
         Else
             ToolTip_Manual.RemoveAll()
         End If
@@ -80,24 +80,24 @@ Partial Public Class frmEditLease
 
     Private Sub FilterMonthsText(sender As Object, e As EventArgs)
         If _isUpdating Then Return
-        _amountTextBox = TryCast(sender, TextBox)
+        _repeatsTextBox = TryCast(sender, TextBox)
 
         ' Find the unit
-        Dim UnitInfo As PaymentRow = _defaultValues(CInt(_amountTextBox.Tag))
+        Dim row As PaymentRow = _paymentRows(CInt(_repeatsTextBox.Tag))
 
-        ' Find the panel
-        Dim ExamplePanel As Panel = UnitInfo.HeaderPanel
-        Dim Digitsonly1 As New Regex(StringTable.ReadString(6291))
-        _amountTextBox.Text = Digitsonly1.Replace(_amountTextBox.Text, "")
+        ' Find the frame
+        Dim frame As Panel = row.RepeatsFrame
+        Dim nonDigits As New Regex(StringTable.ReadString(6291))
+        _repeatsTextBox.Text = nonDigits.Replace(_repeatsTextBox.Text, "")
 
-        ' OrElse stops CDbl from seeing empty text. An empty or zero month count turns the header
-        ' panel red.
-        If _amountTextBox.Text = "" OrElse CDbl(_amountTextBox.Text) = 0 Then
+        ' OrElse stops CDbl from seeing empty text. An empty or zero month count turns the repeats
+        ' frame red.
+        If _repeatsTextBox.Text = "" OrElse CDbl(_repeatsTextBox.Text) = 0 Then
             ' Change the background color of the panel
-            ExamplePanel.BackColor = Color.Red
+            frame.BackColor = Color.Red
         Else
             ' Change the background color of the panel
-            ExamplePanel.BackColor = SystemColors.Control
+            frame.BackColor = SystemColors.Control
         End If
     End Sub
 
@@ -120,47 +120,47 @@ Partial Public Class frmEditLease
 
     Private Sub CommitMonths(sender As Object, e As EventArgs)
         If _isUpdating Then Return
-        _amountTextBox = TryCast(sender, TextBox)
-        Dim Tag As Integer = CInt(_amountTextBox.Tag)
+        _repeatsTextBox = TryCast(sender, TextBox)
+        Dim Tag As Integer = CInt(_repeatsTextBox.Tag)
 
         ' Get the unit information
-        Dim UnitInfo As PaymentRow = _defaultValues(Tag)
-        UnitInfo.SelectedIndex = CInt(_amountTextBox.Text)
-        _defaultValues(Tag) = UnitInfo
+        Dim row As PaymentRow = _paymentRows(Tag)
+        row.CommittedRepeats = CInt(_repeatsTextBox.Text)
+        _paymentRows(Tag) = row
 
         ' SelectAll is posted to run after the current event finishes, so the selection survives
         ' the focus handling still in progress.
-        _amountTextBox.BeginInvoke(New Action(AddressOf SelectMonthsText))
+        _repeatsTextBox.BeginInvoke(New Action(AddressOf SelectMonthsText))
     End Sub
 
     Private Sub SelectMonthsText()
         If _isUpdating Then Return
-        ' Acts on whichever box last set _amountTextBox.
-        _amountTextBox.SelectAll()
+        ' Acts on whichever box last set _repeatsTextBox.
+        _repeatsTextBox.SelectAll()
     End Sub
 
     Private Sub ValidateMonths(sender As Object, e As EventArgs)
         If _isUpdating Then Return
-        _amountTextBox = TryCast(sender, TextBox)
+        _repeatsTextBox = TryCast(sender, TextBox)
 
-        Dim Tag As Integer = CInt(_amountTextBox.Tag)
+        Dim Tag As Integer = CInt(_repeatsTextBox.Tag)
 
         ' Empty or zero text is rejected and the last committed value is restored.
-        If _amountTextBox.Text = "" OrElse CDbl(_amountTextBox.Text) = 0 Then
+        If _repeatsTextBox.Text = "" OrElse CDbl(_repeatsTextBox.Text) = 0 Then
             Beep()
-            _amountTextBox.Text = CStr(_defaultValues(Tag).SelectedIndex)
+            _repeatsTextBox.Text = CStr(_paymentRows(Tag).CommittedRepeats)
         End If
 
-        Dim CurrentUnitChargeProperty As ScheduleModule.EntryLine = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(Tag)
+        Dim payment As ScheduleModule.EntryLine = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(Tag)
         ' The model is written back and refreshed only when the count really changed, which avoids
         ' redrawing on every focus change.
-        If CurrentUnitChargeProperty.Repeats <> CDbl(_amountTextBox.Text) Then
+        If payment.Repeats <> CDbl(_repeatsTextBox.Text) Then
 
-            CurrentUnitChargeProperty.Repeats = CInt(_amountTextBox.Text)
+            payment.Repeats = CInt(_repeatsTextBox.Text)
 
-            Dim LeaseInfo As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
-            Dim UnitInfo As ScheduleModule.LedgerAccount = LeaseInfo.Leases(ScheduleModule.GetCurrentLeaseIndex())
-            UnitInfo.Payments(Tag) = CurrentUnitChargeProperty
+            Dim portfolio As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+            Dim lease As ScheduleModule.LedgerAccount = portfolio.Leases(ScheduleModule.GetCurrentLeaseIndex())
+            lease.Payments(Tag) = payment
 
             ScheduleModule.MarkCurrentModified()
             'update totals when property has changed
@@ -189,14 +189,14 @@ Partial Public Class frmEditLease
                 result = ScheduleModule.Frequency.Yearly
         End Select
 
-        Dim Lease As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
-        Dim UnitInfo As ScheduleModule.LedgerAccount = Lease.Leases(ScheduleModule.GetCurrentLeaseIndex())
-        Dim ChargeInfo As ScheduleModule.EntryLine = UnitInfo.Payments(Tag)
-        If ChargeInfo.Frequency = result Then
+        Dim portfolio As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+        Dim lease As ScheduleModule.LedgerAccount = portfolio.Leases(ScheduleModule.GetCurrentLeaseIndex())
+        Dim payment As ScheduleModule.EntryLine = lease.Payments(Tag)
+        If payment.Frequency = result Then
             'nothing has changed, return
         Else
-            ChargeInfo.Frequency = result
-            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(Tag) = ChargeInfo
+            payment.Frequency = result
+            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(Tag) = payment
             ScheduleModule.MarkCurrentModified()
             'update totals when property has changed
             RefreshView(True)
@@ -241,28 +241,28 @@ Partial Public Class frmEditLease
 
         ' Find the unit
         Dim Tag As Integer = CInt(_activeTextBox.Tag)
-        Dim ExamplePanel As Panel = _defaultValues(Tag).AmortPanel
+        Dim frame As Panel = _paymentRows(Tag).AmountFrame
 
         If Not (IsNumeric(_activeTextBox.Text)) Then
             ' Text that is exactly the allowed table string is left alone. Other non-numeric text
             ' is stripped with the table pattern.
             If _activeTextBox.Text.Trim <> StringTable.ReadString(6302) Then
-                Dim Digitsonly1 As New Regex(StringTable.ReadString(6291))
-                _activeTextBox.Text = Digitsonly1.Replace(_activeTextBox.Text, "")
+                Dim nonDigits As New Regex(StringTable.ReadString(6291))
+                _activeTextBox.Text = nonDigits.Replace(_activeTextBox.Text, "")
             End If
         End If
 
-        ' Non-numeric, empty or zero amounts mark the amortisation panel red.
+        ' Non-numeric, empty or zero amounts mark the amount frame red.
         If IsNumeric(_activeTextBox.Text) AndAlso _activeTextBox.Text <> "" Then
             If CType(_activeTextBox.Text, Double) <> 0 Then
-                ExamplePanel.BackColor = SystemColors.Control
+                frame.BackColor = SystemColors.Control
             Else
                 ' Change the background color of the panel
-                ExamplePanel.BackColor = Color.Red
+                frame.BackColor = Color.Red
             End If
         Else
             ' Change the background color of the panel
-            ExamplePanel.BackColor = Color.Red
+            frame.BackColor = Color.Red
         End If
     End Sub
 
@@ -282,9 +282,9 @@ Partial Public Class frmEditLease
             ToolTip_PaymentAmount.RemoveAll()
         End If
 
-        Dim UnituserInfo As PaymentRow = _defaultValues(Tag)
-        UnituserInfo.ConsiderationAmount = CDec(_activeTextBox.Text)
-        _defaultValues(Tag) = UnituserInfo
+        Dim row As PaymentRow = _paymentRows(Tag)
+        row.CommittedAmount = CDec(_activeTextBox.Text)
+        _paymentRows(Tag) = row
     End Sub
 
     Private Sub StripAmountFormatting(sender As Object, e As EventArgs)

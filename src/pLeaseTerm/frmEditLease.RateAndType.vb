@@ -14,92 +14,92 @@ Partial Public Class frmEditLease
 
         With CreateControls
 
-            .SaveButton = New Button
-            .CancelButton = New Button
-            .HeaderPanel = New Panel
-            .FooterPanel = New Panel
-            .RateTextBox = New TextBox
-            .TypePanel = New Panel
-            .TypeComboBox = New ComboBox
-            .TypeLabel = New Label
-            .AmortPanel = New Panel
-            .ConsiderationPanel = New Panel
-            .ConsiderationBox = New TextBox
-            .BeginDateLabel = New Label
-            .EndDateLabel = New Label
-            .TerminationPicker = New DateTimePicker
-            .TerminationLabel = New Label
-            .ConsiderationLabel = New Label
+            .InsertButton = New Button
+            .DeleteButton = New Button
+            .RepeatsFrame = New Panel
+            .RepeatsPanel = New Panel
+            .RepeatsTextBox = New TextBox
+            .FrequencyPanel = New Panel
+            .FrequencyComboBox = New ComboBox
+            .FrequencyLabel = New Label
+            .AmountFrame = New Panel
+            .AmountPanel = New Panel
+            .AmountTextBox = New TextBox
+            .CurrencyLabel = New Label
+            .StartDateCaption = New Label
+            .StartDatePicker = New DateTimePicker
+            .EndDateCaption = New Label
+            .LastDateLabel = New Label
 
-            .SaveButton.Parent = Me.pnlLeasePayments
+            .InsertButton.Parent = Me.pnlLeasePayments
 
-            .CancelButton.Parent = Me.pnlLeasePayments
+            .DeleteButton.Parent = Me.pnlLeasePayments
 
 
-            .RateTextBox.Visible = False
-            .RateTextBox.Parent = .FooterPanel
-            .RateTextBox.Font = myFont
-            .RateTextBox.TextAlign = HorizontalAlignment.Center
-            .RateTextBox.Width = 30
+            .RepeatsTextBox.Visible = False
+            .RepeatsTextBox.Parent = .RepeatsPanel
+            .RepeatsTextBox.Font = myFont
+            .RepeatsTextBox.TextAlign = HorizontalAlignment.Center
+            .RepeatsTextBox.Width = 30
 
-            .HeaderPanel.Visible = False
-            .HeaderPanel.Parent = Me.pnlLeasePayments
-            .HeaderPanel.BackColor = System.Drawing.SystemColors.Control
-            .HeaderPanel.Padding = New System.Windows.Forms.Padding(2, 2, 2, 2)
+            .RepeatsFrame.Visible = False
+            .RepeatsFrame.Parent = Me.pnlLeasePayments
+            .RepeatsFrame.BackColor = System.Drawing.SystemColors.Control
+            .RepeatsFrame.Padding = New System.Windows.Forms.Padding(2, 2, 2, 2)
             ' The panel is the text box size plus 2 pixels of padding on each side. For example, a
             ' width of 30 gives 34.
-            .HeaderPanel.Size = New System.Drawing.Size(.RateTextBox.Width + 4, .RateTextBox.Height + 4)
+            .RepeatsFrame.Size = New System.Drawing.Size(.RepeatsTextBox.Width + 4, .RepeatsTextBox.Height + 4)
 
-            .FooterPanel.Visible = False
-            .FooterPanel.Parent = .HeaderPanel
+            .RepeatsPanel.Visible = False
+            .RepeatsPanel.Parent = .RepeatsFrame
             ' Placing the panel at (2, 2) inside the header leaves a 2-pixel margin on every side.
-            .FooterPanel.Location = New Point(2, 2)
-            .FooterPanel.Size = .RateTextBox.Size
+            .RepeatsPanel.Location = New Point(2, 2)
+            .RepeatsPanel.Size = .RepeatsTextBox.Size
 
 
-            .TypeComboBox.Visible = False
-            .TypeComboBox.Parent = .TypePanel
-            .TypeComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-            .TypeComboBox.FlatStyle = FlatStyle.Flat
-            .TypeComboBox.Font = myFont
-            .TypeComboBox.ItemHeight = 20
-            .TypeComboBox.Size = New Size(102, 28)
+            .FrequencyComboBox.Visible = False
+            .FrequencyComboBox.Parent = .FrequencyPanel
+            .FrequencyComboBox.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
+            .FrequencyComboBox.FlatStyle = FlatStyle.Flat
+            .FrequencyComboBox.Font = myFont
+            .FrequencyComboBox.ItemHeight = 20
+            .FrequencyComboBox.Size = New Size(102, 28)
 
-            .TypePanel.Visible = False
-            .TypePanel.Parent = Me.pnlLeasePayments
-            .TypePanel.BorderStyle = BorderStyle.FixedSingle
+            .FrequencyPanel.Visible = False
+            .FrequencyPanel.Parent = Me.pnlLeasePayments
+            .FrequencyPanel.BorderStyle = BorderStyle.FixedSingle
             ' Two extra pixels leave room for the 1-pixel FixedSingle border on each side.
-            .TypePanel.Size = New Size(.TypeComboBox.Width + 2, .TypeComboBox.Height + 2)
+            .FrequencyPanel.Size = New Size(.FrequencyComboBox.Width + 2, .FrequencyComboBox.Height + 2)
 
-            .TypeLabel.Visible = False
-            .TypeLabel.Parent = Me.pnlLeasePayments
-            .TypeLabel.AutoSize = True
-            .TypeLabel.Font = myFont
-            .TypeLabel.Text = StringTable.ReadString(5260)
-
-
-            .ConsiderationBox.Visible = False
-            .ConsiderationBox.Parent = .ConsiderationPanel
-            .ConsiderationBox.Font = myFont
-            .ConsiderationBox.Size = New Size(104, 27)
-            .ConsiderationBox.Text = StringTable.ReadString(5591)
-            .ConsiderationBox.TextAlign = HorizontalAlignment.Right
+            .FrequencyLabel.Visible = False
+            .FrequencyLabel.Parent = Me.pnlLeasePayments
+            .FrequencyLabel.AutoSize = True
+            .FrequencyLabel.Font = myFont
+            .FrequencyLabel.Text = StringTable.ReadString(5260)
 
 
-            .AmortPanel.Visible = False
-            .AmortPanel.Parent = Me.pnlLeasePayments
-            .AmortPanel.BackColor = System.Drawing.SystemColors.Control
-            .AmortPanel.Padding = New System.Windows.Forms.Padding(2, 2, 2, 2)
+            .AmountTextBox.Visible = False
+            .AmountTextBox.Parent = .AmountPanel
+            .AmountTextBox.Font = myFont
+            .AmountTextBox.Size = New Size(104, 27)
+            .AmountTextBox.Text = StringTable.ReadString(5591)
+            .AmountTextBox.TextAlign = HorizontalAlignment.Right
+
+
+            .AmountFrame.Visible = False
+            .AmountFrame.Parent = Me.pnlLeasePayments
+            .AmountFrame.BackColor = System.Drawing.SystemColors.Control
+            .AmountFrame.Padding = New System.Windows.Forms.Padding(2, 2, 2, 2)
             ' This panel is also the box size plus 4 pixels. For example, a width of 104 gives
             ' 108.
-            .AmortPanel.Size = New Size(.ConsiderationBox.Width + 4, .ConsiderationBox.Height + 4)
+            .AmountFrame.Size = New Size(.AmountTextBox.Width + 4, .AmountTextBox.Height + 4)
 
-            .ConsiderationPanel.Visible = False
-            .ConsiderationPanel.Parent = .AmortPanel
-            .ConsiderationPanel.Location = New Point(2, 2)
-            .ConsiderationPanel.Size = .ConsiderationBox.Size
+            .AmountPanel.Visible = False
+            .AmountPanel.Parent = .AmountFrame
+            .AmountPanel.Location = New Point(2, 2)
+            .AmountPanel.Size = .AmountTextBox.Size
 
-            With .BeginDateLabel
+            With .CurrencyLabel
                 .Visible = False
                 .Parent = Me.pnlLeasePayments
                 .Font = myFont
@@ -110,33 +110,33 @@ Partial Public Class frmEditLease
                 .TextAlign = ContentAlignment.MiddleLeft
             End With
 
-            .EndDateLabel.Visible = False
-            .EndDateLabel.Parent = Me.pnlLeasePayments
-            .EndDateLabel.AutoSize = True
-            .EndDateLabel.Font = myFont
-            .EndDateLabel.Text = StringTable.ReadString(5613)
+            .StartDateCaption.Visible = False
+            .StartDateCaption.Parent = Me.pnlLeasePayments
+            .StartDateCaption.AutoSize = True
+            .StartDateCaption.Font = myFont
+            .StartDateCaption.Text = StringTable.ReadString(5613)
 
 
-            .TerminationPicker.Visible = False
-            .TerminationPicker.Parent = Me.pnlLeasePayments
-            .TerminationPicker.CustomFormat = StringTable.ReadString(1811)
-            .TerminationPicker.Font = myFont
-            .TerminationPicker.Format = System.Windows.Forms.DateTimePickerFormat.Custom
-            .TerminationPicker.Width = 109
+            .StartDatePicker.Visible = False
+            .StartDatePicker.Parent = Me.pnlLeasePayments
+            .StartDatePicker.CustomFormat = StringTable.ReadString(1811)
+            .StartDatePicker.Font = myFont
+            .StartDatePicker.Format = System.Windows.Forms.DateTimePickerFormat.Custom
+            .StartDatePicker.Width = 109
 
-            .TerminationLabel.Visible = False
-            .TerminationLabel.Parent = Me.pnlLeasePayments
-            .TerminationLabel.AutoSize = True
-            .TerminationLabel.Font = myFont
-            .TerminationLabel.Text = StringTable.ReadString(5638)
+            .EndDateCaption.Visible = False
+            .EndDateCaption.Parent = Me.pnlLeasePayments
+            .EndDateCaption.AutoSize = True
+            .EndDateCaption.Font = myFont
+            .EndDateCaption.Text = StringTable.ReadString(5638)
 
-            .ConsiderationLabel.Visible = False
-            .ConsiderationLabel.Parent = Me.pnlLeasePayments
-            .ConsiderationLabel.Font = myFont
-            .ConsiderationLabel.Width = 95
-            .ConsiderationLabel.TextAlign = ContentAlignment.MiddleRight
-            .ConsiderationLabel.BorderStyle = BorderStyle.FixedSingle
-            .ConsiderationLabel.BackColor = System.Drawing.SystemColors.Control
+            .LastDateLabel.Visible = False
+            .LastDateLabel.Parent = Me.pnlLeasePayments
+            .LastDateLabel.Font = myFont
+            .LastDateLabel.Width = 95
+            .LastDateLabel.TextAlign = ContentAlignment.MiddleRight
+            .LastDateLabel.BorderStyle = BorderStyle.FixedSingle
+            .LastDateLabel.BackColor = System.Drawing.SystemColors.Control
         End With
 
 

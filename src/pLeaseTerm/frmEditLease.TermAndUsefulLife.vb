@@ -12,7 +12,7 @@ Partial Class frmEditLease
         ' row index comes from the control's Tag.
         If Not IsNumeric(_activeTextBox.Text) OrElse CDbl(_activeTextBox.Text) = 0 Then
             Beep()
-            _activeTextBox.Text = CStr(_defaultValues(rowIndex).ConsiderationAmount)
+            _activeTextBox.Text = CStr(_paymentRows(rowIndex).CommittedAmount)
         End If
         Dim entry As ScheduleModule.EntryLine = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).Payments(rowIndex)
         ' Only a real change marks the schedule modified; an unchanged value just redraws with

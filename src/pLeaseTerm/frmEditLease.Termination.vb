@@ -184,24 +184,24 @@ Partial Public Class frmEditLease
 #End Region
 
     Private Structure PaymentRow
-        Public SaveButton As System.Windows.Forms.Button
-        Public CancelButton As System.Windows.Forms.Button
-        Public HeaderPanel As System.Windows.Forms.Panel
-        Public FooterPanel As System.Windows.Forms.Panel
-        Public RateTextBox As System.Windows.Forms.TextBox
-        Public SelectedIndex As Integer
-        Public TypePanel As System.Windows.Forms.Panel
-        Public TypeComboBox As System.Windows.Forms.ComboBox
-        Public TypeLabel As System.Windows.Forms.Label
-        Public AmortPanel As System.Windows.Forms.Panel
-        Public ConsiderationPanel As System.Windows.Forms.Panel
-        Public ConsiderationBox As System.Windows.Forms.TextBox
-        Public ConsiderationAmount As Decimal
-        Public BeginDateLabel As System.Windows.Forms.Label
-        Public EndDateLabel As System.Windows.Forms.Label
-        Public TerminationPicker As System.Windows.Forms.DateTimePicker
-        Public TerminationLabel As System.Windows.Forms.Label
-        Public ConsiderationLabel As System.Windows.Forms.Label
+        Public InsertButton As System.Windows.Forms.Button
+        Public DeleteButton As System.Windows.Forms.Button
+        Public RepeatsFrame As System.Windows.Forms.Panel
+        Public RepeatsPanel As System.Windows.Forms.Panel
+        Public RepeatsTextBox As System.Windows.Forms.TextBox
+        Public CommittedRepeats As Integer
+        Public FrequencyPanel As System.Windows.Forms.Panel
+        Public FrequencyComboBox As System.Windows.Forms.ComboBox
+        Public FrequencyLabel As System.Windows.Forms.Label
+        Public AmountFrame As System.Windows.Forms.Panel
+        Public AmountPanel As System.Windows.Forms.Panel
+        Public AmountTextBox As System.Windows.Forms.TextBox
+        Public CommittedAmount As Decimal
+        Public CurrencyLabel As System.Windows.Forms.Label
+        Public StartDateCaption As System.Windows.Forms.Label
+        Public StartDatePicker As System.Windows.Forms.DateTimePicker
+        Public EndDateCaption As System.Windows.Forms.Label
+        Public LastDateLabel As System.Windows.Forms.Label
     End Structure
 
 End Class

@@ -68,11 +68,11 @@ Partial Public Class frmEditLease
     ''' <summary>
     ''' Each form instance gets its own list, so it is never Nothing and starts empty.
     ''' </summary>
-    Dim _defaultValues As New List(Of PaymentRow)
+    Dim _paymentRows As New List(Of PaymentRow)
 
     Private _selectAllPending As Boolean
 
-    Private _amountTextBox As TextBox
+    Private _repeatsTextBox As TextBox
     Private _activeTextBox As TextBox
 
     ''' <summary>
