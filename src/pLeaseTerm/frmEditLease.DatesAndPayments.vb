@@ -179,8 +179,8 @@ Partial Public Class frmEditLease
     ''' </summary>
     Private Sub AddPaymentRow(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If _isUpdating Then Exit Sub
-        Dim ob As Button = TryCast(sender, Button)
-        Dim rowNumber As Integer = CInt(ob.Tag)
+        Dim button As Button = TryCast(sender, Button)
+        Dim rowNumber As Integer = CInt(button.Tag)
         Dim pmt As ScheduleModule.EntryLine
         Dim newPmt As ScheduleModule.EntryLine
         Dim pmtIndex As Integer
@@ -235,38 +235,36 @@ Partial Public Class frmEditLease
         ScheduleModule.MarkCurrentModified()
         RefreshView(True)
         ' Reads the rebuilt row list after RefreshView, so the focus lands on the inserted row.
-        Dim pnl As PaymentRow = _paymentRows.Item(rowNumber)
-        pnl.RepeatsTextBox.Select()
+        Dim insertedRow As PaymentRow = _paymentRows.Item(rowNumber)
+        insertedRow.RepeatsTextBox.Select()
         pnlLeasePayments.Refresh()
     End Sub
 
-    Private Sub PaintButtonIndicator(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
+    Private Sub PaintInsertButton(ByVal sender As Object, ByVal e As System.Windows.Forms.PaintEventArgs)
         If _isUpdating Then Exit Sub
-        Dim ob As Button = TryCast(sender, Button)
+        Dim button As Button = TryCast(sender, Button)
         e.Graphics.PageUnit = GraphicsUnit.Pixel
 
         ' Draws a plus sign from two bars. On a 30 px wide, 30 px high button, 15 rounds up to 16
         ' and 3.6 rounds to 4. That gives a 16x4 bar at (7,13) and a 4x16 bar at (13,7).
-        Dim adjHeight As Integer = CInt(ob.Width * 0.5)
-        Dim adjWidth As Integer = CInt(ob.Width * 0.12)
+        Dim barLength As Integer = CInt(button.Width * 0.5)
+        Dim barThickness As Integer = CInt(button.Width * 0.12)
         ' needs to be an even number for our lines to fully close
-        If adjHeight Mod 2 <> 0 Then
-            adjHeight = adjHeight + 1
+        If barLength Mod 2 <> 0 Then
+            barLength = barLength + 1
         End If
-        If adjWidth Mod 2 <> 0 Then
-            adjWidth = adjWidth + 1
+        If barThickness Mod 2 <> 0 Then
+            barThickness = barThickness + 1
         End If
 
-        Dim lineWidth As Integer = adjWidth
-        Dim lineHeight As Integer = adjHeight
         ' CInt rounds halves to even, so an odd remainder can shift a bar by one pixel.
-        Dim xHeight As Integer = CInt((ob.Width - adjHeight) / 2)
-        Dim yHeight As Integer = CInt((ob.Height - lineWidth) / 2)
-        Dim xWidth As Integer = CInt((ob.Width - adjWidth) / 2)
-        Dim yWidth As Integer = CInt((ob.Height - lineHeight) / 2)
-        Using gr As Drawing.Brush = New SolidBrush(System.Drawing.Color.FromArgb(40, 180, 85))
-            e.Graphics.FillRectangle(gr, New Rectangle(xHeight, yHeight, adjHeight, lineWidth))
-            e.Graphics.FillRectangle(gr, New Rectangle(xWidth, yWidth, adjWidth, lineHeight))
+        Dim horizontalX As Integer = CInt((button.Width - barLength) / 2)
+        Dim horizontalY As Integer = CInt((button.Height - barThickness) / 2)
+        Dim verticalX As Integer = CInt((button.Width - barThickness) / 2)
+        Dim verticalY As Integer = CInt((button.Height - barLength) / 2)
+        Using brush As Drawing.Brush = New SolidBrush(System.Drawing.Color.FromArgb(40, 180, 85))
+            e.Graphics.FillRectangle(brush, New Rectangle(horizontalX, horizontalY, barLength, barThickness))
+            e.Graphics.FillRectangle(brush, New Rectangle(verticalX, verticalY, barThickness, barLength))
         End Using
     End Sub
 

@@ -145,7 +145,7 @@ Partial Public Class frmEditLease
 
                 ' Handlers are attached only when a row is created, so reused rows keep theirs.
                 AddHandler newRow.InsertButton.Click, AddressOf AddPaymentRow
-                AddHandler newRow.InsertButton.Paint, AddressOf PaintButtonIndicator
+                AddHandler newRow.InsertButton.Paint, AddressOf PaintInsertButton
                 AddHandler newRow.InsertButton.MouseHover, AddressOf ShowManualTip
                 AddHandler newRow.DeleteButton.Click, AddressOf DeletePaymentRow
                 AddHandler newRow.DeleteButton.Paint, AddressOf PaintDeleteButton

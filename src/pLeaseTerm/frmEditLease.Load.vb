@@ -50,7 +50,7 @@ Partial Public Class frmEditLease
             ' sort-and-merge (9991) right after it.
             _actionButton.TabIndex = 9990
 
-            AddHandler _actionButton.Paint, AddressOf PaintButtonIndicator
+            AddHandler _actionButton.Paint, AddressOf PaintInsertButton
             AddHandler _actionButton.Click, AddressOf AddPaymentRow
             AddHandler _actionButton.MouseHover, AddressOf ShowManualTip
 

@@ -8,7 +8,7 @@ Partial Class frmEditLease
         If _isUpdating Then Exit Sub
         _activeTextBox = TryCast(sender, TextBox)
         Dim rowIndex As Integer = CInt(_activeTextBox.Tag)
-        ' Non-numeric or zero amounts are replaced by the row's default consideration amount. The
+        ' Non-numeric or zero amounts are replaced by the row's last committed amount. The
         ' row index comes from the control's Tag.
         If Not IsNumeric(_activeTextBox.Text) OrElse CDbl(_activeTextBox.Text) = 0 Then
             Beep()
