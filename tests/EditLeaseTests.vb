@@ -97,7 +97,7 @@ Public Class EditLeaseTests
 
         ' The rate is typed as a percentage, kept as a fraction and shown back as typed.
         _dialog.txtDiscountRate.Text = "7.25"
-        Raise(_dialog, "OnDiscountRateValidated")
+        Raise(_dialog, "OnDiscountRateLostFocus")
         Assert.Equal(0.0725D, Current().DiscountRate)
         Assert.Equal("7.25%", _dialog.txtDiscountRate.Text)
         Assert.True(Current().DiscountedValue > 2970.4D)
@@ -107,7 +107,7 @@ Public Class EditLeaseTests
         Raise(_dialog, "OnDiscountRateKeyPress", digit)
         Assert.Equal({True, False}, {letter.Handled, digit.Handled})
         _dialog.txtDiscountRate.Text = ""
-        Raise(_dialog, "OnDiscountRateValidated")
+        Raise(_dialog, "OnDiscountRateLostFocus")
         Assert.Equal(0D, Current().DiscountRate)
         Assert.Equal("0.0%", _dialog.txtDiscountRate.Text)
     End Sub

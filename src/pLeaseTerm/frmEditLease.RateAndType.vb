@@ -145,7 +145,7 @@ Partial Public Class frmEditLease
 
 #Region "Other Functions"
     'This function is used to calculate the date of the payments
-    Private Function AdvanceByFrequency(ByVal intPaymentsPerYear As Integer, ByVal strPaymentOccurs As String, ByVal dtmInceptionDate As Date) As DateTime
+    Private Function AdvanceByFrequency(ByVal intPaymentCount As Integer, ByVal strPaymentOccurs As String, ByVal dtmInceptionDate As Date) As DateTime
         Dim dtsavedDate As Date
         Dim itsavedDay As Integer
 
@@ -163,7 +163,7 @@ Partial Public Class frmEditLease
         End If
 
         'Calculate the next payment's date by stepping the payment interval forward from the CE date (dtmInceptionDate)
-        For dtInterval As Integer = 1 To intPaymentsPerYear - 1
+        For dtInterval As Integer = 1 To intPaymentCount - 1
             ' A trimmed value that matches no case leaves the date unchanged for that pass, since
             ' there is no Case Else.
             Select Case Trim(strPaymentOccurs)
@@ -200,11 +200,11 @@ Partial Public Class frmEditLease
         ' The record is compared first, so a change that leaves the trimmed name the same does not
         ' mark the entry modified.
         If ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).LeaseName <> Trim(Me.txtLeaseName.Text) Then
-            Dim T As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
-            T.LeaseName = Trim(Me.txtLeaseName.Text)
+            Dim lease As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
+            lease.LeaseName = Trim(Me.txtLeaseName.Text)
             ' The page and entry indices are looked up again for the write-back, so the current
             ' page and entry must not change between the read and the write.
-            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = T
+            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = lease
 
             ScheduleModule.MarkCurrentModified()
             RefreshView(False)
@@ -220,7 +220,7 @@ Partial Public Class frmEditLease
         End If
     End Sub
 
-    Private Sub OnDiscountRateLeave(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDiscountRate.TextChanged
+    Private Sub OnDiscountRateTextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDiscountRate.TextChanged
         If _isUpdating = True Then Exit Sub
 
         ' Assigning Text below raises TextChanged again. The flag makes that nested call, and
@@ -274,7 +274,7 @@ Partial Public Class frmEditLease
         Me.txtDiscountRate.BeginInvoke(New Action(AddressOf SelectDiscountDigits)) 'The user may press backspace or delete, and not move the cursor. We want the text to be highlighted
     End Sub
 
-    Private Sub OnDiscountRateValidated(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDiscountRate.LostFocus
+    Private Sub OnDiscountRateLostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles txtDiscountRate.LostFocus
         If _isUpdating = True Then Exit Sub
 
         Dim decDiscountRate As Decimal
@@ -294,13 +294,13 @@ Partial Public Class frmEditLease
             decDiscountRate = 0
         End If
 
-        Dim T As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
+        Dim lease As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
         ' The record is written back and marked modified only when the rate differs, so leaving
         ' the box without an edit changes nothing.
-        If T.DiscountRate <> decDiscountRate Then
-            T.DiscountRate = decDiscountRate
+        If lease.DiscountRate <> decDiscountRate Then
+            lease.DiscountRate = decDiscountRate
 
-            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = T
+            ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = lease
 
             ScheduleModule.MarkCurrentModified()
             RefreshView(True)
@@ -360,41 +360,40 @@ Partial Public Class frmEditLease
         End If
     End Sub
 
-    Private Sub OnDiscountRateMouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txtDiscountRate.MouseMove
+    Private Sub OnDiscountRateMouseMove(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles txtDiscountRate.MouseMove
         If _isUpdating = True Then Exit Sub
 
-        Dim myResult As IAsyncResult
-        myResult = Me.txtDiscountRate.BeginInvoke(New Action(AddressOf SelectDiscountDigits)) 'The user may move the mouse over the text, and not move the cursor. We want the text to be highlighted
+        Me.txtDiscountRate.BeginInvoke(New Action(AddressOf SelectDiscountDigits)) 'The user may move the mouse over the text, and not move the cursor. We want the text to be highlighted
     End Sub
 
     Private Sub OnLeaseTypeChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles cmbLeaseType.SelectedValueChanged
         If _isUpdating = True Then Exit Sub
 
-        Dim ExpenseAge As ScheduleModule.LedgerAccount
-        ExpenseAge = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
+        Dim lease As ScheduleModule.LedgerAccount
+        lease = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
 
         ' The branch is chosen by the displayed text. Any other text changes nothing.
         Select Case Me.cmbLeaseType.Text
             Case StringTable.ReadString(2180)
-                If ExpenseAge.LeaseType <> ScheduleModule.AccountCategory.Finance Then
-                    ExpenseAge.LeaseType = ScheduleModule.AccountCategory.Finance
+                If lease.LeaseType <> ScheduleModule.AccountCategory.Finance Then
+                    lease.LeaseType = ScheduleModule.AccountCategory.Finance
 
-                    ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = ExpenseAge
+                    ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = lease
 
                     ScheduleModule.MarkCurrentModified()
                     RefreshView(True)
                 End If
             Case StringTable.ReadString(2197)
-                ' When the page frequency is On, the operating choice is refused with a message
+                ' When the portfolio's AccountingStandard is On, the operating choice is refused with a message
                 ' and the stored category is left as it was.
                 If ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).AccountingStandard = ScheduleModule.Frequency2.On Then
                     MsgBox(StringTable.ReadString(5750), MsgBoxStyle.OkOnly, StringTable.ReadString(5886))
                     RefreshView(True)
                 Else
-                    If ExpenseAge.LeaseType <> ScheduleModule.AccountCategory.Operating Then
-                        ExpenseAge.LeaseType = ScheduleModule.AccountCategory.Operating
+                    If lease.LeaseType <> ScheduleModule.AccountCategory.Operating Then
+                        lease.LeaseType = ScheduleModule.AccountCategory.Operating
 
-                        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = ExpenseAge
+                        ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = lease
 
                         ScheduleModule.MarkCurrentModified()
                         RefreshView(True)
