@@ -78,7 +78,7 @@ Partial Public Class frmEditLease
 
         ' "f" is fixed-point with the culture's default decimals (two in en-US), so "1,234.5"
         ' becomes "1234.50".
-        txtConsideration.Text = CStr(CDec(txtConsideration.Text).ToString("f"))
+        txtConsideration.Text = CDec(txtConsideration.Text).ToString("f")
 
         _isUpdating = False
     End Sub
@@ -117,9 +117,9 @@ Partial Public Class frmEditLease
 #Region " Tooltips "
 
     Private Sub LeaseAmortMouseMove(sender As Object, e As MouseEventArgs) Handles pbLeaseAmort.MouseMove
-        Static eloc As Point
-        If e.Location = eloc Then Exit Sub
-        eloc = e.Location
+        Static lastLocation As Point
+        If e.Location = lastLocation Then Exit Sub
+        lastLocation = e.Location
         ' Snaps the pointer to the top of its row. With a height of 20 and Y = 47, Int(2.35) = 2,
         ' giving 40.
         DateRangeHelper.HoverRowTop = Int(e.Location.Y / DateRangeHelper.CellSize.Height) * DateRangeHelper.CellSize.Height
@@ -141,10 +141,10 @@ Partial Public Class frmEditLease
         End If
     End Sub
 
-    Private Sub HandleFormLoad(sender As Object, e As EventArgs) Handles cmbLeaseModifications.SelectedIndexChanged
+    Private Sub LeaseModificationsChanged(sender As Object, e As EventArgs) Handles cmbLeaseModifications.SelectedIndexChanged
     End Sub
 
-    Private Sub LeaseTypeKeyDown(sender As Object, e As KeyEventArgs) Handles cmbLeaseModifications.KeyDown
+    Private Sub LeaseModificationsKeyDown(sender As Object, e As KeyEventArgs) Handles cmbLeaseModifications.KeyDown
         If _isUpdating = True Then Exit Sub
 
         If e.KeyCode = Keys.Enter Then
