@@ -25,7 +25,7 @@ Module ProjectFile
 
     ''' <summary>
     ''' Reads and writes go through one routine. The module-level isWriting flag set here decides
-    ''' the direction of TransferState, TransferPages and TransferTags, so those should only run
+    ''' the direction of TransferState, TransferLeases and TransferPayments, so those should only run
     ''' inside this call. Each step runs only if the one before it succeeded. The result is True
     ''' only when no step failed.
     ''' </summary>
@@ -68,7 +68,7 @@ Module ProjectFile
                 Catch ex As Exception
                     diskOk = False
                     hadError = True
-                    Dim result As MsgBoxResult = MsgBox(StringTable.ReadString(163) & ex.Message)
+                    MsgBox(StringTable.ReadString(163) & ex.Message)
                 End Try
 
                 If diskOk Then
@@ -97,7 +97,7 @@ Module ProjectFile
                     Catch ex As Exception
                         compressOk = False
                         hadError = True
-                        Dim result As MsgBoxResult = MsgBox(StringTable.ReadString(220) & ex.Message)
+                        MsgBox(StringTable.ReadString(220) & ex.Message)
                     End Try
 
                     ' The name and path change only after the data reached disk, so a failed save
@@ -140,7 +140,7 @@ Module ProjectFile
                     hadError = True
                     ' The message reports the first, read-write failure rather than the read-only
                     ' one.
-                    Dim result As MsgBoxResult = MsgBox(StringTable.ReadString(289) & firstMessage)
+                    MsgBox(StringTable.ReadString(289) & firstMessage)
                 End Try
             End Try
 
@@ -176,7 +176,7 @@ Module ProjectFile
                     Catch ex As Exception
                         decompressOk = False
                         hadError = True
-                        Dim result As MsgBoxResult = MsgBox(StringTable.ReadString(377) & ex.Message)
+                        MsgBox(StringTable.ReadString(377) & ex.Message)
                     End Try
 
                     If decompressOk Then
@@ -185,7 +185,7 @@ Module ProjectFile
                         Try
                             ' Decompression left the position at the end, so the stream is rewound
                             ' before parsing.
-                            Dim position = memory.Seek(0, IO.SeekOrigin.Begin)
+                            memory.Seek(0, IO.SeekOrigin.Begin)
 
                             'create new binary reader
                             reader = New IO.BinaryReader(memory)
@@ -201,7 +201,7 @@ Module ProjectFile
                         Catch ex As Exception
                             readOk = False
                             hadError = True
-                            Dim result As MsgBoxResult = MsgBox(StringTable.ReadString(428) & ex.Message)
+                            MsgBox(StringTable.ReadString(428) & ex.Message)
                         End Try
 
                         ' These are set after parsing, so the paths stored in a version 1 file are
@@ -270,9 +270,9 @@ Module ProjectFile
             ' the meaning of files already saved.
             writer.Write(CInt(source.AccountingStandard))
 
-            ' The accounts are written in place at this point in the stream, between the frequency
-            ' and the year.
-            Dim accounts As List(Of ScheduleModule.LedgerAccount) = TransferPages(source.Leases)
+            ' The leases are written in place at this point in the stream, between the accounting
+            ' standard and the year.
+            TransferLeases(source.Leases)
             writer.Write(source.DisclosureYear)
             writer.Write(source.FiscalYearEndMonth)
             writer.Write(CInt(source.ConsolidatedLevel))
@@ -298,25 +298,25 @@ Module ProjectFile
 
                     batch.SelectedLeaseIndex = reader.ReadInt32
                     batch.Name = reader.ReadString
-                    batch.Leases = TransferPages(Nothing)
+                    batch.Leases = TransferLeases(Nothing)
 
                     batch.DisclosureYear = reader.ReadInt32
                     batch.FiscalYearEndMonth = reader.ReadInt32
 
-                    ' Version 1 stored the frequency as a Boolean: True maps to On, False to Off.
+                    ' Version 1 stored the accounting standard as a Boolean: True maps to On, False to Off.
                     If reader.ReadBoolean Then batch.AccountingStandard = ScheduleModule.Frequency2.[On] Else batch.AccountingStandard = ScheduleModule.Frequency2.Off
 
                     batch.BaseName = reader.ReadString
                     batch.FolderPath = reader.ReadString                 ' folder path
                     batch.FilePath = reader.ReadString                 ' file path
 
-                ' Version 2 stores the frequency as an Int32 enum and adds the start and end
-                ' adjustment rules.
+                ' Version 2 stores the accounting standard as an Int32 enum and adds the consolidated
+                ' and lease reporting levels.
                 Case 2.0
 
                     batch.Name = reader.ReadString
                     batch.AccountingStandard = CType(reader.ReadInt32, ScheduleModule.Frequency2)
-                    batch.Leases = TransferPages(Nothing)
+                    batch.Leases = TransferLeases(Nothing)
 
                     batch.DisclosureYear = reader.ReadInt32
                     batch.FiscalYearEndMonth = reader.ReadInt32
@@ -341,7 +341,7 @@ Module ProjectFile
     ''' The format is an Int32 account count followed by each account. A count of zero gives an
     ''' empty list.
     ''' </summary>
-    Friend Function TransferPages(accounts As List(Of ScheduleModule.LedgerAccount)) As List(Of ScheduleModule.LedgerAccount)
+    Friend Function TransferLeases(accounts As List(Of ScheduleModule.LedgerAccount)) As List(Of ScheduleModule.LedgerAccount)
 
 
         If isWriting Then
@@ -358,8 +358,8 @@ Module ProjectFile
                 writer.Write(accounts(index).IsTerminated)
                 writer.Write(accounts(index).TerminationDate.Ticks)
                 writer.Write(accounts(index).Consideration)
-                ' Each account's entry lines are nested between its opening and closing balances.
-                Dim lines As List(Of ScheduleModule.EntryLine) = TransferTags(accounts(index).Payments)
+                ' Each lease's payment lines are nested between its consideration and its discount rate.
+                TransferPayments(accounts(index).Payments)
                 writer.Write(accounts(index).DiscountRate)
                 writer.Write(accounts(index).AssetClass)
                 writer.Write(CInt(accounts(index).CompoundingPeriod))
@@ -382,7 +382,7 @@ Module ProjectFile
                         account.LeaseName = reader.ReadString
                         account.StartDate = New Date(reader.ReadInt64)
                         account.EndDate = New Date(reader.ReadInt64)
-                        account.Payments = TransferTags(Nothing)
+                        account.Payments = TransferPayments(Nothing)
                         account.Schedule = New List(Of ScheduleModule.DailyEntry)
                         account.TotalPayments = reader.ReadDecimal
                         account.DiscountRate = reader.ReadDecimal
@@ -412,7 +412,7 @@ Module ProjectFile
                         account.TerminationDate = New Date(reader.ReadInt64)
 
                         account.Consideration = reader.ReadDecimal
-                        account.Payments = TransferTags(Nothing)
+                        account.Payments = TransferPayments(Nothing)
 
                         account.DiscountRate = reader.ReadDecimal
                         account.AssetClass = reader.ReadString
@@ -433,7 +433,7 @@ Module ProjectFile
     ''' Versions 1 and 2 share one entry line layout: Int64 ticks, a Decimal amount, Int32 repeats
     ''' and an Int32 frequency, preceded by an Int32 count.
     ''' </summary>
-    Friend Function TransferTags(lines As List(Of ScheduleModule.EntryLine)) As List(Of ScheduleModule.EntryLine)
+    Friend Function TransferPayments(lines As List(Of ScheduleModule.EntryLine)) As List(Of ScheduleModule.EntryLine)
 
         If isWriting Then
 
