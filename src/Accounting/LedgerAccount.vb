@@ -123,8 +123,8 @@ Partial Module ScheduleModule
 
             For index = 0 To mergedEntries.Count - 1
 
-                ' Invalid entries are skipped without closing the run. The next valid entry is
-                ' compared with the last valid date, so a gap normally ends a daily run.
+                ' Entries that are not payments are skipped without closing the run. The next payment is
+                ' compared with the last payment date, so a gap normally ends a daily run.
                 If mergedEntries(index).IsPayment Then
                     entryDate = mergedEntries(index).Date
                     entryAmount = mergedEntries(index).Amount
@@ -160,8 +160,8 @@ Partial Module ScheduleModule
 
                                 Dim nextDay As Date = lastDate.AddDays(1)
                                 Dim nextWeek As Date = lastDate.AddDays(7)
-                                Dim previousMonth As Date = AddMonthsClamped(lastDate, -1)
-                                Dim previousYear As Date = AddYearsClamped(lastDate, -1)
+                                Dim nextMonth As Date = AddMonthsClamped(lastDate, -1)
+                                Dim nextYear As Date = AddYearsClamped(lastDate, -1)
                                 ' The second entry of a run fixes its frequency. Later entries
                                 ' must repeat that same step, or the run is closed.
                                 If currentFrequency = Frequency.Unspecified Then
@@ -176,12 +176,12 @@ Partial Module ScheduleModule
                                         repeatCount += 1
                                         lastDate = entryDate
 
-                                    ElseIf entryDate = previousMonth Then
+                                    ElseIf entryDate = nextMonth Then
                                         currentFrequency = Frequency.Monthly
                                         repeatCount += 1
                                         lastDate = entryDate
 
-                                    ElseIf entryDate = previousYear Then
+                                    ElseIf entryDate = nextYear Then
                                         currentFrequency = Frequency.Yearly
                                         repeatCount += 1
                                         lastDate = entryDate
@@ -234,7 +234,7 @@ Partial Module ScheduleModule
                                                 currentFrequency = Frequency.Unspecified
                                             End If
                                         Case Frequency.Monthly
-                                            If entryDate = previousMonth Then
+                                            If entryDate = nextMonth Then
                                                 repeatCount += 1
                                                 lastDate = entryDate
                                             Else
@@ -250,7 +250,7 @@ Partial Module ScheduleModule
                                                 currentFrequency = Frequency.Unspecified
                                             End If
                                         Case Else
-                                            If entryDate = previousYear Then
+                                            If entryDate = nextYear Then
                                                 repeatCount += 1
                                                 lastDate = entryDate
                                             Else
@@ -283,7 +283,7 @@ Partial Module ScheduleModule
             'add last 
             summary = New EntryLine
 
-            ' The last open run is added unconditionally. If no entry was valid, this is a single
+            ' The last open run is added unconditionally. If no entry was a payment, this is a single
             ' line with Amount Decimal.MinValue, Repeats 0, and default Date and Frequency values.
             summary.Amount = aggregate
             summary.Date = firstDate
