@@ -9,9 +9,9 @@ Partial Module DateRangeHelper
     ''' </summary>
     Function DescribePeriod(ByVal startDate As Date, ByVal endDate As Date) As PeriodResult
         Dim result As PeriodResult
-        Dim nr_of_days As Integer
-        Dim nr_of_months As Integer = 0
-        Dim nr_of_years As Integer = 0
+        Dim days As Integer
+        Dim months As Integer = 0
+        Dim years As Integer = 0
         Dim anchorDay As Integer
         ' anchorDay is fixed here, before the loop, so every step passes the original start's day
         ' rather than the day of the already shifted date.
@@ -23,37 +23,37 @@ Partial Module DateRangeHelper
         ' A month is counted only while the day before the next step still falls on or before
         ' endDate.
         Do Until ScheduleModule.AddMonthsClamped(startDate, anchorDay).AddDays(-1) > endDate
-            nr_of_months += 1
+            months += 1
             ' Twelve months roll into a year, so Months stays between 0 and 11.
-            If nr_of_months = 12 Then
-                nr_of_years += 1
-                nr_of_months = 0
+            If months = 12 Then
+                years += 1
+                months = 0
             End If
             startDate = ScheduleModule.AddMonthsClamped(startDate, anchorDay)
         Loop
         ' The +1 makes both ends count, so the 5th to the 7th gives 3. Days truncates, so any part
         ' of a day from the times is dropped. A result of 0 or less leaves daysText empty.
-        nr_of_days = endDate.Subtract(startDate).Days + 1
+        days = endDate.Subtract(startDate).Days + 1
 
         Dim yearsText As String = ""
-        If nr_of_years = 1 Then
+        If years = 1 Then
             yearsText = StringTable.ReadString(9089)
-        ElseIf nr_of_years > 1 Then
-            yearsText = CStr(nr_of_years) & StringTable.ReadString(9102)
+        ElseIf years > 1 Then
+            yearsText = CStr(years) & StringTable.ReadString(9102)
         End If
 
         Dim monthsText As String = ""
-        If nr_of_months = 1 Then
+        If months = 1 Then
             monthsText = StringTable.ReadString(9115)
-        ElseIf nr_of_months > 1 Then
-            monthsText = CStr(nr_of_months) & StringTable.ReadString(9130)
+        ElseIf months > 1 Then
+            monthsText = CStr(months) & StringTable.ReadString(9130)
         End If
 
         Dim daysText As String = ""
-        If nr_of_days = 1 Then
+        If days = 1 Then
             daysText = StringTable.ReadString(9145)
-        ElseIf nr_of_days > 1 Then
-            daysText = CStr(nr_of_days) & StringTable.ReadString(9156)
+        ElseIf days > 1 Then
+            daysText = CStr(days) & StringTable.ReadString(9156)
         End If
 
         Dim description As String = yearsText & StringTable.ReadString(9167) & monthsText & StringTable.ReadString(9167) & daysText
@@ -64,9 +64,9 @@ Partial Module DateRangeHelper
         description = description.Replace(StringTable.ReadString(9172), StringTable.ReadString(9167))
 
         result.Description = description
-        result.Years = nr_of_years
-        result.Months = nr_of_months
-        result.Days = nr_of_days
+        result.Years = years
+        result.Months = months
+        result.Days = days
         Return result
     End Function
 
@@ -74,8 +74,7 @@ Partial Module DateRangeHelper
     ''' The result is at midnight, and the time of day of the input is dropped.
     ''' </summary>
     Function GetEndOfMonth(ByVal dateTime As Date) As Date
-        Dim d1 As New Date(dateTime.Year, dateTime.Month, Date.DaysInMonth(dateTime.Year, dateTime.Month))
-        Return d1
+        Return New Date(dateTime.Year, dateTime.Month, Date.DaysInMonth(dateTime.Year, dateTime.Month))
     End Function
 
     Friend Structure ExportContext

@@ -6,25 +6,25 @@ Namespace Accounting
 
             ''' <summary>
             ''' Rebuilds the schedule and per-period totals for one account, or for every account
-            ''' when accountIndex is negative. The date scans assume Schedule is in ascending date
+            ''' when leaseIndex is negative. The date scans assume Schedule is in ascending date
             ''' order.
             ''' </summary>
-            Friend Sub ProcessSchedules(ByVal accountIndex As Integer)
+            Friend Sub ProcessSchedules(ByVal leaseIndex As Integer)
 
                 Dim i As Integer
-                Dim z As Integer
+                Dim lastIndex As Integer
 
                 ' A negative index selects the whole collection, and i then serves as the loop
                 ' counter.
-                If accountIndex < 0 Then
+                If leaseIndex < 0 Then
                     i = 0
-                    z = Leases.Count - 1
+                    lastIndex = Leases.Count - 1
                 Else
-                    i = accountIndex
-                    z = accountIndex
+                    i = leaseIndex
+                    lastIndex = leaseIndex
                 End If
 
-                For i = i To z
+                For i = i To lastIndex
 
                     Dim account As LedgerAccount = Leases(i)
 
@@ -55,20 +55,20 @@ Namespace Accounting
                             End If
                         Next k
 
-                        Dim priorDate As Date
+                        Dim periodEnd As Date
 
-                        ' priorDate starts one period (a year or a month) after StartDate. When
+                        ' periodEnd starts one period (a year or a month) after StartDate. When
                         ' that lands on the 1st, it moves back one more day to the end of the
                         ' preceding month.
                         If .CompoundingPeriod = AccrualPeriod.Yearly Then
-                            priorDate = AddYearsClamped(.StartDate, -1)
-                            If priorDate.Day = 1 Then
-                                priorDate = priorDate.AddDays(-1)
+                            periodEnd = AddYearsClamped(.StartDate, -1)
+                            If periodEnd.Day = 1 Then
+                                periodEnd = periodEnd.AddDays(-1)
                             End If
                         Else
-                            priorDate = AddMonthsClamped(.StartDate, -1)
-                            If priorDate.Day = 1 Then
-                                priorDate = priorDate.AddDays(-1)
+                            periodEnd = AddMonthsClamped(.StartDate, -1)
+                            If periodEnd.Day = 1 Then
+                                periodEnd = periodEnd.AddDays(-1)
                             End If
                         End If
 
@@ -77,31 +77,31 @@ Namespace Accounting
                             If .Schedule(j).Date <= .StartDate Then
                                 j += 1
 
-                            ElseIf priorDate < .Schedule(j).Date Then
+                            ElseIf periodEnd < .Schedule(j).Date Then
                                 Dim newEntry As New DailyEntry
                                 newEntry.IsPeriodEnd = True
-                                newEntry.Date = priorDate
+                                newEntry.Date = periodEnd
                                 newEntry.Amount = 0
                                 .Schedule.Insert(j, newEntry)
                                 j += 1
                                 If .CompoundingPeriod = AccrualPeriod.Yearly Then
-                                    priorDate = AddYearsClamped(priorDate, -1)
+                                    periodEnd = AddYearsClamped(periodEnd, -1)
                                 Else
-                                    priorDate = AddMonthsClamped(priorDate, -1)
+                                    periodEnd = AddMonthsClamped(periodEnd, -1)
                                 End If
 
-                            ElseIf priorDate = .Schedule(j).Date Then
+                            ElseIf periodEnd = .Schedule(j).Date Then
                                 If .CompoundingPeriod = AccrualPeriod.Yearly Then
-                                    priorDate = AddYearsClamped(priorDate, -1)
+                                    periodEnd = AddYearsClamped(periodEnd, -1)
                                 Else
-                                    priorDate = AddMonthsClamped(priorDate, -1)
+                                    periodEnd = AddMonthsClamped(periodEnd, -1)
                                 End If
                                 j += 1
                             Else
                                 If .CompoundingPeriod = AccrualPeriod.Yearly Then
-                                    priorDate = AddYearsClamped(.Schedule(j).Date, -1)
+                                    periodEnd = AddYearsClamped(.Schedule(j).Date, -1)
                                 Else
-                                    priorDate = AddMonthsClamped(.Schedule(j).Date, -1)
+                                    periodEnd = AddMonthsClamped(.Schedule(j).Date, -1)
                                 End If
                                 j += 1
                             End If
@@ -110,7 +110,7 @@ Namespace Accounting
                         'END THIS BLOCK PREPARES DATES
 
                         'BEGIN THIS BLOCK CALCULATES BASE RENT
-                        Dim bIsLeapYear As Boolean
+                        Dim containsLeapDay As Boolean
 
                         For j = 1 To .Schedule.Count - 1
                             Dim current As DailyEntry = .Schedule(j)
@@ -119,7 +119,7 @@ Namespace Accounting
                             ' Jan to 15 Feb gives 31.
                             current.DaysInPeriod = current.Date.Subtract(previous.Date).Days
 
-                            bIsLeapYear = False
+                            containsLeapDay = False
                             Dim leapDate As Date = previous.Date
                             Dim nextDate As Date = current.Date
                             leapDate = leapDate.AddDays(1)
@@ -129,7 +129,7 @@ Namespace Accounting
                             ' test.
                             Do
                                 If leapDate.Month = 2 And leapDate.Day = 29 Then
-                                    bIsLeapYear = True
+                                    containsLeapDay = True
                                     Exit Do
                                 End If
                                 leapDate = leapDate.AddDays(1)
@@ -139,9 +139,9 @@ Namespace Accounting
                             ' year: 365 days, or 366 if a 29 Feb falls inside. A period starting
                             ' on the 1st counts as annual one day sooner, e.g. 1 Jan 2023 to 31
                             ' Dec 2023 is 364 days.
-                            If (current.DaysInPeriod = 365 And bIsLeapYear = False) Or (current.DaysInPeriod = 366 And bIsLeapYear = True) Or
-                                (previous.Date.Day = 1 And current.DaysInPeriod = 364 And bIsLeapYear = False) Or
-                                (previous.Date.Day = 1 And current.DaysInPeriod = 365 And bIsLeapYear = True) Then
+                            If (current.DaysInPeriod = 365 And containsLeapDay = False) Or (current.DaysInPeriod = 366 And containsLeapDay = True) Or
+                                (previous.Date.Day = 1 And current.DaysInPeriod = 364 And containsLeapDay = False) Or
+                                (previous.Date.Day = 1 And current.DaysInPeriod = 365 And containsLeapDay = True) Then
                                 current.IsMonthlyPeriod = False 'annual
                                 current.IsAnnualPeriod = True
                             Else
@@ -480,7 +480,7 @@ Namespace Accounting
                             .Schedule.Insert(insertAt, terminationEntry)
                             'add it before next pmt & copy balance going fwd
                         End If
-                        Dim cIsBasePeriodOrPriorToBase As Boolean = False
+                        Dim terminationReached As Boolean = False
 
                         Dim batchTotals As New PeriodTotals
                         For j = 0 To .Schedule.Count - 1
@@ -626,7 +626,7 @@ Namespace Accounting
                                         Next x
                                         ' This flag ends the loop after the marker's totals are
                                         ' stored, and GainLoss takes their running total.
-                                        cIsBasePeriodOrPriorToBase = True
+                                        terminationReached = True
 
                                     Else
                                         If entry.IsPayment = True Or entry.IsPeriodEnd = True Then
@@ -639,25 +639,25 @@ Namespace Accounting
                                                              0, 0, entry.AccruedInterest)
                                                 End If
                                             Else
-                                                Dim batchKind As Integer = 0
+                                                Dim noteFlag As Integer = 0
                                                 If entry.Amount < 0 Then
-                                                    batchKind = 2
+                                                    noteFlag = 2
                                                 ElseIf entry.Amount > 0 Then
-                                                    batchKind = 8
+                                                    noteFlag = 8
                                                 End If
 
                                                 ' Nonzero accrued interest adds 16 to the credit or debit
                                                 ' code, so both are recorded in one batch.
-                                                If entry.AccruedInterest <> 0 Then batchKind += 16
+                                                If entry.AccruedInterest <> 0 Then noteFlag += 16
 
                                                 ' Throughout this loop, Finance accounts put accrued interest
                                                 ' in the sixth amount argument and amortisation in the
                                                 ' fifth. Other accounts put both in the seventh.
                                                 If .LeaseType = AccountCategory.Finance Then
-                                                    batchTotals.AddBatch(batchKind, -entry.Amount,
+                                                    batchTotals.AddBatch(noteFlag, -entry.Amount,
                                                         0, 0, entry.Amount - entry.AccruedInterest, 0, entry.AccruedInterest, 0)
                                                 Else
-                                                    batchTotals.AddBatch(batchKind, -entry.Amount,
+                                                    batchTotals.AddBatch(noteFlag, -entry.Amount,
                                                         0, 0, entry.Amount - entry.AccruedInterest, 0, 0, entry.AccruedInterest)
                                                 End If
                                             End If
@@ -711,7 +711,7 @@ Namespace Accounting
 
                             entry.Totals = batchTotals
                             .Schedule(j) = entry
-                            If cIsBasePeriodOrPriorToBase = True Then
+                            If terminationReached = True Then
                                 .GainLoss = batchTotals.TerminationLossYearToDate
                                 Exit For
                             End If
