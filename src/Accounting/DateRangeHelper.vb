@@ -157,14 +157,14 @@ Partial Module DateRangeHelper
             Dim cNotes As String = ""
             ' Bits are tested in the order 1, 2, 4, 128, 16, 32, 8, 256, and the notes appear in
             ' that order. Bit 64 and bits above 256 add no text.
-            If (clPayment.Totals.NoteFlags And 1) <> 0 Then cNotes += StringTable.ReadString(7769)
-            If (clPayment.Totals.NoteFlags And 2) <> 0 Then cNotes += StringTable.ReadString(7796)
-            If (clPayment.Totals.NoteFlags And 4) <> 0 Then cNotes += StringTable.ReadString(7837)
-            If (clPayment.Totals.NoteFlags And 128) <> 0 Then cNotes += StringTable.ReadString(7878)
-            If (clPayment.Totals.NoteFlags And 16) <> 0 Then cNotes += StringTable.ReadString(7899)
-            If (clPayment.Totals.NoteFlags And 32) <> 0 Then cNotes += StringTable.ReadString(7934)
-            If (clPayment.Totals.NoteFlags And 8) <> 0 Then cNotes += StringTable.ReadString(7973)
-            If (clPayment.Totals.NoteFlags And 256) <> 0 Then cNotes += StringTable.ReadString(8004)
+            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.CommencementPayment) <> 0 Then cNotes += StringTable.ReadString(7769)
+            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.Credit) <> 0 Then cNotes += StringTable.ReadString(7796)
+            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.InitialRecognition) <> 0 Then cNotes += StringTable.ReadString(7837)
+            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.Amortization) <> 0 Then cNotes += StringTable.ReadString(7878)
+            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.InterestAccrual) <> 0 Then cNotes += StringTable.ReadString(7899)
+            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.PeriodEndInterest) <> 0 Then cNotes += StringTable.ReadString(7934)
+            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.Payment) <> 0 Then cNotes += StringTable.ReadString(7973)
+            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.Derecognition) <> 0 Then cNotes += StringTable.ReadString(8004)
             ' Each note string is expected to end in a two-character separator, and the last two
             ' characters are cut off. Example: flags 5 sets bits 1 and 4, so the 7769 and 7837
             ' strings are joined in that order and the final two characters dropped. With no flags

@@ -58,7 +58,7 @@ Partial Module ScheduleModule
         ''' </summary>
         Friend Sub AddAmount(ByVal amount As Decimal)
 
-            NoteFlags += 256
+            NoteFlags += Options.Derecognition
 
             Cash += amount
 

@@ -492,11 +492,11 @@ Namespace Accounting
                                 If entry.IsPayment = True Then
                                     If entry.Amount < 0 Then
                                         'credit
-                                        batchTotals.AddBatch(2, -entry.Amount, entry.Amount,
+                                        batchTotals.AddBatch(Options.Credit, -entry.Amount, entry.Amount,
                                              0, 0, 0, 0, 0)
                                     Else
                                         'debit
-                                        batchTotals.AddBatch(8, -entry.Amount, entry.Amount,
+                                        batchTotals.AddBatch(Options.Payment, -entry.Amount, entry.Amount,
                                              0, 0, 0, 0, 0)
                                     End If
                                 End If
@@ -504,11 +504,11 @@ Namespace Accounting
                                 If entry.Date = .StartDate Then
                                     If entry.Amount < 0 Then
                                         'credit
-                                        batchTotals.AddBatch(2, -entry.Amount, entry.Amount,
+                                        batchTotals.AddBatch(Options.Credit, -entry.Amount, entry.Amount,
                                             0, 0, 0, 0, 0)
                                     ElseIf entry.Amount > 0 Then
                                         'debit
-                                        batchTotals.AddBatch(1, -entry.Amount, entry.Amount,
+                                        batchTotals.AddBatch(Options.CommencementPayment, -entry.Amount, entry.Amount,
                                             0, 0, 0, 0, 0)
                                     End If
                                     ' When several entries share StartDate, only the last of them
@@ -519,12 +519,12 @@ Namespace Accounting
                                             'only add one base rent
                                         Else
                                             'add cash adjustment for base period
-                                            batchTotals.AddBatch(4, -entry.Amount,
+                                            batchTotals.AddBatch(Options.InitialRecognition, -entry.Amount,
                                                                  entry.Amount + .DiscountedValue, 0, -.DiscountedValue, 0, 0, 0)
                                         End If
                                     Else
                                         'add cash adjustment for base period
-                                        batchTotals.AddBatch(4, -entry.Amount, entry.Amount + .DiscountedValue,
+                                        batchTotals.AddBatch(Options.InitialRecognition, -entry.Amount, entry.Amount + .DiscountedValue,
                                                              0, -.DiscountedValue, 0, 0, 0)
                                     End If
 
@@ -570,10 +570,10 @@ Namespace Accounting
 
                                             If proratedInterest <> 0 Then
                                                 If .LeaseType = AccountCategory.Finance Then
-                                                    batchTotals.AddBatch(16, 0, 0, 0, -proratedInterest, 0,
+                                                    batchTotals.AddBatch(Options.InterestAccrual, 0, 0, 0, -proratedInterest, 0,
                                                                          proratedInterest, 0)
                                                 Else
-                                                    batchTotals.AddBatch(16, 0, 0, 0, -proratedInterest, 0,
+                                                    batchTotals.AddBatch(Options.InterestAccrual, 0, 0, 0, -proratedInterest, 0,
                                                                          0, proratedInterest)
                                                 End If
                                             End If
@@ -610,10 +610,10 @@ Namespace Accounting
                                         If proratedAmortization <> 0 Then
                                             'only add a tran line if unaccounted
                                             If .LeaseType = AccountCategory.Finance Then
-                                                batchTotals.AddBatch(128, 0, 0, -proratedAmortization, 0,
+                                                batchTotals.AddBatch(Options.Amortization, 0, 0, -proratedAmortization, 0,
                                                                      proratedAmortization, 0, 0)
                                             Else
-                                                batchTotals.AddBatch(128, 0, 0, -proratedAmortization, 0,
+                                                batchTotals.AddBatch(Options.Amortization, 0, 0, -proratedAmortization, 0,
                                                                      0, 0, proratedAmortization)
                                             End If
                                         End If
@@ -632,23 +632,23 @@ Namespace Accounting
                                         If entry.IsPayment = True Or entry.IsPeriodEnd = True Then
                                             If entry.IsPeriodEnd = True Then
                                                 If .LeaseType = AccountCategory.Finance Then
-                                                    batchTotals.AddBatch(32, 0, 0, 0, -entry.AccruedInterest, 0,
+                                                    batchTotals.AddBatch(Options.PeriodEndInterest, 0, 0, 0, -entry.AccruedInterest, 0,
                                                         entry.AccruedInterest, 0)
                                                 Else
-                                                    batchTotals.AddBatch(32, 0, 0, 0, -entry.AccruedInterest,
+                                                    batchTotals.AddBatch(Options.PeriodEndInterest, 0, 0, 0, -entry.AccruedInterest,
                                                              0, 0, entry.AccruedInterest)
                                                 End If
                                             Else
                                                 Dim noteFlag As Integer = 0
                                                 If entry.Amount < 0 Then
-                                                    noteFlag = 2
+                                                    noteFlag = Options.Credit
                                                 ElseIf entry.Amount > 0 Then
-                                                    noteFlag = 8
+                                                    noteFlag = Options.Payment
                                                 End If
 
                                                 ' Nonzero accrued interest adds 16 to the credit or debit
                                                 ' code, so both are recorded in one batch.
-                                                If entry.AccruedInterest <> 0 Then noteFlag += 16
+                                                If entry.AccruedInterest <> 0 Then noteFlag += Options.InterestAccrual
 
                                                 ' Throughout this loop, Finance accounts put accrued interest
                                                 ' in the sixth amount argument and amortisation in the
@@ -664,10 +664,10 @@ Namespace Accounting
 
                                             If .IsSequenceBreak(j) AndAlso entry.Amortization <> 0 Then
                                                 If .LeaseType = AccountCategory.Finance Then
-                                                    batchTotals.AddBatch(128, 0, 0, -entry.Amortization,
+                                                    batchTotals.AddBatch(Options.Amortization, 0, 0, -entry.Amortization,
                                                         0, entry.Amortization, 0, 0)
                                                 Else
-                                                    batchTotals.AddBatch(128, 0, 0, -entry.Amortization, 0,
+                                                    batchTotals.AddBatch(Options.Amortization, 0, 0, -entry.Amortization, 0,
                                                         0, 0, entry.Amortization)
                                                 End If
                                             End If
@@ -676,29 +676,29 @@ Namespace Accounting
                                             If entry.IsAccrual = True Then
                                                 If entry.AccruedInterest <> 0 Then
                                                     If .LeaseType = AccountCategory.Finance Then
-                                                        batchTotals.AddBatch(16, 0, 0, 0, -entry.AccruedInterest, 0,
+                                                        batchTotals.AddBatch(Options.InterestAccrual, 0, 0, 0, -entry.AccruedInterest, 0,
                                                             entry.AccruedInterest, 0)
                                                     Else
-                                                        batchTotals.AddBatch(16, 0, 0, 0, -entry.AccruedInterest, 0,
+                                                        batchTotals.AddBatch(Options.InterestAccrual, 0, 0, 0, -entry.AccruedInterest, 0,
                                                              0, entry.AccruedInterest)
                                                     End If
                                                 End If
 
                                                 If .IsSequenceBreak(j) AndAlso entry.Amortization <> 0 Then
                                                     If .LeaseType = AccountCategory.Finance Then
-                                                        batchTotals.AddBatch(128, 0, 0, -entry.Amortization,
+                                                        batchTotals.AddBatch(Options.Amortization, 0, 0, -entry.Amortization,
                                                          0, entry.Amortization, 0, 0)
                                                     Else
-                                                        batchTotals.AddBatch(128, 0, 0, -entry.Amortization, 0,
+                                                        batchTotals.AddBatch(Options.Amortization, 0, 0, -entry.Amortization, 0,
                                                          0, 0, entry.Amortization)
                                                     End If
                                                 End If
                                             ElseIf .IsSequenceBreak(j) AndAlso Not entry.Amortization = 0 Then
                                                 If .LeaseType = AccountCategory.Finance Then
-                                                    batchTotals.AddBatch(128, 0, 0, -entry.Amortization, 0,
+                                                    batchTotals.AddBatch(Options.Amortization, 0, 0, -entry.Amortization, 0,
                                                      entry.Amortization, 0, 0)
                                                 Else
-                                                    batchTotals.AddBatch(128, 0, 0, -entry.Amortization,
+                                                    batchTotals.AddBatch(Options.Amortization, 0, 0, -entry.Amortization,
                                                         0, 0, 0, entry.Amortization)
                                                 End If
                                             End If

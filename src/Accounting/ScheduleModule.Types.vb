@@ -136,14 +136,14 @@ Partial Module ScheduleModule
     End Enum
 
     Friend Enum Options
-        Option1 = 1
-        Option2 = 2
-        Option3 = 4
-        Option4 = 8
-        Option5 = 16
-        Option6 = 32
-        Option7 = 128
-        Option8 = 256
+        CommencementPayment = 1
+        Credit = 2
+        InitialRecognition = 4
+        Payment = 8
+        InterestAccrual = 16
+        PeriodEndInterest = 32
+        Amortization = 128
+        Derecognition = 256
     End Enum
 End Module
 End Namespace
