@@ -74,8 +74,8 @@ Public Class ExportTests
             ' The year row follows the detail rows.
             Assert.Equal("2024", Text(sheet, 9 + lease.Schedule.Count, 1))
             ' The consolidated sheet carries the merged schedule at Detail.
-            Dim section = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Consolidated
-            Assert.Equal(CStr(section.Schedule.Last().Date), Text(book.Worksheet("0"), 8 + section.Schedule.Count, 1))
+            Dim consolidated = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Consolidated
+            Assert.Equal(CStr(consolidated.Schedule.Last().Date), Text(book.Worksheet("0"), 8 + consolidated.Schedule.Count, 1))
         End Using
     End Sub
 

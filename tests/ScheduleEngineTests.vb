@@ -70,24 +70,24 @@ Public Class ScheduleEngineTests
     End Sub
 
     <Fact>
-    Public Sub MergeSections_AddsTheLeasesDateByDate()
+    Public Sub ConsolidateLeases_AddsTheLeasesDateByDate()
         AddLease(ScheduleModule.AccountCategory.Operating, #2/29/2024#, #5/31/2024#, 0.12D, #3/31/2024#, 3, 1010D)
         Dim page = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         page.ConsolidateLeases()
-        Dim section = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Consolidated
+        Dim consolidated = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Consolidated
         Dim first = TestSupport.Lease(0), second = TestSupport.Lease(1)
 
-        Assert.Equal(#1/31/2024#, section.StartDate)
-        Assert.Equal(#5/31/2024#, section.EndDate)
-        Assert.Equal(first.DiscountedValue + second.DiscountedValue, section.DiscountedValue)
+        Assert.Equal(#1/31/2024#, consolidated.StartDate)
+        Assert.Equal(#5/31/2024#, consolidated.EndDate)
+        Assert.Equal(first.DiscountedValue + second.DiscountedValue, consolidated.DiscountedValue)
         ' One entry per date, in order.
-        Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#, #5/31/2024#}, section.Schedule.Select(Function(e) e.Date).ToArray())
+        Assert.Equal({#1/31/2024#, #2/29/2024#, #3/31/2024#, #4/30/2024#, #5/31/2024#}, consolidated.Schedule.Select(Function(e) e.Date).ToArray())
         ' March carries both leases' payments.
-        Assert.Equal(-2020D, section.Schedule(2).Totals.Cash)
+        Assert.Equal(-2020D, consolidated.Schedule(2).Totals.Cash)
         ' The balances run over the whole schedule.
         Dim allEntries = first.Schedule.Concat(second.Schedule)
-        Assert.Equal(allEntries.Sum(Function(e) e.Totals.LeaseLiability), section.Schedule.Last().Totals.LeaseLiabilityBalance)
-        Assert.Equal(allEntries.Where(Function(e) e.Date <= #2/29/2024#).Sum(Function(e) e.Totals.RightOfUseAsset), section.Schedule(1).Totals.RightOfUseAssetBalance)
+        Assert.Equal(allEntries.Sum(Function(e) e.Totals.LeaseLiability), consolidated.Schedule.Last().Totals.LeaseLiabilityBalance)
+        Assert.Equal(allEntries.Where(Function(e) e.Date <= #2/29/2024#).Sum(Function(e) e.Totals.RightOfUseAsset), consolidated.Schedule(1).Totals.RightOfUseAssetBalance)
         ' Merging again starts over.
         page.ConsolidateLeases()
         Assert.Equal(first.DiscountedValue + second.DiscountedValue, ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Consolidated.DiscountedValue)
