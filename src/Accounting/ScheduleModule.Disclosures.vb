@@ -2,8 +2,7 @@ Namespace Accounting
 Partial Module ScheduleModule
 
 
-    Partial Structure _
-        ExportBatch
+    Partial Structure ExportBatch
 
         ''' <summary>
         ''' Finance discounted values go to Finance and Operating ones to Operating. Accounts in any other

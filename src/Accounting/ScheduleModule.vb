@@ -64,8 +64,7 @@ Partial Module ScheduleModule
             account = New LedgerAccount
 
             account.AssetClass = StringTable.ReadString(16118)
-            ' Scale 2 makes this 0.05.
-            account.DiscountRate = New Decimal(5, 0, 0, False, 2)
+            account.DiscountRate = 0.05D
             account.LeaseType = AccountCategory.Finance
             account.StartDate = New Date(Now.Year, 1, 1)
             ' Going back one day and then forward three years turns Y-01-01 into (Y+2)-12-31. That
@@ -82,7 +81,7 @@ Partial Module ScheduleModule
             line = New EntryLine
             line.Repeats = 36
             line.Frequency = ScheduleModule.Frequency.Monthly
-            line.Amount = New Decimal(1000)
+            line.Amount = 1000D
             line.Date = account.StartDate
             account.Payments.Add(line)
 

@@ -76,7 +76,7 @@ Partial Public Class frmEditLease
         ' Each panel is 2 pixels larger than its combo, one pixel per side; for example, a 121x23
         ' combo gets a 123x25 panel.
         pnlLeaseType.Size = New Size(cmbLeaseType.Width + 2, cmbLeaseType.Height + 2)
-                pnlAssetClass.Size = New Size(cmbAssetClass.Width + 2, cmbAssetClass.Height + 2)
+        pnlAssetClass.Size = New Size(cmbAssetClass.Width + 2, cmbAssetClass.Height + 2)
 
         ' This must be cleared before RefreshView, or the first refresh would return without
         ' loading anything.

@@ -131,7 +131,7 @@ Partial Class frmEditLease
         Else
             ' An empty box becomes "0" so the Validated handlers that rebuild the end date never
             ' pass empty text to CInt or CDbl.
-            txtLeaseTermMonths.Text = CStr(0)
+            txtLeaseTermMonths.Text = "0"
         End If
     End Sub
 
@@ -143,7 +143,7 @@ Partial Class frmEditLease
                 Beep()
             End If
         Else
-            txtUsefulLifeMonths.Text = CStr(0)
+            txtUsefulLifeMonths.Text = "0"
         End If
     End Sub
 
@@ -156,7 +156,7 @@ Partial Class frmEditLease
                 Beep()
             End If
         Else
-            txtLeaseTermDays.Text = CStr(0)
+            txtLeaseTermDays.Text = "0"
         End If
     End Sub
 
@@ -168,7 +168,7 @@ Partial Class frmEditLease
                 Beep()
             End If
         Else
-            txtUsefulLifeDays.Text = CStr(0)
+            txtUsefulLifeDays.Text = "0"
         End If
     End Sub
 
