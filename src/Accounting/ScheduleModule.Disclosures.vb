@@ -39,7 +39,7 @@ Partial Module ScheduleModule
         ''' Builds nine labelled rows, the last being the grand total, and adds each account's
         ''' amounts for the month into the row whose description equals its AssetClass.
         ''' </summary>
-        Friend Function BuildReportRows( _
+        Friend Function BuildRightOfUseRows( _
             ByVal year As Integer, _
             ByVal month As Integer _
             ) As List(Of LedgerLine)
@@ -263,7 +263,7 @@ Partial Module ScheduleModule
         ''' year. The balance, the part due within the year and the
         ''' rest go to the Finance or Operating fields.
         ''' </summary>
-        Friend Function SummarizeMonth( _
+        Friend Function SummarizeLiabilities( _
             ByVal year As Integer, _
             ByVal month As Integer, _
             ByVal includeLater As Boolean _
@@ -539,7 +539,7 @@ Partial Module ScheduleModule
         ''' Computes balance-weighted averages per category. The remaining term in months and the
         ''' discount rate are weighted by each lease's liability balance.
         ''' </summary>
-        Friend Function ComputeTrend( _
+        Friend Function ComputeWeightedAverages( _
             ByVal year As Integer, _
             ByVal month As Integer _
             ) As FloatRectangle

@@ -9,7 +9,7 @@ Partial Module ScheduleModule
         ''' entries after each StartDate. The second splits payments into interest and principal
         ''' by fiscal year, growing the later-year slots as needed.
         ''' </summary>
-        Friend Function BuildSummary() As DateRangeHelper.SampleStatistics
+        Friend Function BuildMaturityAnalysis() As DateRangeHelper.SampleStatistics
 
             'FiscalYearEndMonth = month, DisclosureYear = year, Leases = list of codes that make the JEs
 

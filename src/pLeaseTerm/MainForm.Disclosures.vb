@@ -59,7 +59,7 @@ Partial Public Class MainForm
         heading(3, "Finance") : heading(4, "Amortisation") : heading(5, "Operating") : heading(6, "Amortisation")
         DateRangeHelper.UnderlineRange(3, 6, row, False)
         row += 1
-        Dim assets As List(Of ScheduleModule.LedgerLine) = page.BuildReportRows(year, month)
+        Dim assets As List(Of ScheduleModule.LedgerLine) = page.BuildRightOfUseRows(year, month)
         For index As Integer = 0 To assets.Count - 1
             Dim line As ScheduleModule.LedgerLine = assets(index)
             If index = assets.Count - 1 Then
@@ -76,7 +76,7 @@ Partial Public Class MainForm
         row += 1
 
         ' Lease liabilities at the year end, split into the part due within a year and the rest.
-        Dim liabilities As ScheduleModule.MonthlySummary = page.SummarizeMonth(year, month, False)
+        Dim liabilities As ScheduleModule.MonthlySummary = page.SummarizeLiabilities(year, month, False)
         label("Lease liabilities", DateRangeHelper.CellFill.On)
         heading(3, "Finance") : heading(4, "Operating")
         DateRangeHelper.UnderlineRange(3, 4, row, False)
@@ -89,20 +89,20 @@ Partial Public Class MainForm
         row += 2
 
         ' Balance-weighted averages.
-        Dim trend As ScheduleModule.FloatRectangle = page.ComputeTrend(year, month)
+        Dim averages As ScheduleModule.FloatRectangle = page.ComputeWeightedAverages(year, month)
         label("Weighted averages", DateRangeHelper.CellFill.On)
         heading(3, "Finance") : heading(4, "Operating")
         DateRangeHelper.UnderlineRange(3, 4, row, False)
         row += 1
         label("Remaining term (months)", DateRangeHelper.CellFill.Off)
-        amount(3, Math.Round(CDec(trend.FinanceRemainingTerm), 1)) : amount(4, Math.Round(CDec(trend.OperatingRemainingTerm), 1))
+        amount(3, Math.Round(CDec(averages.FinanceRemainingTerm), 1)) : amount(4, Math.Round(CDec(averages.OperatingRemainingTerm), 1))
         row += 1
         label("Discount rate (%)", DateRangeHelper.CellFill.Off)
-        amount(3, Math.Round(CDec(trend.FinanceDiscountRate) * 100, 2)) : amount(4, Math.Round(CDec(trend.OperatingDiscountRate) * 100, 2))
+        amount(3, Math.Round(CDec(averages.FinanceDiscountRate) * 100, 2)) : amount(4, Math.Round(CDec(averages.OperatingDiscountRate) * 100, 2))
         row += 2
 
         ' Maturity analysis of the payments after the year end, with their principal and interest.
-        Dim maturity As DateRangeHelper.SampleStatistics = page.BuildSummary()
+        Dim maturity As DateRangeHelper.SampleStatistics = page.BuildMaturityAnalysis()
         label("Maturity analysis", DateRangeHelper.CellFill.On)
         heading(3, "Finance") : heading(4, "Principal") : heading(5, "Interest")
         heading(6, "Operating") : heading(7, "Principal") : heading(8, "Interest")
