@@ -56,7 +56,7 @@ Partial Module ScheduleModule
         ''' lease liability balances that AddBatch built up. Those amounts drop by their balances,
         ''' and the balances return to zero.
         ''' </summary>
-        Friend Sub AddAmount(ByVal amount As Decimal)
+        Friend Sub Derecognize(ByVal amount As Decimal)
 
             NoteFlags += Options.Derecognition
 
@@ -100,7 +100,7 @@ Partial Module ScheduleModule
 
 
             ' Each amount goes into both its total and its balance or year-to-date figure, so the
-            ' next AddAmount can subtract it back out of RightOfUseAsset, AccumulatedAmortization
+            ' next Derecognize can subtract it back out of RightOfUseAsset, AccumulatedAmortization
             ' and LeaseLiability.
             NoteFlags += noteFlag
             Cash += cashAmount
@@ -121,7 +121,7 @@ Partial Module ScheduleModule
         End Sub
 
         ''' <summary>
-        ''' The asset, amortisation and liability balances are left alone here. AddAmount is what
+        ''' The asset, amortisation and liability balances are left alone here. Derecognize is what
         ''' zeroes those.
         ''' </summary>
         Friend Sub ClearYearToDate()
@@ -133,7 +133,7 @@ Partial Module ScheduleModule
         End Sub
 
         ''' <summary>
-        ''' Balances and year-to-date figures are kept, so an AddAmount after Reset still subtracts
+        ''' Balances and year-to-date figures are kept, so a Derecognize after Reset still subtracts
         ''' the balances.
         ''' </summary>
         Friend Sub Reset()

@@ -618,7 +618,7 @@ Namespace Accounting
                                             End If
                                         End If
 
-                                        batchTotals.AddAmount(-.Consideration)
+                                        batchTotals.Derecognize(-.Consideration)
 
                                         'drop the entries after this one
                                         For x = .Schedule.Count - 1 To j + 1 Step -1
@@ -704,7 +704,7 @@ Namespace Accounting
                                             End If
                                         End If
 
-                                        If j = .Schedule.Count - 1 Then Call batchTotals.AddAmount(0)
+                                        If j = .Schedule.Count - 1 Then Call batchTotals.Derecognize(0)
                                     End If
                                 End If
                             End If
