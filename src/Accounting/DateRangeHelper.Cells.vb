@@ -46,17 +46,17 @@ Partial Module DateRangeHelper
         Select Case Options.Mode
             Case OutputMode.Screen
 
-                Dim sFormat As StringAlignment
+                Dim textAlignment As StringAlignment
                 ' Center and CenterAcross both centre the text.
                 Select Case alignment
                     Case CellAlignment.None
-                        sFormat = StringAlignment.Near
+                        textAlignment = StringAlignment.Near
                     Case CellAlignment.Center
-                        sFormat = StringAlignment.Center
+                        textAlignment = StringAlignment.Center
                     Case CellAlignment.Right
-                        sFormat = StringAlignment.Far
+                        textAlignment = StringAlignment.Far
                     Case CellAlignment.CenterAcross
-                        sFormat = StringAlignment.Center
+                        textAlignment = StringAlignment.Center
                 End Select
                 Dim rect As RectangleF
                 ' With width 100, columns 2 to 3 give X = 100 and Width = 200.
@@ -69,7 +69,7 @@ Partial Module DateRangeHelper
                 ' left.
                 strfrmt.FormatFlags = StringFormatFlags.MeasureTrailingSpaces
                 With strfrmt
-                    .Alignment = sFormat
+                    .Alignment = textAlignment
                     .LineAlignment = StringAlignment.Center
                 End With
 
@@ -200,27 +200,27 @@ Partial Module DateRangeHelper
 
         Select Case Options.Mode
             Case OutputMode.Screen
-                ' With a cell height of 100: roff = 30, rh = 11, th = 7.5.
-                Dim roff As Single = CellSize.Height * 0.3
-                Dim rh As Single = CellSize.Height * 0.11
-                Dim th As Single = CellSize.Height * 0.075
+                ' With a cell height of 100: inset = 30, lineGap = 11, lineOffset = 7.5.
+                Dim inset As Single = CellSize.Height * 0.3
+                Dim lineGap As Single = CellSize.Height * 0.11
+                Dim lineOffset As Single = CellSize.Height * 0.075
                 Dim p1, p2 As PointF
-                p1.X = ((colFrom - 1) * CellSize.Width) + roff
-                ' The line is inset by roff at both ends. With width 100, columns 2 to 3 run from
+                p1.X = ((colFrom - 1) * CellSize.Width) + inset
+                ' The line is inset by inset at both ends. With width 100, columns 2 to 3 run from
                 ' 130 to 270.
-                p2.X = (p1.X - roff) + ((colTo - colFrom + 1) * CellSize.Width) - roff
+                p2.X = (p1.X - inset) + ((colTo - colFrom + 1) * CellSize.Width) - inset
                 If doubleLine Then
                     ' The row number is 1-based, so row times height is the row's bottom edge. The
-                    ' first line sits th above it, and the second sits rh below the first.
-                    p1.Y = (row) * (CellSize.Height) - th
+                    ' first line sits lineOffset above it, and the second sits lineGap below the first.
+                    p1.Y = (row) * (CellSize.Height) - lineOffset
                     p2.Y = p1.Y
                     Options.Canvas.DrawLine(Pens.Black, p1, p2)
-                    p1.Y = p1.Y + rh
+                    p1.Y = p1.Y + lineGap
                     p2.Y = p1.Y
                     Options.Canvas.DrawLine(Pens.Black, p1, p2)
 
                 Else
-                    p1.Y = (row) * (CellSize.Height) - th
+                    p1.Y = (row) * (CellSize.Height) - lineOffset
                     p2.Y = p1.Y
                     Options.Canvas.DrawLine(Pens.Black, p1, p2)
                 End If

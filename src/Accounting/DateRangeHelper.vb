@@ -7,7 +7,7 @@ Partial Module DateRangeHelper
     ''' or label, 2 to 9 the eight amounts, 10 to 16 the seven balances, 17 to 20 the notes.
     ''' </summary>
     Friend Sub ExportSchedule(ByRef clAccount As ScheduleModule.LedgerAccount)
-        Dim adjustRule As ScheduleModule.AdjustmentRule
+        Dim reportingLevel As ScheduleModule.AdjustmentRule
         Dim cIsConsolidated As Boolean = False
         ' Accounts whose code equals the 7341 string take the consolidated level and the combined report
         ' view. All other accounts take the lease level and the lease view.
@@ -19,17 +19,17 @@ Partial Module DateRangeHelper
             ' ScheduleModule.CurrentPortfolioIndex must point at a valid page in every mode, since the loop
             ' reads the fiscal year-end month from it.
             If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then
-                adjustRule = My.Forms.frmExportToExcel._selectedConsolidatedLevel
+                reportingLevel = My.Forms.frmExportToExcel._selectedConsolidatedLevel
             Else
                 Dim clPage = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
-                adjustRule = clPage.ConsolidatedLevel
+                reportingLevel = clPage.ConsolidatedLevel
             End If
         Else
             If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then
-                adjustRule = My.Forms.frmExportToExcel._selectedLeaseLevel
+                reportingLevel = My.Forms.frmExportToExcel._selectedLeaseLevel
             Else
                 Dim clPage = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
-                adjustRule = clPage.LeaseLevel
+                reportingLevel = clPage.LeaseLevel
             End If
         End If
 
@@ -48,14 +48,14 @@ Partial Module DateRangeHelper
         Dim cFirstRow As Integer
         Dim cYearStartRow As Integer
         ' Sizes later in this method are multiples of CellSize. Below 100000 in absolute value,
-        ' the measured text is a fixed sample string. Larger thresholds measure the formatted
-        ' signed threshold itself, so the cells widen to fit it. MeasureTrailingSpaces counts
+        ' the measured text is a fixed sample string. Larger values measure the formatted
+        ' signed discounted value itself, so the cells widen to fit it. MeasureTrailingSpaces counts
         ' trailing blanks in the width. The 10000 layout width stops the text from wrapping.
         If Options.Mode = DateRangeHelper.OutputMode.Screen Then
             Dim cStringFormat As New StringFormat
             cStringFormat.FormatFlags = StringFormatFlags.MeasureTrailingSpaces
-            Dim cThreshold As Decimal = Math.Abs(clAccount.DiscountedValue)
-            If cThreshold < 100000 Then
+            Dim cDiscountedValue As Decimal = Math.Abs(clAccount.DiscountedValue)
+            If cDiscountedValue < 100000 Then
                 CellSize = Options.Canvas.MeasureString(StringTable.ReadString(7396), BaseFont, 10000, cStringFormat)
             Else
                 CellSize = Options.Canvas.MeasureString(clAccount.DiscountedValue.ToString(StringTable.ReadString(7423)) + StringTable.ReadString(7440), BaseFont, 10000, cStringFormat)
@@ -108,63 +108,63 @@ Partial Module DateRangeHelper
 
         ' This is an index loop because the monthly rule looks one entry ahead.
         For cEntryIndex As Integer = 0 To clAccount.Schedule.Count - 1
-            Dim clPayment = clAccount.Schedule(cEntryIndex)
-            cPeriodCash = cPeriodCash + clPayment.Totals.Cash
-            cPeriodRightOfUseAsset = cPeriodRightOfUseAsset + clPayment.Totals.RightOfUseAsset
-            cPeriodAccumulatedAmortization = cPeriodAccumulatedAmortization + clPayment.Totals.AccumulatedAmortization
-            cPeriodLeaseLiability = cPeriodLeaseLiability + clPayment.Totals.LeaseLiability
-            cPeriodAmortizationExpense = cPeriodAmortizationExpense + clPayment.Totals.AmortizationExpense
-            cPeriodInterestExpense = cPeriodInterestExpense + clPayment.Totals.InterestExpense
-            cPeriodOperatingLeaseCost = cPeriodOperatingLeaseCost + clPayment.Totals.OperatingLeaseCost
-            cPeriodTerminationLoss = cPeriodTerminationLoss + clPayment.Totals.TerminationLoss
-            cPeriodRightOfUseAssetBalance = clPayment.Totals.RightOfUseAssetBalance
-            cPeriodAccumulatedAmortizationBalance = clPayment.Totals.AccumulatedAmortizationBalance
-            cPeriodLeaseLiabilityBalance = clPayment.Totals.LeaseLiabilityBalance
-            cPeriodAmortizationExpenseYearToDate = clPayment.Totals.AmortizationExpenseYearToDate
-            cPeriodInterestExpenseYearToDate = clPayment.Totals.InterestExpenseYearToDate
-            cPeriodOperatingLeaseCostYearToDate = clPayment.Totals.OperatingLeaseCostYearToDate
-            cPeriodTerminationLossYearToDate = clPayment.Totals.TerminationLossYearToDate
-            cYearCash = cYearCash + clPayment.Totals.Cash
-            cYearRightOfUseAsset = cYearRightOfUseAsset + clPayment.Totals.RightOfUseAsset
-            cYearAccumulatedAmortization = cYearAccumulatedAmortization + clPayment.Totals.AccumulatedAmortization
-            cYearLeaseLiability = cYearLeaseLiability + clPayment.Totals.LeaseLiability
-            cYearAmortizationExpense = cYearAmortizationExpense + clPayment.Totals.AmortizationExpense
-            cYearInterestExpense = cYearInterestExpense + clPayment.Totals.InterestExpense
-            cYearOperatingLeaseCost = cYearOperatingLeaseCost + clPayment.Totals.OperatingLeaseCost
-            cYearTerminationLoss = cYearTerminationLoss + clPayment.Totals.TerminationLoss
-            cYearRightOfUseAssetBalance = clPayment.Totals.RightOfUseAssetBalance
-            cYearAccumulatedAmortizationBalance = clPayment.Totals.AccumulatedAmortizationBalance
-            cYearLeaseLiabilityBalance = clPayment.Totals.LeaseLiabilityBalance
-            cYearAmortizationExpenseYearToDate = clPayment.Totals.AmortizationExpenseYearToDate
-            cYearInterestExpenseYearToDate = clPayment.Totals.InterestExpenseYearToDate
-            cYearOperatingLeaseCostYearToDate = clPayment.Totals.OperatingLeaseCostYearToDate
-            cYearTerminationLossYearToDate = clPayment.Totals.TerminationLossYearToDate
-            cTotalCash = cTotalCash + clPayment.Totals.Cash
-            cTotalRightOfUseAsset = cTotalRightOfUseAsset + clPayment.Totals.RightOfUseAsset
-            cTotalAccumulatedAmortization = cTotalAccumulatedAmortization + clPayment.Totals.AccumulatedAmortization
-            cTotalLeaseLiability = cTotalLeaseLiability + clPayment.Totals.LeaseLiability
-            cTotalAmortizationExpense = cTotalAmortizationExpense + clPayment.Totals.AmortizationExpense
-            cTotalInterestExpense = cTotalInterestExpense + clPayment.Totals.InterestExpense
-            cTotalOperatingLeaseCost = cTotalOperatingLeaseCost + clPayment.Totals.OperatingLeaseCost
-            cTotalTerminationLoss = cTotalTerminationLoss + clPayment.Totals.TerminationLoss
-            cTotalRightOfUseAssetBalance = clPayment.Totals.RightOfUseAssetBalance
-            cTotalAccumulatedAmortizationBalance = clPayment.Totals.AccumulatedAmortizationBalance
-            cTotalLeaseLiabilityBalance = clPayment.Totals.LeaseLiabilityBalance
-            cTotalAmortizationExpenseYearToDate = clPayment.Totals.AmortizationExpenseYearToDate
-            cTotalInterestExpenseYearToDate = clPayment.Totals.InterestExpenseYearToDate
-            cTotalOperatingLeaseCostYearToDate = clPayment.Totals.OperatingLeaseCostYearToDate
-            cTotalTerminationLossYearToDate = clPayment.Totals.TerminationLossYearToDate
+            Dim clEntry = clAccount.Schedule(cEntryIndex)
+            cPeriodCash = cPeriodCash + clEntry.Totals.Cash
+            cPeriodRightOfUseAsset = cPeriodRightOfUseAsset + clEntry.Totals.RightOfUseAsset
+            cPeriodAccumulatedAmortization = cPeriodAccumulatedAmortization + clEntry.Totals.AccumulatedAmortization
+            cPeriodLeaseLiability = cPeriodLeaseLiability + clEntry.Totals.LeaseLiability
+            cPeriodAmortizationExpense = cPeriodAmortizationExpense + clEntry.Totals.AmortizationExpense
+            cPeriodInterestExpense = cPeriodInterestExpense + clEntry.Totals.InterestExpense
+            cPeriodOperatingLeaseCost = cPeriodOperatingLeaseCost + clEntry.Totals.OperatingLeaseCost
+            cPeriodTerminationLoss = cPeriodTerminationLoss + clEntry.Totals.TerminationLoss
+            cPeriodRightOfUseAssetBalance = clEntry.Totals.RightOfUseAssetBalance
+            cPeriodAccumulatedAmortizationBalance = clEntry.Totals.AccumulatedAmortizationBalance
+            cPeriodLeaseLiabilityBalance = clEntry.Totals.LeaseLiabilityBalance
+            cPeriodAmortizationExpenseYearToDate = clEntry.Totals.AmortizationExpenseYearToDate
+            cPeriodInterestExpenseYearToDate = clEntry.Totals.InterestExpenseYearToDate
+            cPeriodOperatingLeaseCostYearToDate = clEntry.Totals.OperatingLeaseCostYearToDate
+            cPeriodTerminationLossYearToDate = clEntry.Totals.TerminationLossYearToDate
+            cYearCash = cYearCash + clEntry.Totals.Cash
+            cYearRightOfUseAsset = cYearRightOfUseAsset + clEntry.Totals.RightOfUseAsset
+            cYearAccumulatedAmortization = cYearAccumulatedAmortization + clEntry.Totals.AccumulatedAmortization
+            cYearLeaseLiability = cYearLeaseLiability + clEntry.Totals.LeaseLiability
+            cYearAmortizationExpense = cYearAmortizationExpense + clEntry.Totals.AmortizationExpense
+            cYearInterestExpense = cYearInterestExpense + clEntry.Totals.InterestExpense
+            cYearOperatingLeaseCost = cYearOperatingLeaseCost + clEntry.Totals.OperatingLeaseCost
+            cYearTerminationLoss = cYearTerminationLoss + clEntry.Totals.TerminationLoss
+            cYearRightOfUseAssetBalance = clEntry.Totals.RightOfUseAssetBalance
+            cYearAccumulatedAmortizationBalance = clEntry.Totals.AccumulatedAmortizationBalance
+            cYearLeaseLiabilityBalance = clEntry.Totals.LeaseLiabilityBalance
+            cYearAmortizationExpenseYearToDate = clEntry.Totals.AmortizationExpenseYearToDate
+            cYearInterestExpenseYearToDate = clEntry.Totals.InterestExpenseYearToDate
+            cYearOperatingLeaseCostYearToDate = clEntry.Totals.OperatingLeaseCostYearToDate
+            cYearTerminationLossYearToDate = clEntry.Totals.TerminationLossYearToDate
+            cTotalCash = cTotalCash + clEntry.Totals.Cash
+            cTotalRightOfUseAsset = cTotalRightOfUseAsset + clEntry.Totals.RightOfUseAsset
+            cTotalAccumulatedAmortization = cTotalAccumulatedAmortization + clEntry.Totals.AccumulatedAmortization
+            cTotalLeaseLiability = cTotalLeaseLiability + clEntry.Totals.LeaseLiability
+            cTotalAmortizationExpense = cTotalAmortizationExpense + clEntry.Totals.AmortizationExpense
+            cTotalInterestExpense = cTotalInterestExpense + clEntry.Totals.InterestExpense
+            cTotalOperatingLeaseCost = cTotalOperatingLeaseCost + clEntry.Totals.OperatingLeaseCost
+            cTotalTerminationLoss = cTotalTerminationLoss + clEntry.Totals.TerminationLoss
+            cTotalRightOfUseAssetBalance = clEntry.Totals.RightOfUseAssetBalance
+            cTotalAccumulatedAmortizationBalance = clEntry.Totals.AccumulatedAmortizationBalance
+            cTotalLeaseLiabilityBalance = clEntry.Totals.LeaseLiabilityBalance
+            cTotalAmortizationExpenseYearToDate = clEntry.Totals.AmortizationExpenseYearToDate
+            cTotalInterestExpenseYearToDate = clEntry.Totals.InterestExpenseYearToDate
+            cTotalOperatingLeaseCostYearToDate = clEntry.Totals.OperatingLeaseCostYearToDate
+            cTotalTerminationLossYearToDate = clEntry.Totals.TerminationLossYearToDate
             Dim cNotes As String = ""
             ' Bits are tested in the order 1, 2, 4, 128, 16, 32, 8, 256, and the notes appear in
             ' that order. Bit 64 and bits above 256 add no text.
-            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.CommencementPayment) <> 0 Then cNotes += StringTable.ReadString(7769)
-            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.Credit) <> 0 Then cNotes += StringTable.ReadString(7796)
-            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.InitialRecognition) <> 0 Then cNotes += StringTable.ReadString(7837)
-            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.Amortization) <> 0 Then cNotes += StringTable.ReadString(7878)
-            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.InterestAccrual) <> 0 Then cNotes += StringTable.ReadString(7899)
-            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.PeriodEndInterest) <> 0 Then cNotes += StringTable.ReadString(7934)
-            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.Payment) <> 0 Then cNotes += StringTable.ReadString(7973)
-            If (clPayment.Totals.NoteFlags And ScheduleModule.Options.Derecognition) <> 0 Then cNotes += StringTable.ReadString(8004)
+            If (clEntry.Totals.NoteFlags And ScheduleModule.Options.CommencementPayment) <> 0 Then cNotes += StringTable.ReadString(7769)
+            If (clEntry.Totals.NoteFlags And ScheduleModule.Options.Credit) <> 0 Then cNotes += StringTable.ReadString(7796)
+            If (clEntry.Totals.NoteFlags And ScheduleModule.Options.InitialRecognition) <> 0 Then cNotes += StringTable.ReadString(7837)
+            If (clEntry.Totals.NoteFlags And ScheduleModule.Options.Amortization) <> 0 Then cNotes += StringTable.ReadString(7878)
+            If (clEntry.Totals.NoteFlags And ScheduleModule.Options.InterestAccrual) <> 0 Then cNotes += StringTable.ReadString(7899)
+            If (clEntry.Totals.NoteFlags And ScheduleModule.Options.PeriodEndInterest) <> 0 Then cNotes += StringTable.ReadString(7934)
+            If (clEntry.Totals.NoteFlags And ScheduleModule.Options.Payment) <> 0 Then cNotes += StringTable.ReadString(7973)
+            If (clEntry.Totals.NoteFlags And ScheduleModule.Options.Derecognition) <> 0 Then cNotes += StringTable.ReadString(8004)
             ' Each note string is expected to end in a two-character separator, and the last two
             ' characters are cut off. Example: flags 5 sets bits 1 and 4, so the 7769 and 7837
             ' strings are joined in that order and the final two characters dropped. With no flags
@@ -173,31 +173,31 @@ Partial Module DateRangeHelper
 
             ' The None rule writes one row per entry, with the notes in merged columns 17 to 20.
             ' CStr formats dates and decimals in the current culture.
-            If adjustRule = ScheduleModule.AdjustmentRule.None Then
-                DrawCellText(1, 1, cRow, cRow, CStr(clPayment.Date), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
-                DrawCellText(2, 2, cRow, cRow, CStr(clPayment.Totals.Cash), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(3, 3, cRow, cRow, CStr(clPayment.Totals.RightOfUseAsset), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(4, 4, cRow, cRow, CStr(clPayment.Totals.AccumulatedAmortization), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(5, 5, cRow, cRow, CStr(clPayment.Totals.LeaseLiability), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(6, 6, cRow, cRow, CStr(clPayment.Totals.AmortizationExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(7, 7, cRow, cRow, CStr(clPayment.Totals.InterestExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(8, 8, cRow, cRow, CStr(clPayment.Totals.OperatingLeaseCost), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(9, 9, cRow, cRow, CStr(clPayment.Totals.TerminationLoss), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(10, 10, cRow, cRow, CStr(clPayment.Totals.RightOfUseAssetBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(11, 11, cRow, cRow, CStr(clPayment.Totals.AccumulatedAmortizationBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(12, 12, cRow, cRow, CStr(clPayment.Totals.LeaseLiabilityBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(13, 13, cRow, cRow, CStr(clPayment.Totals.AmortizationExpenseYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(14, 14, cRow, cRow, CStr(clPayment.Totals.InterestExpenseYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(15, 15, cRow, cRow, CStr(clPayment.Totals.OperatingLeaseCostYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
-                DrawCellText(16, 16, cRow, cRow, CStr(clPayment.Totals.TerminationLossYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+            If reportingLevel = ScheduleModule.AdjustmentRule.None Then
+                DrawCellText(1, 1, cRow, cRow, CStr(clEntry.Date), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Date)
+                DrawCellText(2, 2, cRow, cRow, CStr(clEntry.Totals.Cash), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(3, 3, cRow, cRow, CStr(clEntry.Totals.RightOfUseAsset), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(4, 4, cRow, cRow, CStr(clEntry.Totals.AccumulatedAmortization), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(5, 5, cRow, cRow, CStr(clEntry.Totals.LeaseLiability), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(6, 6, cRow, cRow, CStr(clEntry.Totals.AmortizationExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(7, 7, cRow, cRow, CStr(clEntry.Totals.InterestExpense), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(8, 8, cRow, cRow, CStr(clEntry.Totals.OperatingLeaseCost), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(9, 9, cRow, cRow, CStr(clEntry.Totals.TerminationLoss), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(10, 10, cRow, cRow, CStr(clEntry.Totals.RightOfUseAssetBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(11, 11, cRow, cRow, CStr(clEntry.Totals.AccumulatedAmortizationBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(12, 12, cRow, cRow, CStr(clEntry.Totals.LeaseLiabilityBalance), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(13, 13, cRow, cRow, CStr(clEntry.Totals.AmortizationExpenseYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(14, 14, cRow, cRow, CStr(clEntry.Totals.InterestExpenseYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(15, 15, cRow, cRow, CStr(clEntry.Totals.OperatingLeaseCostYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
+                DrawCellText(16, 16, cRow, cRow, CStr(clEntry.Totals.TerminationLossYearToDate), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                 ' With no flags set, only the 8043 prefix is written.
                 DrawCellText(17, 20, cRow, cRow, StringTable.ReadString(8043) + cNotes, DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
 
                 cRow += 1
 
             Else
-                If adjustRule = ScheduleModule.AdjustmentRule.Monthly Then
-                    Dim cMonthEnd = GetEndOfMonth(clPayment.Date)
+                If reportingLevel = ScheduleModule.AdjustmentRule.Monthly Then
+                    Dim cMonthEnd = GetEndOfMonth(clEntry.Date)
 
                     ' The empty Then branch is the "month continues" case. While the next entry
                     ' has the same month-end, nothing is written and the period sums keep growing.
@@ -250,29 +250,29 @@ Partial Module DateRangeHelper
                 ' A year also closes at a sequence break, but only when the breaking entry falls
                 ' in the fiscal year-end month. A break in any other month does not end the year. The
                 ' last entry always closes it.
-                If clAccount.IsSequenceBreak(cEntryIndex) And clPayment.Date.Month = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).FiscalYearEndMonth Then cEndsYear = True
+                If clAccount.IsSequenceBreak(cEntryIndex) And clEntry.Date.Month = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).FiscalYearEndMonth Then cEndsYear = True
             End If
             If cEndsYear Then
                 ' cRow already points at the next free row, so cRow - 1 is the last
                 ' detail row. It is underlined before the year row goes beneath it. The Yearly
                 ' rule has no detail rows and skips this.
-                If adjustRule = ScheduleModule.AdjustmentRule.None Or adjustRule = ScheduleModule.AdjustmentRule.Monthly Then
+                If reportingLevel = ScheduleModule.AdjustmentRule.None Or reportingLevel = ScheduleModule.AdjustmentRule.Monthly Then
                     For cColumn As Integer = 2 To 16
                         UnderlineRange(cColumn, cColumn, cRow - 1, False)
                     Next
                 End If
-                Dim cYear As Integer = clPayment.Date.Year
+                Dim cYear As Integer = clEntry.Date.Year
                 Dim clPage = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
                 ' The label is the entry's calendar year, plus one when its month is later than
                 ' the fiscal year-end month. Example with year-end month 7: an entry in month 9 of year
                 ' Y gets Y+1. Month 7 of Y stays Y, because the test is strictly less. Month 3 of
                 ' Y also stays Y.
-                If clPage.FiscalYearEndMonth < clPayment.Date.Month Then cYear += 1
+                If clPage.FiscalYearEndMonth < clEntry.Date.Month Then cYear += 1
                 ' Literal year values are written on screen, and in both modes for the Yearly
                 ' rule. The Yearly rule writes no detail rows, so there is no range a formula
                 ' could cover. Only this branch clears the year sums. The year balances need no
                 ' clearing because the next entry overwrites them.
-                If Options.Mode = DateRangeHelper.OutputMode.Screen Or adjustRule = ScheduleModule.AdjustmentRule.Yearly Then
+                If Options.Mode = DateRangeHelper.OutputMode.Screen Or reportingLevel = ScheduleModule.AdjustmentRule.Yearly Then
                     DrawCellText(1, 1, cRow, cRow, StringTable.ReadString(8054) + CStr(cYear) + StringTable.ReadString(5315), DateRangeHelper.CellAlignment.None, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Text)
                     DrawCellText(2, 2, cRow, cRow, CStr(cYearCash), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
                     DrawCellText(3, 3, cRow, cRow, CStr(cYearRightOfUseAsset), DateRangeHelper.CellAlignment.Right, DateRangeHelper.CellBorder.Normal, DateRangeHelper.CellFill.Off, DateRangeHelper.Choice.Plain, DateRangeHelper.CellDataType.Amount)
@@ -324,7 +324,7 @@ Partial Module DateRangeHelper
                 ' After a year row that follows detail rows, the year row is underlined and one
                 ' blank row is skipped (+2). The next year's formula range starts below that blank
                 ' row. Under the Yearly rule, year rows follow each other with no gap.
-                If adjustRule = ScheduleModule.AdjustmentRule.None Or adjustRule = ScheduleModule.AdjustmentRule.Monthly Then
+                If reportingLevel = ScheduleModule.AdjustmentRule.None Or reportingLevel = ScheduleModule.AdjustmentRule.Monthly Then
                     For cColumn As Integer = 2 To 16
                         UnderlineRange(cColumn, cColumn, cRow, False)
                     Next
@@ -348,7 +348,7 @@ Partial Module DateRangeHelper
 
         ' Under the Yearly rule the underline is drawn only once, under the last year row. One
         ' blank row is then left before the totals.
-        If adjustRule = ScheduleModule.AdjustmentRule.Yearly Then
+        If reportingLevel = ScheduleModule.AdjustmentRule.Yearly Then
             For cColumn As Integer = 2 To 16
                 UnderlineRange(cColumn, cColumn, cRow - 1, False)
             Next

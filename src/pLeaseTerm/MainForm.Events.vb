@@ -179,9 +179,9 @@ Partial Public Class MainForm
             Me.DrawToBitmap(_shadeBitmapAlt, New Rectangle(Point.Empty, Me.Bounds.Size))
 
             Using G As Graphics = Graphics.FromImage(_shadeBitmapAlt)
-                Dim brsh As SolidBrush = New SolidBrush(Color.FromArgb(50, Color.Black))
-                G.FillRectangle(brsh, New Rectangle(Point.Empty, _shadeBitmapAlt.Size))
-                brsh.Dispose()
+                Dim shadeBrush As SolidBrush = New SolidBrush(Color.FromArgb(50, Color.Black))
+                G.FillRectangle(shadeBrush, New Rectangle(Point.Empty, _shadeBitmapAlt.Size))
+                shadeBrush.Dispose()
             End Using
 
             pbShade.Size = Me.Bounds.Size

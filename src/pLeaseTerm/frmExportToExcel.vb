@@ -76,8 +76,8 @@ Public Class frmExportToExcel
     Private Sub cmbDisclosureYear_MouseWheel(sender As Object, e As MouseEventArgs) Handles cmbDisclosureYear.MouseWheel
         ' MouseWheel arrives as HandledMouseEventArgs; marking it handled stops wheel scrolling
         ' over the list from silently changing the disclosure year.
-        Dim eH = DirectCast(e, HandledMouseEventArgs)
-        eH.Handled = True
+        Dim handledArgs = DirectCast(e, HandledMouseEventArgs)
+        handledArgs.Handled = True
     End Sub
 
 
