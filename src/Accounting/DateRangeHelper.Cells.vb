@@ -206,7 +206,7 @@ Partial Module DateRangeHelper
                 Dim lineOffset As Single = CellSize.Height * 0.075
                 Dim p1, p2 As PointF
                 p1.X = ((colFrom - 1) * CellSize.Width) + inset
-                ' The line is inset by inset at both ends. With width 100, columns 2 to 3 run from
+                ' The line is inset at both ends. With width 100, columns 2 to 3 run from
                 ' 130 to 270.
                 p2.X = (p1.X - inset) + ((colTo - colFrom + 1) * CellSize.Width) - inset
                 If doubleLine Then
