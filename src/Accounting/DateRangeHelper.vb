@@ -15,8 +15,8 @@ Partial Module DateRangeHelper
             cIsConsolidated = True
 
             ' In spreadsheet mode the rule comes from the settings dialog, so that dialog must
-            ' hold the rule before export. Otherwise the rule comes from the current page.
-            ' ScheduleModule.CurrentPortfolioIndex must point at a valid page in every mode, since the loop
+            ' hold the rule before export. Otherwise the rule comes from the current portfolio.
+            ' ScheduleModule.CurrentPortfolioIndex must point at a valid portfolio in every mode, since the loop
             ' reads the fiscal year-end month from it.
             If Options.Mode = DateRangeHelper.OutputMode.Spreadsheet Then
                 reportingLevel = My.Forms.frmExportToExcel._selectedConsolidatedLevel

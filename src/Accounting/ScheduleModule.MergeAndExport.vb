@@ -11,10 +11,10 @@ Partial Module ScheduleModule
 
         Sub ConsolidateLeases()
 
-            ' ExportBatch is a structure, so page is a copy; the merged section reaches Portfolios only
+            ' ExportBatch is a structure, so portfolio is a copy; the merged section reaches Portfolios only
             ' through the write-back at the end of this method.
-            Dim page As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
-            Dim combined As ScheduleModule.LedgerAccount = page.Consolidated
+            Dim portfolio As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+            Dim combined As ScheduleModule.LedgerAccount = portfolio.Consolidated
 
             ' Resets the combined section. StartDate starts at Date.MaxValue and the later dates
             ' at midnight of the earliest Date, so the first account always replaces them.
@@ -168,9 +168,9 @@ Partial Module ScheduleModule
             Next
 
             With Me
-                page.Consolidated = combined
-                ' Without this write-back the merged combined would be lost, because page is a copy.
-                Portfolios(CurrentPortfolioIndex) = page
+                portfolio.Consolidated = combined
+                ' Without this write-back the merged section would be lost, because portfolio is a copy.
+                Portfolios(CurrentPortfolioIndex) = portfolio
             End With
 
         End Sub

@@ -11,18 +11,18 @@ Partial Module ScheduleModule
 #Region "Objects to save"
 
     ''' <summary>
-    ''' Index into Portfolios of the page that the Friend helpers below read and write. It must point at
-    ''' an existing page before any of them runs.
+    ''' Index into Portfolios of the portfolio that the Friend helpers below read and write. It must point at
+    ''' an existing portfolio before any of them runs.
     ''' </summary>
     Friend CurrentPortfolioIndex As Int32
 
     ''' <summary>
-    ''' ExportBatch is a structure, so Portfolios(i) hands back a copy. A change to a page sticks only
+    ''' ExportBatch is a structure, so Portfolios(i) hands back a copy. A change to a portfolio sticks only
     ''' once that copy is stored back into Portfolios, as MarkCurrentModified and SetCurrentLeaseIndex
     ''' do.
     ''' </summary>
     Friend Portfolios As New List(Of ExportBatch)
-    Friend PendingPages As New List(Of ExportBatch)
+    Friend PendingPortfolios As New List(Of ExportBatch)
 
     Partial Friend Structure ExportBatch
         Friend FileVersion As Single
@@ -119,28 +119,28 @@ Partial Module ScheduleModule
             Leases.Add(account)
 
             ' SetCurrentLeaseIndex writes to Portfolios(CurrentPortfolioIndex), so the selection lands on the
-            ' current page.
+            ' current portfolio.
             SetCurrentLeaseIndex(
                 Leases.Count - 1)
         End Sub
     End Structure
 
     Friend Sub MarkCurrentModified()
-        Dim page As ExportBatch
+        Dim portfolio As ExportBatch
 
         ' Read, change, write back. Setting the field on Portfolios(CurrentPortfolioIndex) directly would only
         ' change a temporary copy.
-        page = Portfolios(CurrentPortfolioIndex)
-        page.IsModified = True
-        Portfolios(CurrentPortfolioIndex) = page
+        portfolio = Portfolios(CurrentPortfolioIndex)
+        portfolio.IsModified = True
+        Portfolios(CurrentPortfolioIndex) = portfolio
     End Sub
 
     Friend Sub AddPortfolio()
         Dim counter As Integer = 1
-        Dim pageName As String
-        pageName = StringTable.ReadString(15862)
-        ' With no pages the base name is used as is. Otherwise the scan restarts after each
-        ' collision until no page has the candidate name.
+        Dim portfolioName As String
+        portfolioName = StringTable.ReadString(15862)
+        ' With no portfolios the base name is used as is. Otherwise the scan restarts after each
+        ' collision until no portfolio has the candidate name.
         If (Portfolios.Count > 0) Then
             Dim unique As Boolean
 
@@ -150,11 +150,11 @@ Partial Module ScheduleModule
                 For i As Int32 = 0 To Portfolios.Count - 1
                     Dim existing As ExportBatch =
                             Portfolios(i)
-                    If existing.Name = pageName Then
+                    If existing.Name = portfolioName Then
                         counter += 1
                         ' The counter starts at 1, so the first collision yields the name built
                         ' with 2.
-                        pageName =
+                        portfolioName =
                             StringTable.ReadString(15897) + Convert.ToString(counter) +
                             StringTable.ReadString(8101)
                         unique = False
@@ -165,40 +165,40 @@ Partial Module ScheduleModule
             Loop Until unique = True
         End If
 
-        Dim newPage As New ExportBatch
-        newPage.FileVersion = DateRangeHelper.CurrentFileVersion
-        newPage.DisclosureYear = Today.Year
+        Dim newPortfolio As New ExportBatch
+        newPortfolio.FileVersion = DateRangeHelper.CurrentFileVersion
+        newPortfolio.DisclosureYear = Today.Year
         ' GetFiscalYear puts months up to and including this value in the date's own year. With
         ' 12, every date maps to its calendar year.
-        newPage.FiscalYearEndMonth = 12
-        newPage.AccountingStandard = Frequency2.Off
-        newPage.Leases = New List(Of LedgerAccount)
-        newPage.Consolidated = New LedgerAccount
-        newPage.Consolidated.Schedule = New List(Of DailyEntry)
-        newPage.Name = pageName
-        newPage.BaseName = pageName
-        newPage.FilePath =
+        newPortfolio.FiscalYearEndMonth = 12
+        newPortfolio.AccountingStandard = Frequency2.Off
+        newPortfolio.Leases = New List(Of LedgerAccount)
+        newPortfolio.Consolidated = New LedgerAccount
+        newPortfolio.Consolidated.Schedule = New List(Of DailyEntry)
+        newPortfolio.Name = portfolioName
+        newPortfolio.BaseName = portfolioName
+        newPortfolio.FilePath =
             My.Computer.FileSystem.CombinePath(My.Settings.LastFileOpenFolder,
-                                   pageName + StringTable.ReadString(15928))
-        newPage.FolderPath = My.Settings.LastFileOpenFolder
-        newPage.IsModified = False
+                                   portfolioName + StringTable.ReadString(15928))
+        newPortfolio.FolderPath = My.Settings.LastFileOpenFolder
+        newPortfolio.IsModified = False
 
-        Portfolios.Add(newPage)
-        ' The new page becomes the current page.
+        Portfolios.Add(newPortfolio)
+        ' The new portfolio becomes the current portfolio.
         CurrentPortfolioIndex = Portfolios.Count - 1
     End Sub
 
     Friend Sub SetCurrentLeaseIndex(ByVal index As Int32)
-        ' An index outside the current page's accounts is ignored without an error. With no
+        ' An index outside the current portfolio's accounts is ignored without an error. With no
         ' accounts, nothing changes.
         If (index >= 0 And
             index <=
             Portfolios(CurrentPortfolioIndex).Leases.Count - 1) Then
-            Dim page As ExportBatch
+            Dim portfolio As ExportBatch
 
-            page = Portfolios(CurrentPortfolioIndex)
-            page.SelectedLeaseIndex = index
-            Portfolios(CurrentPortfolioIndex) = page
+            portfolio = Portfolios(CurrentPortfolioIndex)
+            portfolio.SelectedLeaseIndex = index
+            Portfolios(CurrentPortfolioIndex) = portfolio
         End If
     End Sub
 

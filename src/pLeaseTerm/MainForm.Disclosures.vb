@@ -12,9 +12,9 @@ Partial Public Class MainForm
     ''' </summary>
     Friend Sub PopulateDisclosures()
         If ScheduleModule.Portfolios.Count = 0 Then Exit Sub
-        Dim page As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
-        Dim year As Integer = page.DisclosureYear
-        Dim month As Integer = page.FiscalYearEndMonth
+        Dim portfolio As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
+        Dim year As Integer = portfolio.DisclosureYear
+        Dim month As Integer = portfolio.FiscalYearEndMonth
         Dim row As Integer = 1
 
         If DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen Then
@@ -41,7 +41,7 @@ Partial Public Class MainForm
         row += 2
 
         ' Lease cost for the fiscal year.
-        Dim cost As ScheduleModule.PeriodTotals2 = page.SumYearToDate(year, month)
+        Dim cost As ScheduleModule.PeriodTotals2 = portfolio.SumYearToDate(year, month)
         label("Lease cost", DateRangeHelper.CellFill.On)
         row += 1
         label("Finance lease amortisation", DateRangeHelper.CellFill.Off) : amount(3, cost.FinanceAmortization) : row += 1
@@ -59,7 +59,7 @@ Partial Public Class MainForm
         heading(3, "Finance") : heading(4, "Amortisation") : heading(5, "Operating") : heading(6, "Amortisation")
         DateRangeHelper.UnderlineRange(3, 6, row, False)
         row += 1
-        Dim assets As List(Of ScheduleModule.LedgerLine) = page.BuildRightOfUseRows(year, month)
+        Dim assets As List(Of ScheduleModule.LedgerLine) = portfolio.BuildRightOfUseRows(year, month)
         For index As Integer = 0 To assets.Count - 1
             Dim line As ScheduleModule.LedgerLine = assets(index)
             If index = assets.Count - 1 Then
@@ -76,7 +76,7 @@ Partial Public Class MainForm
         row += 1
 
         ' Lease liabilities at the year end, split into the part due within a year and the rest.
-        Dim liabilities As ScheduleModule.MonthlySummary = page.SummarizeLiabilities(year, month, False)
+        Dim liabilities As ScheduleModule.MonthlySummary = portfolio.SummarizeLiabilities(year, month, False)
         label("Lease liabilities", DateRangeHelper.CellFill.On)
         heading(3, "Finance") : heading(4, "Operating")
         DateRangeHelper.UnderlineRange(3, 4, row, False)
@@ -89,7 +89,7 @@ Partial Public Class MainForm
         row += 2
 
         ' Balance-weighted averages.
-        Dim averages As ScheduleModule.FloatRectangle = page.ComputeWeightedAverages(year, month)
+        Dim averages As ScheduleModule.FloatRectangle = portfolio.ComputeWeightedAverages(year, month)
         label("Weighted averages", DateRangeHelper.CellFill.On)
         heading(3, "Finance") : heading(4, "Operating")
         DateRangeHelper.UnderlineRange(3, 4, row, False)
@@ -102,7 +102,7 @@ Partial Public Class MainForm
         row += 2
 
         ' Maturity analysis of the payments after the year end, with their principal and interest.
-        Dim maturity As DateRangeHelper.SampleStatistics = page.BuildMaturityAnalysis()
+        Dim maturity As DateRangeHelper.SampleStatistics = portfolio.BuildMaturityAnalysis()
         label("Maturity analysis", DateRangeHelper.CellFill.On)
         heading(3, "Finance") : heading(4, "Principal") : heading(5, "Interest")
         heading(6, "Operating") : heading(7, "Principal") : heading(8, "Interest")
@@ -134,7 +134,7 @@ Partial Public Class MainForm
         row += 2
 
         ' Present value of every lease at its commencement, by category.
-        Dim commencement As ScheduleModule.AmountTotals = page.TotalByCategory()
+        Dim commencement As ScheduleModule.AmountTotals = portfolio.TotalByCategory()
         label("Value at commencement", DateRangeHelper.CellFill.On)
         amount(3, commencement.Finance) : amount(6, commencement.Operating)
 

@@ -26,7 +26,7 @@ Partial Public Class MainForm
         ' SuppressEvents lets code set the radio buttons without rewriting ConsolidatedLevel.
         If SuppressEvents Then
         Else
-            ' This skips the change when no page is open or the current page has no leases. The
+            ' This skips the change when no portfolio is open or the current portfolio has no leases. The
             ' picture is still refreshed below.
             If (ScheduleModule.Portfolios.Count > 0 AndAlso ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases.Count > 0) Then
                 If (rbtCombinedDetail.Checked) Then

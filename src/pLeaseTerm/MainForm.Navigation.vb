@@ -22,7 +22,7 @@ Partial Public Class MainForm
                     pnlDisplayDisclosures.Visible = False
                     grdLeases.Focus()
                 Case btnConsolidated.Name
-                    ' The consolidated tab of the current page is prepared before its panel is
+                    ' The consolidated tab of the current portfolio is prepared before its panel is
                     ' made visible.
                     ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).ConsolidateLeases()
                     oButton.BackColor = Color.LightGray

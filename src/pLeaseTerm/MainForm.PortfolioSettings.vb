@@ -192,7 +192,7 @@ Partial Public Class MainForm
 
             DateRangeHelper.Options.Canvas.TextRenderingHint = Drawing.Text.TextRenderingHint.ClearTypeGridFit
 
-            ' Nothing is drawn while the panel is hidden, there are no pages, or the current page
+            ' Nothing is drawn while the panel is hidden, there are no portfolios, or the current portfolio
             ' has no accounts.
             If ScheduleModule.Portfolios.Count > 0 Then
                 With ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)

@@ -114,7 +114,7 @@ Partial Public Class MainForm
 
     Friend Sub SelectLease(ByVal LeaseNumber As Integer, ByVal Refresh As Boolean)
 
-        ' This acts only on the page at ScheduleModule.CurrentPortfolioIndex, so that index must point into
+        ' This acts only on the portfolio at ScheduleModule.CurrentPortfolioIndex, so that index must point into
         ' Portfolios before this is called.
         ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).ProcessSchedules(LeaseNumber)
 

@@ -14,7 +14,7 @@ Partial Public Class frmEditLease
 
         txtLeaseName.Text = lease.LeaseName
 
-        ' The lease type combo can only be edited while the page's AccountingStandard is Off.
+        ' The lease type combo can only be edited while the portfolio's AccountingStandard is Off.
         Select Case portfolio.AccountingStandard
             Case ScheduleModule.Frequency2.Off
                 cmbLeaseType.Enabled = True

@@ -202,8 +202,8 @@ Partial Public Class frmEditLease
         If ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()).LeaseName <> Trim(Me.txtLeaseName.Text) Then
             Dim lease As ScheduleModule.LedgerAccount = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex())
             lease.LeaseName = Trim(Me.txtLeaseName.Text)
-            ' The page and entry indices are looked up again for the write-back, so the current
-            ' page and entry must not change between the read and the write.
+            ' The portfolio and entry indices are looked up again for the write-back, so the current
+            ' portfolio and entry must not change between the read and the write.
             ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()) = lease
 
             ScheduleModule.MarkCurrentModified()

@@ -54,7 +54,7 @@ Partial Class frmEditLease
         DateRangeHelper.Options.Mode = DateRangeHelper.OutputMode.Screen
         DateRangeHelper.Options.Canvas = e.Graphics
         DateRangeHelper.Options.Canvas.TextRenderingHint = System.Drawing.Text.TextRenderingHint.ClearTypeGridFit
-        ' With no pages or no accounts there is nothing to draw, and the picture stays blank.
+        ' With no portfolios or no accounts there is nothing to draw, and the picture stays blank.
         If ScheduleModule.Portfolios.Count > 0 Then
             If ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases.Count > 0 Then
                 DateRangeHelper.ExportSchedule(ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).Leases(ScheduleModule.GetCurrentLeaseIndex()))

@@ -60,7 +60,7 @@ Public Class frmExportToExcel
         ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex).ConsolidateLeases()
         Dim batch As ScheduleModule.ExportBatch = ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex)
         batch.DisclosureYear = disclosureYear
-        ' The changed batch is stored back into Portfolios so the current page holds the chosen year
+        ' The changed batch is stored back into Portfolios so the current portfolio holds the chosen year
         ' before export.
         ScheduleModule.Portfolios(ScheduleModule.CurrentPortfolioIndex) = batch
         Try
